@@ -1,0 +1,8 @@
+Imports System.IO.Compression
+
+Namespace XMLGenerador
+Partial Module PDFServer
+
+
+End Module
+End Namespace

@@ -1,0 +1,5 @@
+Namespace XMLGenerador
+Public Class XMLGen
+
+End Class
+End Namespace

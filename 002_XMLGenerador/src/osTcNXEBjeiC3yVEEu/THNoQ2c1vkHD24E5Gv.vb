@@ -1,0 +1,173 @@
+Imports System.Math
+Imports System.Drawing.Printing
+Imports Root.Reports
+Imports System.IO
+
+Namespace osTcNXEBjeiC3yVEEu
+Module THNoQ2c1vkHD24E5Gv
+#Region "Declaraciones"
+    Dim sFolio As String = String.Empty
+
+
+    ''' <summary>
+    ''' Opened by ess8BPdgfn and closed only by DnD8lvVG0q, so the source file stays open between
+    ''' those two calls.
+    ''' </summary>
+    Friend ECX8OruEql As StreamReader
+    Dim sRutaPdf As String
+
+    Friend puX8gx3SeV As String
+    Friend W9989dPyBE As New System.Text.StringBuilder("")
+    ''' <summary>
+    ''' The source path with every ".xml" replaced by ".pdf", matched case-sensitively; only its
+    ''' folder and base name are used later to build the saved PDF path.
+    ''' </summary>
+    Friend SYf8WE6RDw As String
+    Friend iuK8irwqmm As Integer
+    Dim oLetras As New XMLGenerador.Letras
+    Dim iRenglon As Integer = 0
+    Dim iColumna As Integer = 0
+
+    ''' <summary>
+    ''' The type test in tub8bZbnig reads this field before the XML is parsed into it, so it checks
+    ''' the value already held when the call begins.
+    ''' </summary>
+    Public mJk8zcSX9m As New XMLGenerador.cfdv22.Comprobante
+
+    Dim aPaginas(0) As Page
+    Dim oReporte As New Report(New PdfFormatter)
+    Dim oFontDef As New FontDef(oReporte, FontDef.StandardFont.Helvetica)
+    Dim fpNormal As FontProp = New FontPropMM(oFontDef, 2, Color.Black)
+    Dim fpTexto As FontProp = New FontPropMM(oFontDef, 2, Color.Black)
+    Dim fpAzul As FontProp = New FontPropMM(oFontDef, 2, Color.DarkBlue)
+    Dim fpRojo As FontProp = New FontPropMM(oFontDef, 2, Color.Red)
+    Dim fpChica As FontProp = New FontPropMM(oFontDef, 1.5, Color.Black)
+    Dim fpChica2 As FontProp = New FontPropMM(oFontDef, 1.5, Color.Black)
+    Dim bpNegro As New BrushProp(oReporte, Color.Black)
+    Dim ppLinea As New PenProp(oReporte, 0.2, Color.Black)
+
+    Dim fsArchivo As System.IO.FileStream
+    Dim iPosY As Integer
+    Dim iPosX As Integer = 0
+    Dim iContador As Integer = 0
+    Dim iLinea As Integer
+
+    Dim dsDatos As System.Data.DataSet
+
+
+#End Region
+    ''' <summary>
+    ''' Keeps the dataset for the type test, derives the PDF path, and reads the whole file into
+    ''' puX8gx3SeV; File.Open with only a mode asks for read-write access, so a missing or read-only
+    ''' file throws.
+    ''' </summary>
+    Public Sub ess8BPdgfn(ByVal e As String, ByVal o As String, ByVal v As System.Data.DataSet)
+        Try
+
+            dsDatos = v
+            SYf8WE6RDw = Replace(e, ".xml", ".pdf")
+            ECX8OruEql = New StreamReader(IO.File.Open(e, FileMode.Open))
+
+            If Not ECX8OruEql Is Nothing Then
+                puX8gx3SeV = ECX8OruEql.ReadToEnd
+            End If
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    Public Sub tub8bZbnig()
+        ' Runs for types I, E and T, or for P when the first row's ID is not "103". Because the
+        ' inner test uses And, dsDatos.Tables(0).Rows(0) is read for any type not I, E or T, so an
+        ' empty table throws even for type N.
+        If mJk8zcSX9m.TipoDeComprobante = "I" OrElse mJk8zcSX9m.TipoDeComprobante = "E" OrElse mJk8zcSX9m.TipoDeComprobante = "T" OrElse (mJk8zcSX9m.TipoDeComprobante = "P" And dsDatos.Tables(0).Rows(0).Item("ID").ToString <> "103") Then
+            Try
+
+
+
+                mJk8zcSX9m = XMLGenerador.cfdv22.Comprobante.LoadXml(puX8gx3SeV)
+
+                oReporte = New Report(New PdfFormatter)
+
+                ' Keeps a single page slot and fills it with a page of the new report.
+                ReDim Preserve aPaginas(0)
+                aPaginas(0) = oReporte.NewPage()
+                iuK8irwqmm = 0
+
+                ' Fonts, brush and pen are built against a specific Report, so they are rebuilt
+                ' for the new oReporte.
+                oFontDef = New FontDef(oReporte, FontDef.StandardFont.Helvetica)
+                fpNormal = New FontPropMM(oFontDef, 2, Color.Black)
+                fpTexto = New FontPropMM(oFontDef, 2, Color.Black)
+                fpAzul = New FontPropMM(oFontDef, 2, Color.DarkBlue)
+                fpRojo = New FontPropMM(oFontDef, 2, Color.Red)
+                fpChica = New FontPropMM(oFontDef, 1.5, Color.Black)
+                fpChica2 = New FontPropMM(oFontDef, 1.5, Color.Black)
+                bpNegro = New BrushProp(oReporte, Color.Black)
+                ppLinea = New PenProp(oReporte, 0.2, Color.Black)
+
+
+                iPosY = 0
+                iLinea = 0
+                iPosX = 0
+
+                'Inicio generar PDF
+
+                sRutaPdf = System.IO.Path.GetDirectoryName(SYf8WE6RDw) + "\" + Replace(System.IO.Path.GetFileNameWithoutExtension(SYf8WE6RDw) & Now.Ticks.ToString, ".", "") & ".pdf"
+
+                ' Ticks are added to the name and dots are stripped, so "C:\f\A.1.pdf" becomes
+                ' "C:\f\A1" plus the tick count, plus ".pdf".
+                oReporte.Save(sRutaPdf)
+
+
+                ' The PDF is deleted right after saving, so no file remains.
+                System.IO.File.Delete(sRutaPdf)
+            Catch ex As Exception
+                Throw ex
+            End Try
+
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Throws if ess8BPdgfn has not opened the reader first.
+    ''' </summary>
+    Public Sub DnD8lvVG0q()
+
+        ECX8OruEql.Close()
+    End Sub
+
+    ''' <summary>
+    ''' The text argument is ignored; this always returns 0.
+    ''' </summary>
+    Private Function InicializarLetras(ByVal texto As String) As Integer
+        oLetras = New XMLGenerador.Letras
+        Return 0
+    End Function
+
+    Public Sub JAs8IlVE2K()
+
+    End Sub
+
+    Public Sub xhR8u6QIbc()
+
+
+
+    End Sub
+
+    Public Sub wmo8xRhKsJ()
+
+    End Sub
+    Public Sub Ffx8rbAdgI(ByVal e As Integer)
+
+
+    End Sub
+
+    Public Sub kfQ8vPNTx1()
+
+
+
+    End Sub
+
+End Module
+End Namespace
