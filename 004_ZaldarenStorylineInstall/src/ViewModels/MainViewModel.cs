@@ -86,7 +86,7 @@ namespace Zaldaren.Storyline.Install.ViewModels
             // Cancelled state makes the next package callbacks return Cancel.
             if (this.State != InstallState.Applying)
             {
-                BootstrapperApplication.Dispatcher.InvokeShutdown();
+                Zaldaren.Storyline.Install.BootstrapperApplication.Dispatcher.InvokeShutdown();
             }
             else
             {
@@ -168,7 +168,7 @@ namespace Zaldaren.Storyline.Install.ViewModels
             // A close during planning ends the application instead of starting Apply.
             if (State == InstallState.Cancelled)
             {
-                BootstrapperApplication.Dispatcher.InvokeShutdown();
+                Zaldaren.Storyline.Install.BootstrapperApplication.Dispatcher.InvokeShutdown();
             }
             else
             {
