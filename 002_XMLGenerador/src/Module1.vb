@@ -1063,7 +1063,7 @@ Module Module1
                         End If
 
                         System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-                        Dim clientT As New RestSharp.RestClient("https://taecel.com/app/api/")
+                        Dim clientT As New RestSharp.RestClient(My.Settings.TaecelURL)
                         Dim requestT As New RestSharp.RestRequest("RequestTXN", RestSharp.Method.POST)
                         requestT.AddHeader("Accept", "application/json")
                         requestT.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -1081,7 +1081,7 @@ Module Module1
                                 Dim transID As String
                                 transID = objRespuesta("data")("transID").ToString
 
-                                clientT = New RestSharp.RestClient("https://taecel.com/app/api/")
+                                clientT = New RestSharp.RestClient(My.Settings.TaecelURL)
                                 requestT = New RestSharp.RestRequest("StatusTXN", RestSharp.Method.POST)
                                 requestT.AddHeader("Accept", "application/json")
                                 requestT.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -1163,7 +1163,7 @@ Module Module1
                     strNip = ut.Encrypt(dtsTaecel.Tables("Taecel").Rows(0).Item("TaecelNIP"))
 
                     System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-                    Dim client As New RestSharp.RestClient("https://taecel.com/app/api/")
+                    Dim client As New RestSharp.RestClient(My.Settings.TaecelURL)
                     Dim request As New RestSharp.RestRequest("getBalance", RestSharp.Method.POST)
                     request.AddHeader("Accept", "application/json")
                     request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -1209,7 +1209,7 @@ Module Module1
                     strNip = ut.Encrypt(dtsTaecel.Tables("Taecel").Rows(0).Item("TaecelNIP"))
 
                     System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-                    Dim client As New RestSharp.RestClient("https://taecel.com/app/api/")
+                    Dim client As New RestSharp.RestClient(My.Settings.TaecelURL)
                     Dim request As New RestSharp.RestRequest("getProducts", RestSharp.Method.POST)
                     request.AddHeader("Accept", "application/json")
                     request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -1365,7 +1365,7 @@ Module Module1
                     strNip = ut.Encrypt(dtsTaecel.Tables("Taecel").Rows(0).Item("TaecelNIP"))
 
                     System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-                    Dim client As New RestSharp.RestClient("https://taecel.com/app/api/")
+                    Dim client As New RestSharp.RestClient(My.Settings.TaecelURL)
                     Dim request As New RestSharp.RestRequest("urlReporteCompra", RestSharp.Method.POST)
                     request.AddHeader("Accept", "application/json")
                     request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -1440,7 +1440,7 @@ Module Module1
                     Dim strNip = ""
 
                     System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-                    Dim clientT As New RestSharp.RestClient("https://taecel.com/app/api/")
+                    Dim clientT As New RestSharp.RestClient(My.Settings.TaecelURL)
                     Dim requestT As New RestSharp.RestRequest("RegistroCuenta", RestSharp.Method.POST)
                     requestT.AddHeader("Accept", "application/json")
                     requestT.AddHeader("Content-Type", "application/x-www-form-urlencoded")

@@ -134,8 +134,27 @@ Namespace My
                 Return CType(Me("XMLGen_WSCancelacionService40_WSCancelacion40Service"),String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://taecel.com/app/api/")>  _
+        Public ReadOnly Property TaecelURL() As String
+            Get
+                Return CType(Me("TaecelURL"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
 Namespace My
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As Global.My.MySettings
+            Get
+                Return Global.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace

@@ -60,7 +60,7 @@ Public Class CFD22
         IDVentaActual = IDVenta
 
         Try
-            CadenaConexion = q.acp(False)
+            CadenaConexion = q.CadenaConexion(False)
             Conexion = New SqlConnection(CadenaConexion)
             Conexion.Open()
 

@@ -10,7 +10,7 @@ Namespace XMLGenerador
 Partial Public Class CFDi32
 
 
-    Public Sub dt(ByVal c As String)
+    Public Sub Facturar(ByVal c As String)
         Dim rutaXml As String = System.Windows.Forms.Application.StartupPath & "\..\.."
         rutaXml = New System.IO.DirectoryInfo(rutaXml).FullName
         Dim rutaRespaldo As String = ""

@@ -23,7 +23,7 @@ Partial Public Class CFDi32
     ''' and prints when c is "0". Each "End" below closes the whole application, not just this
     ''' method.
     ''' </summary>
-    Public Sub em(ByVal c As String)
+    Public Sub Facturar33(ByVal c As String)
         Dim z As String = New System.IO.DirectoryInfo(Application.StartupPath & "\..\..").FullName
 
         Dim mFacturaExistente As String = ""

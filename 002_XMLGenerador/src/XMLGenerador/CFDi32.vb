@@ -66,7 +66,7 @@ Partial Public Class CFDi32
 		Try
 			cy = IDVenta
 			Try
-				cp = acp(False)
+				cp = CadenaConexion(False)
 				co = New SqlClient.SqlConnection(cp)
 				co.Open()
 				cq = New System.Data.SqlClient.SqlDataAdapter
@@ -229,7 +229,7 @@ Partial Public Class CFDi32
     ''' <summary>
     ''' The argument is ignored; the only effect is the message.
     ''' </summary>
-    Sub ds(ByVal c As String)
+    Sub PacDeshabilitado(ByVal c As String)
         MsgBox("Este pac ya no esta habilitado")
     End Sub
 

@@ -9,7 +9,7 @@ Imports XMLGenerador.Produccion
 Namespace XMLGenerador
 Partial Public Class CFDi32OleDB
 
-    Public Sub nl(c As String)
+    Public Sub generarxml(c As String)
         Dim rutaXml = New IO.DirectoryInfo(Application.StartupPath & "\..\..").FullName
         Dim rutaRespaldo = ""
         ng = True

@@ -28,7 +28,7 @@ Partial Public Class CFDi32OleDB
     Private mv As String = ""
     Private mw As New wsFac.TimbreFiscalDigital
     Private mx As String = ""
-    Private ReadOnly my As String
+    Private ReadOnly rutaInicio As String
     Private ReadOnly mz As String
     Private ReadOnly na As String
     Private ReadOnly nb As New System.Text.StringBuilder
@@ -44,13 +44,13 @@ Partial Public Class CFDi32OleDB
     Public Sub New(ByVal IDVenta As Long, ByVal idPAC As Integer)
         Dim strInstruccion As String
 
-        my = (New System.IO.DirectoryInfo(Application.StartupPath)).FullName
+        rutaInicio = (New System.IO.DirectoryInfo(Application.StartupPath)).FullName
         na = (New System.IO.DirectoryInfo(Application.StartupPath + "\..\..\..\..")).FullName
 
         Try
             mq = IDVenta
             Try
-                mi = q.acp(False)
+                mi = q.CadenaConexion(False)
                 mh = New OleDb.OleDbConnection(mi)
                 mh.Open()
 

@@ -54,7 +54,7 @@ Namespace XMLGenerador
 
     Public Class Letras
 
-        Public Function k(numero As String) As String
+        Public Function ack(numero As String) As String
 
             Dim Num2Text As String
 

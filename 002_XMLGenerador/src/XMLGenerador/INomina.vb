@@ -71,7 +71,7 @@ Public Class INomina
             ' A failure in this inner block shows a message and lets the constructor go on with
             ' whatever tables were filled. Only a failure outside it ends the process.
             Try
-                cn = q.acp(False)
+                cn = q.CadenaConexion(False)
                 SQLConexion2 = New SqlConnection(cn)
                 SQLConexion2.Open()
 

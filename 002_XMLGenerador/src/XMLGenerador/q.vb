@@ -1,7 +1,7 @@
 Namespace XMLGenerador
 Module q
 
-    Public Function acn() As Long
+    Public Function MostrarCertificado() As Long
         ' Parametros de salida del certificado
         Dim certificado As String
         Dim archivoCertificado As String
@@ -17,7 +17,7 @@ Module q
         Dim query As String
         Try
 
-            cnxlocal = acp(False)
+            cnxlocal = CadenaConexion(False)
             cl = New SqlClient.SqlConnection(cnxlocal)
             queryString = "Select Top 1 Certificado,CertificadoLlavePrivada,CertificadoPassword From tbaSistema"
             da = New SqlClient.SqlDataAdapter(queryString, cl)
@@ -32,7 +32,7 @@ Module q
 
         ' Verificar si el certificado es FIEL
         Try
-            ' This only checks that a tbaSistema row exists. Without one the function exits. acn
+            ' This only checks that a tbaSistema row exists. Without one the function exits. MostrarCertificado
             ' never assigns its result, so it always returns 0.
             archivoCertificado = dtDatos.Rows(0).Item("Certificado")
         Catch ex As Exception
@@ -112,9 +112,9 @@ Module q
             MsgBox("Error al Actualizar Datos del Certificado", MsgBoxStyle.OkOnly + 16, "XMLGen")
         End Try
     End Function
-    Public Function aco(ByVal IDDoc As Long, ByVal IDSis As Long, Optional ByVal Tipo As r = r.acy) As Long
+    Public Function EnvioCorreo(ByVal IDDoc As Long, ByVal IDSis As Long, Optional ByVal Tipo As TipoEnvio = TipoEnvio.EnvioCorreo) As Long
         'ENVIAR DOCUMENTO POR CORREO
-        Dim cnx As String = acp(False)
+        Dim cnx As String = CadenaConexion(False)
         Dim query As String = ""
         Dim cn As New SqlClient.SqlConnection(cnx)
         Dim da As SqlClient.SqlDataAdapter
@@ -135,13 +135,13 @@ Module q
         Dim documentos As String = ""
         Dim tipoDoc As String = ""
 
-        If Tipo = r.acy Then
+        If Tipo = TipoEnvio.EnvioCorreo Then
             query = "Select tbaCliente.Nombre As Nombre, tbacliente.EMail As Email, TbaVenta.Serie, TbaVenta.NoDoc, tbaVenta.Fecha, tbaVenta.Cancelado ,TbaVenta.TipoDoc From tbaVenta Left Join tbaCliente On tbaVenta.IDCliente=tbaCliente.IDCliente Where tbaVenta.IDVenta=@ID"
-        ElseIf Tipo = r.acz Then
+        ElseIf Tipo = TipoEnvio.EnvioCorreoPagoCliente Then
             ' Joining TbaCobranza to itself by Folio returns one row for each payment in the same
             ' folio, so several documents can be listed. eMail2 is used when it is not null.
             query = "SELECT  TbaCliente.Nombre, ISNULL(CAST(TbaCliente.eMail2 AS varchar(200)), TbaCliente.EMail) AS Email, TbaVenta.Serie, TbaVenta.NoDoc, C2.FechaCobro AS Fecha, TbaVenta.Cancelado, TbaVenta.TipoDoc FROM TbaCobranza INNER JOIN  TbaCobranza AS C2 ON C2.Folio = TbaCobranza.Folio LEFT JOIN  TbaVenta ON TbaVenta.IDVenta = C2.IDVenta LEFT JOIN TbaCliente ON TbaVenta.IDCliente = TbaCliente.IDCliente WHERE TbaCobranza.IDCobranza = @ID"
-        ElseIf Tipo = r.ada Then
+        ElseIf Tipo = TipoEnvio.Taecel Then
             ' A warehouse record has no series or number. TipoDoc is fixed to 'Cod' and Cancelado
             ' to 0.
             query = "SELECT a.Observaciones,c.Email,c.Nombre,'' AS Serie,'' AS NoDoc,GETDATE() AS Fecha,0 AS Cancelado, 'Cod' AS TipoDoc FROM TbaAlmacen a INNER JOIN TbaCliente c ON c.Codigo=a.Codigo WHERE a.IDAlmacen=@ID"
@@ -262,7 +262,7 @@ Module q
             End Select
             ' A payment always uses prefix "P" and the payment name, whatever the invoice's
             ' TipoDoc.
-            If Tipo = r.acz Then
+            If Tipo = TipoEnvio.EnvioCorreoPagoCliente Then
                 prefijo = "P"
                 tipoNombre = "Complemento de Pago"
             End If
@@ -287,7 +287,7 @@ Module q
                 ' rutaFE must end with "\" because the month folder is appended directly. For
                 ' example "C:\FE\" with Serie "A" and NoDoc "15" gives "C:\FE\<yyyy-MM>\RFC-A-15".
                 ' A remission gives "...\R-RFC-A-15", and a payment appends "-P-" and IDDoc.
-                If prefijo = "" Or Tipo = r.acz Then
+                If prefijo = "" Or Tipo = TipoEnvio.EnvioCorreoPagoCliente Then
                     archivo = rutaFE & mes & "\" & rfc
                 ElseIf tipoDoc <> "F" And tipoDoc <> "I" Then
                     archivo = rutaFE & mes & "\" & tipoDoc & "-" & rfc
@@ -299,7 +299,7 @@ Module q
                 Else
                     archivo = archivo & "-" & serie & "-" & noDoc
                 End If
-                If Tipo = r.acz Then
+                If Tipo = TipoEnvio.EnvioCorreoPagoCliente Then
                     archivo = archivo & "-P-" & IDDoc
                 End If
                 ' A missing file only warns, and the mail is still sent without it.
@@ -334,7 +334,7 @@ Module q
             End Try
         End If
     End Function
-    Public Function acp(Optional c As Boolean = False) As String
+    Public Function CadenaConexion(Optional c As Boolean = False) As String
         'OBTENER CADENA DE CONEXION CLIENTE
         Dim Encriptacion As Encriptacion
         Dim Cadena As String
@@ -392,7 +392,7 @@ Module q
         End Try
         Return bRetorno
     End Function
-    Public Function acr(Optional ByVal c As Boolean = False, Optional ByVal e As String = "") As String
+    Public Function PuntoVenta(Optional ByVal c As Boolean = False, Optional ByVal e As String = "") As String
         Dim Cadena As String = ""
         ' The string "1433" is converted implicitly to the Integer port.
         If PuertoAbierto(e, "1433") Then
@@ -408,11 +408,11 @@ Module q
                 Cadena = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\VB and VBA Program Settings\VISUAL CAJA 3D\Parametros", "Cnx", Nothing)
             End Try
             Dim cn() As String = Split(Encriptacion.oi(Cadena), ";")
-            ' This overwrites piece 1, the same piece acp keeps first, so later acp calls connect
+            ' This overwrites piece 1, the same piece CadenaConexion keeps first, so later CadenaConexion calls connect
             ' to instance SQL2008 on host e at port 1433.
             cn(1) = "Data Source=" & e & "\SQL2008,1433"
             Cadena = ""
-            ' Unlike acp, every piece is kept here, piece 0 included, each followed by ";". The
+            ' Unlike CadenaConexion, every piece is kept here, piece 0 included, each followed by ";". The
             ' rebuilt full text is what this function returns. It returns "" when the port check
             ' fails.
             For n = 0 To UBound(cn)
@@ -430,7 +430,7 @@ Module q
         End If
         Return Cadena
     End Function
-    Public Function acs() As Long
+    Public Function addCert() As Long
         Dim Ruta As String = New System.IO.DirectoryInfo(Application.StartupPath & "\").FullName
         Try
             ' Shell returns without waiting for addpath.exe to finish.
@@ -579,15 +579,6 @@ Module q
         End Try
         Return (True)
     End Function
-    ''' <summary>
-    ''' acy selects the sale query in aco, acz selects the payment query, and ada selects the
-    ''' warehouse query.
-    ''' </summary>
-    Public Enum r
-        acy = 1
-        acz = 2
-        ada = 3
-    End Enum
 
 
 End Module

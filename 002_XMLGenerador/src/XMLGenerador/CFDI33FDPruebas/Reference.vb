@@ -291,7 +291,7 @@ Namespace XMLGenerador.koneshCancelar
 
         Public Sub New()
             MyBase.New
-            Me.Url = My.MySettings.Default.XMLGenerador_koneshCancelar_CancelaComprobante
+            Me.Url = My.MySettings.Default.XMLGen_koneshCancelar_CancelaComprobante
             ' The property assignment above goes through this class's shadowing
             ' UseDefaultCredentials setter, which marks the choice as explicit; this line must
             ' come after it to mark the choice as the constructor's own, so a later Url change can

@@ -180,4 +180,5 @@ Namespace XMLGenerador.koneshTimbrar
 			End Get
 		End Property
 	End Class
+	Public Delegate Sub getCompletedEventHandler(ByVal sender As Object, ByVal e As getCompletedEventArgs)
 End Namespace

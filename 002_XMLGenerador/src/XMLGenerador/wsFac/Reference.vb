@@ -521,4 +521,19 @@ Namespace XMLGenerador.wsFac
         End Property
     End Class
     
+    Public Delegate Sub GenerarCFDICompletedEventHandler(ByVal sender As Object, ByVal e As GenerarCFDICompletedEventArgs)
+    Public Delegate Sub GenerarCFDIPruebaCompletedEventHandler(ByVal sender As Object, ByVal e As GenerarCFDIPruebaCompletedEventArgs)
+    Public Delegate Sub GenerarTimbreCompletedEventHandler(ByVal sender As Object, ByVal e As GenerarTimbreCompletedEventArgs)
+    Public Delegate Sub GenerarTimbreLoteCompletedEventHandler(ByVal sender As Object, ByVal e As GenerarTimbreLoteCompletedEventArgs)
+    Public Delegate Sub GenerarTimbreLotePruebaCompletedEventHandler(ByVal sender As Object, ByVal e As GenerarTimbreLotePruebaCompletedEventArgs)
+    Public Delegate Sub GenerarTimbrePruebaCompletedEventHandler(ByVal sender As Object, ByVal e As GenerarTimbrePruebaCompletedEventArgs)
+    Public Delegate Sub GetAcuseCancelacionCompletedEventHandler(ByVal sender As Object, ByVal e As GetAcuseCancelacionCompletedEventArgs)
+    Public Delegate Sub GetAcuseCancelacionPruebaCompletedEventHandler(ByVal sender As Object, ByVal e As GetAcuseCancelacionPruebaCompletedEventArgs)
+    Public Delegate Sub GetAcuseRecepcionCompletedEventHandler(ByVal sender As Object, ByVal e As GetAcuseRecepcionCompletedEventArgs)
+    Public Delegate Sub GetAcuseRecepcionPruebaCompletedEventHandler(ByVal sender As Object, ByVal e As GetAcuseRecepcionPruebaCompletedEventArgs)
+    Public Delegate Sub GetIdSucursalCompletedEventHandler(ByVal sender As Object, ByVal e As GetIdSucursalCompletedEventArgs)
+    Public Delegate Sub GetIdSucursalPruebaCompletedEventHandler(ByVal sender As Object, ByVal e As GetIdSucursalPruebaCompletedEventArgs)
+    Public Delegate Sub ReportarCancelacionCompletedEventHandler(ByVal sender As Object, ByVal e As ReportarCancelacionCompletedEventArgs)
+    Public Delegate Sub ReportarCancelacionPruebaCompletedEventHandler(ByVal sender As Object, ByVal e As ReportarCancelacionPruebaCompletedEventArgs)
+
 End Namespace

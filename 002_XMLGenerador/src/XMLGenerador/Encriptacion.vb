@@ -1,0 +1,23 @@
+Namespace XMLGenerador
+''' <summary>
+''' Cipher of Cnx.cfg and of the certificate name: oh encrypts (q.acr writes Cnx.cfg, q.acn stores
+''' the name) and oi decrypts (q.acp reads Cnx.cfg), both with the Utilerias cipher.
+''' </summary>
+Public Class Encriptacion
+    Inherits Utilerias
+
+    Public Function oh(ByVal texto As String) As String
+        Return Encriptar(texto)
+    End Function
+
+    Public Function oi(ByVal texto As String) As String
+        Return Desencriptar(texto)
+    End Function
+
+    ' KeyWords unwraps a hidden literal in the original; no decoder is written here: it hands its
+    ' text back unchanged.
+    Public Function KeyWords(ByVal texto As String) As String
+        Return texto
+    End Function
+End Class
+End Namespace
