@@ -36,7 +36,7 @@ CREATE TABLE TbaCliente (
   Codigo NVARCHAR(20), Nombre NVARCHAR(200), RFC NVARCHAR(13),
   Calle NVARCHAR(100), NoExt NVARCHAR(20), NoInt NVARCHAR(20), Referencia NVARCHAR(100), Colonia NVARCHAR(100),
   Poblacion NVARCHAR(100), Municipio NVARCHAR(100), Estado NVARCHAR(100), CP NVARCHAR(10), IDPais INT,
-  EMail NVARCHAR(200), eMail2 NVARCHAR(MAX)
+  EMail NVARCHAR(200), eMail2 NVARCHAR(MAX), RegimenFiscal NVARCHAR(10), UsoCFDI NVARCHAR(5)
 );
 
 CREATE TABLE TbaVenta (
@@ -58,10 +58,10 @@ CREATE TABLE TbaVentaFE (
   NoAprobacion NVARCHAR(20), AnoAprobacion NVARCHAR(4),
   CadenaOriginal NVARCHAR(MAX), SelloDigital NVARCHAR(MAX), UUID NVARCHAR(40), selloCFD NVARCHAR(MAX),
   noCertificadoSAT NVARCHAR(40), selloSAT NVARCHAR(MAX), FechaTimbrado DATETIME,
-  Cancelado SMALLINT, FechaCancelacion DATETIME
+  Cancelado SMALLINT, FechaCancelacion DATETIME, IDCobranza INT
 );
 
-CREATE TABLE TbaUMed (IDUMed INT PRIMARY KEY, Descripcion NVARCHAR(50));
+CREATE TABLE TbaUMed (IDUMed INT PRIMARY KEY, Descripcion NVARCHAR(50), ClaveSAT NVARCHAR(5));
 
 CREATE TABLE TbaProducto (
   IDProducto INT IDENTITY(1,1) PRIMARY KEY,
@@ -69,7 +69,7 @@ CREATE TABLE TbaProducto (
   Precio1 DECIMAL(18,6), IVA DECIMAL(18,6), Impuesto2 DECIMAL(18,6), Impuesto3 DECIMAL(18,6), Impuesto4 DECIMAL(18,6),
   Impuesto5 DECIMAL(18,6), Impuesto6 DECIMAL(18,6), Impuesto7 DECIMAL(18,6), Impuesto8 DECIMAL(18,6), Impuesto9 DECIMAL(18,6),
   Impuesto10 DECIMAL(18,6), Activo SMALLINT, Servicio SMALLINT, CodigoSAT NVARCHAR(20),
-  IDCarrier INT, IDBolsa INT, IDCategoria INT, FechaAlta DATETIME
+  IDCarrier INT, IDBolsa INT, IDCategoria INT, FechaAlta DATETIME, Peso DECIMAL(18,6)
 );
 
 CREATE TABLE TbaVentaDet (
@@ -101,7 +101,7 @@ CREATE TABLE TbaVentaFPago (
 
 CREATE TABLE TbaCobranza (
   IDCobranza INT IDENTITY(1,1) PRIMARY KEY,
-  Folio INT, IDVenta INT, FechaCobro DATETIME, Importe DECIMAL(18,6)
+  Folio INT, IDVenta INT, FechaCobro DATETIME, Importe DECIMAL(18,6), IDFormaPago INT
 );
 
 CREATE TABLE TbaAlmacen (IDAlmacen INT IDENTITY(1,1) PRIMARY KEY, Codigo NVARCHAR(20), Descripcion NVARCHAR(100), Observaciones NVARCHAR(MAX));

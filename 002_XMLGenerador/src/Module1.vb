@@ -588,10 +588,10 @@ Module Module1
                 Try
                     Dim inx As Long
 
-                    inx = InStr(My.Application.CommandLineArgs.Item(0), "IDCobranza40P=")
+                    inx = InStr(My.Application.CommandLineArgs.Item(0), strParam + "=")
                     If inx > 0 Then
                         Dim IDCobranza As Long = 0
-                        IDCobranza = Val(Right(My.Application.CommandLineArgs.Item(0), Len(My.Application.CommandLineArgs.Item(0)) - 14))
+                        IDCobranza = Val(Right(My.Application.CommandLineArgs.Item(0), Len(My.Application.CommandLineArgs.Item(0)) - Len(strParam) - 1))
                         If IDCobranza <> 0 Then
                             Try
                                 Dim generaXML = New CFDi40(0, IDCobranza, False)

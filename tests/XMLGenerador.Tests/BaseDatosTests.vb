@@ -17,45 +17,14 @@ Public Class BaseDatosTests
     Private ReadOnly cnxCfg As String
 
     Public Sub New()
-        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.exe")
-        Dim args = "--port 0 """ & Dato("venta.sql") & """"
-        Dim enMono = Type.GetType("Mono.Runtime") IsNot Nothing
-        servidor = Process.Start(New ProcessStartInfo(If(enMono, "mono", exe), If(enMono, """" & exe & """ ", "") & args) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        ' First line: "Escuchando en 127.0.0.1:<port>".
-        Dim linea = Task.Run(Function() servidor.StandardOutput.ReadLine())
-        If Not linea.Wait(60000) OrElse linea.Result Is Nothing Then
-            servidor.Kill()
-            Throw New InvalidOperationException("SqlServer no arrancó: " & servidor.StandardError.ReadToEnd())
-        End If
-        puerto = CInt(linea.Result.Substring(linea.Result.LastIndexOf(":"c) + 1))
-
-        ' CadenaConexion reads Cnx.cfg from the program's folder cut at its last "\" (on Linux
-        ' there is none, so the current folder), keeping pieces 1 to 4 of the decrypted text.
-        Dim carpeta = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c)
-        cnxCfg = Path.Combine(Path.GetFullPath(Mid(carpeta, 1, InStrRev(carpeta, "\")) & "."), "Cnx.cfg")
-        File.WriteAllText(cnxCfg, New Encriptacion().oh("Provider=SQLOLEDB.1;Data Source=127.0.0.1," & puerto & ";Initial Catalog=PV;User ID=sa;Password=pv;Persist Security Info=False"), Text.Encoding.Default)
+        servidor = IniciarSqlServer("venta.sql", puerto)
+        cnxCfg = EscribirCnx(puerto)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         File.Delete(cnxCfg)
-        If Not servidor.HasExited Then servidor.Kill()
-        servidor.WaitForExit(10000)
-        servidor.Dispose()
+        Detener(servidor)
     End Sub
-
-    Private Shared Function Dato(nombre As String) As String
-        Dim d = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not File.Exists(Path.Combine(d.FullName, "data", nombre))
-            d = d.Parent
-        End While
-        Return Path.Combine(d.FullName, "data", nombre)
-    End Function
-
-    ' q is a Friend module of XMLGen.
-    Private Shared Function CadenaConexion(c As Boolean) As String
-        Return GetType(Encriptacion).Assembly.GetType("XMLGenerador.q").GetMethod("CadenaConexion").Invoke(Nothing, New Object() {c})
-    End Function
 
     ' Runs the CFDi32 constructor aside: a MsgBox there would block its thread, not the test.
     Private Shared Function Cargar(idVenta As Long) As DataSet
@@ -65,17 +34,6 @@ Public Class BaseDatosTests
         Assert.True(hilo.Join(60000), "CFDi32 no terminó (¿un MsgBox?)")
         Return GetType(CFDi32).GetField("cs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cfdi)
     End Function
-
-    Private Sub Ejecutar(sql As String, ParamArray valores() As Object)
-        Using cn As New SqlConnection(CadenaConexion(False))
-            cn.Open()
-            Dim cmd As New SqlCommand(sql, cn)
-            For i = 0 To valores.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, valores(i))
-            Next
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
 
     <Fact>
     Public Sub CFDi32LeeLaVentaYCreaLaCarpetaDelMes()

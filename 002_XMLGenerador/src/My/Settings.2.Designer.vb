@@ -143,6 +143,24 @@ Namespace My
                 Return CType(Me("TaecelURL"),String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://services.sw.com.mx")>  _
+        Public ReadOnly Property SWURL() As String
+            Get
+                Return CType(Me("SWURL"),String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://services.test.sw.com.mx")>  _
+        Public ReadOnly Property SWURLPruebas() As String
+            Get
+                Return CType(Me("SWURLPruebas"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

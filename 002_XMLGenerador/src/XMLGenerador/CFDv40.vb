@@ -5,7 +5,7 @@ Imports SW.Services,SW.Services.Account
 Imports ThoughtWorks.QRCode.Codec
 
 Namespace XMLGenerador
-Partial Module CFDv40
+Partial Class CFDi40
     Public Enum RFCEmpresa40 As ULong
         RFCPruebas = 31401 'RFC Pruebas
         RFCServicios = 31405 'RFC Servicios Profesionales - Modulo Administrativo
@@ -52,5 +52,5 @@ Partial Module CFDv40
 
     End Structure
 
-End Module
+End Class
 End Namespace

@@ -7,11 +7,11 @@ Public Class Encriptacion
     Inherits Utilerias
 
     Public Function oh(ByVal texto As String) As String
-        Return Encriptar(texto)
+        Return Encrypt(texto)
     End Function
 
     Public Function oi(ByVal texto As String) As String
-        Return Desencriptar(texto)
+        Return Desencrypt(texto)
     End Function
 
     ' KeyWords unwraps a hidden literal in the original; no decoder is written here: it hands its

@@ -24,8 +24,8 @@ Namespace XMLGenerador
             End If
 
             Dim ut As New Utilerias
-            Dim strKey As String = ut.Encriptar(dtsTaecel.Tables("Taecel").Rows(0).Item("TaecelKEY"))
-            Dim strNip As String = ut.Encriptar(dtsTaecel.Tables("Taecel").Rows(0).Item("TaecelNIP"))
+            Dim strKey As String = ut.Encrypt(dtsTaecel.Tables("Taecel").Rows(0).Item("TaecelKEY"))
+            Dim strNip As String = ut.Encrypt(dtsTaecel.Tables("Taecel").Rows(0).Item("TaecelNIP"))
 
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
             Dim clientT As New RestSharp.RestClient(My.Settings.TaecelURL)

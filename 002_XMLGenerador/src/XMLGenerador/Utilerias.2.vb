@@ -11,10 +11,10 @@ Public Class Utilerias
   Dim clave As String = "CLAVE_PLACEHOLDER"
   Dim clave2 As String = "CLAVE2_PLACEHOLDER"
 
-  Public Function Encriptar(ByVal texto As String) As String
+  Public Function Encrypt(ByVal texto As String) As String
     Dim resultado As String
     If Trim(texto) = "" Then
-      Encriptar = ""
+      Encrypt = ""
       Exit Function
     End If
     'Genera un key MD5 Hash de 128 bits (16 bytes)
@@ -23,14 +23,14 @@ Public Class Utilerias
     Dim encriptador As ICryptoTransform = tripleDes.CreateEncryptor() 'Crea un objeto para encriptar los datos
     Dim bytes() As Byte = Encoding.ASCII.GetBytes(texto)
     resultado = Convert.ToBase64String(encriptador.TransformFinalBlock(bytes, 0, bytes.Length))
-    Encriptar = resultado
-    Return Encriptar
+    Encrypt = resultado
+    Return Encrypt
   End Function
 
-  Public Function Desencriptar(ByVal texto As String) As String
+  Public Function Desencrypt(ByVal texto As String) As String
     Dim resultado As String
     If Trim(texto) = "" Then
-      Desencriptar = ""
+      Desencrypt = ""
       Exit Function
     End If
     tripleDes.Key = hashMd5.ComputeHash((New UnicodeEncoding).GetBytes(clave))
@@ -38,8 +38,8 @@ Public Class Utilerias
     Dim desencriptador As ICryptoTransform = tripleDes.CreateDecryptor()
     Dim bytes() As Byte = Convert.FromBase64String(texto)
     resultado = Encoding.ASCII.GetString(desencriptador.TransformFinalBlock(bytes, 0, bytes.Length))
-    Desencriptar = resultado
-    Return Desencriptar
+    Desencrypt = resultado
+    Return Desencrypt
   End Function
 
 

@@ -1,0 +1,126 @@
+Imports System.Data
+Imports System.Data.SqlClient
+Imports System.Threading.Tasks
+Imports System.Windows.Forms
+Imports XMLGenerador
+
+''' <summary>
+''' Shared by the test classes: the stand-ins started from the test's folder, Cnx.cfg, SQL on the
+''' program's own connection, and the message boxes the program shows.
+''' </summary>
+Friend Module Soporte
+
+    ''' <summary>Starts a stand-in built beside the tests (under Mono when running on it) and waits
+    ''' for its first line of output, which it returns in primeraLinea.</summary>
+    Function Iniciar(exe As String, args As String, Optional ByRef primeraLinea As String = Nothing) As Process
+        exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe)
+        Dim enMono = Type.GetType("Mono.Runtime") IsNot Nothing
+        Dim p = Process.Start(New ProcessStartInfo(If(enMono, "mono", exe), If(enMono, """" & exe & """ ", "") & args) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Dim linea = Task.Run(Function() p.StandardOutput.ReadLine())
+        If Not linea.Wait(60000) OrElse linea.Result Is Nothing Then
+            p.Kill()
+            Throw New InvalidOperationException(exe & " no arrancó: " & p.StandardError.ReadToEnd())
+        End If
+        primeraLinea = linea.Result
+        Return p
+    End Function
+
+    ''' <summary>The SQL Server stand-in on a free port with the schema and data/&lt;datos&gt;.</summary>
+    Function IniciarSqlServer(datos As String, ByRef puerto As Integer) As Process
+        Dim linea As String = Nothing
+        Dim p = Iniciar("SqlServer.exe", "--port 0 """ & Dato(datos) & """", linea)
+        ' First line: "Escuchando en 127.0.0.1:<port>".
+        puerto = CInt(linea.Substring(linea.LastIndexOf(":"c) + 1))
+        Return p
+    End Function
+
+    ''' <summary>Writes Cnx.cfg where CadenaConexion reads it: the program's folder cut at its last
+    ''' "\" (on Linux there is none, so the current folder). Returns its path.</summary>
+    Function EscribirCnx(puerto As Integer) As String
+        Dim carpeta = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c)
+        Dim cnxCfg = Path.Combine(Path.GetFullPath(Mid(carpeta, 1, InStrRev(carpeta, "\")) & "."), "Cnx.cfg")
+        File.WriteAllText(cnxCfg, New Encriptacion().oh("Provider=SQLOLEDB.1;Data Source=127.0.0.1," & puerto & ";Initial Catalog=PV;User ID=sa;Password=pv;Persist Security Info=False"), Text.Encoding.Default)
+        Return cnxCfg
+    End Function
+
+    Sub Detener(p As Process)
+        If Not p.HasExited Then p.Kill()
+        p.WaitForExit(10000)
+        p.Dispose()
+    End Sub
+
+    Function Dato(nombre As String) As String
+        Dim d = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While Not File.Exists(Path.Combine(d.FullName, "data", nombre))
+            d = d.Parent
+        End While
+        Return Path.Combine(d.FullName, "data", nombre)
+    End Function
+
+    ' q is a Friend module of XMLGen.
+    Function CadenaConexion(c As Boolean) As String
+        Return GetType(Encriptacion).Assembly.GetType("XMLGenerador.q").GetMethod("CadenaConexion").Invoke(Nothing, New Object() {c})
+    End Function
+
+    Sub Ejecutar(sql As String, ParamArray valores() As Object)
+        Using cn As New SqlConnection(CadenaConexion(False))
+            cn.Open()
+            Dim cmd As New SqlCommand(sql, cn)
+            For i = 0 To valores.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, valores(i))
+            Next
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Function Consultar(sql As String, ParamArray valores() As Object) As DataTable
+        Using da As New SqlDataAdapter(sql, CadenaConexion(False))
+            For i = 0 To valores.Length - 1
+                da.SelectCommand.Parameters.AddWithValue("@p" & i, valores(i))
+            Next
+            Dim t As New DataTable
+            da.Fill(t)
+            Return t
+        End Using
+    End Function
+
+    ''' <summary>Runs accion aside and answers every message box it shows (Mono's MessageBox form,
+    ''' read through its msgbox_text field), returning their texts. A call that does not end in time
+    ''' fails the test instead of hanging it.</summary>
+    Function Mensajes(accion As Action, Optional segundos As Integer = 120) As List(Of String)
+        Dim textos As New List(Of String)
+        Dim vistos As New HashSet(Of Form)
+        Dim fallo As Exception = Nothing
+        Dim hilo As New Threading.Thread(Sub()
+                                             Try
+                                                 accion()
+                                             Catch ex As Exception
+                                                 fallo = ex
+                                             End Try
+                                         End Sub) With {.IsBackground = True}
+        hilo.SetApartmentState(Threading.ApartmentState.STA)
+        hilo.Start()
+        Dim limite = DateTime.Now.AddSeconds(segundos)
+        While Not hilo.Join(100)
+            If DateTime.Now > limite Then Throw New TimeoutException("No terminó en " & segundos & " s; mensajes: " & String.Join(" | ", textos))
+            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                Dim campo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                If campo IsNot Nothing AndAlso f.Visible AndAlso vistos.Add(f) Then
+                    textos.Add(CStr(campo.GetValue(f)))
+                    f.BeginInvoke(New Action(Sub() f.Close()))
+                End If
+            Next
+        End While
+        If fallo IsNot Nothing Then Throw New Exception("La llamada lanzó: " & fallo.Message, fallo)
+        Return textos
+    End Function
+
+    Function PuertoLibre() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Dim puerto = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Return puerto
+    End Function
+End Module
