@@ -57,7 +57,7 @@ CREATE TABLE TbaVentaFE (
   IDVenta INT, Version NVARCHAR(5), Serie NVARCHAR(10), Folio NVARCHAR(20), CertificadoSerie NVARCHAR(40),
   NoAprobacion NVARCHAR(20), AnoAprobacion NVARCHAR(4),
   CadenaOriginal NVARCHAR(MAX), SelloDigital NVARCHAR(MAX), UUID NVARCHAR(40), selloCFD NVARCHAR(MAX),
-  noCertificadoSAT NVARCHAR(40), selloSAT NVARCHAR(MAX), FechaTimbrado DATETIME,
+  noCertificadoSAT NVARCHAR(40), selloSAT NVARCHAR(MAX), FechaTimbrado DATETIME, RfcProvCertif NVARCHAR(13),
   Cancelado SMALLINT, FechaCancelacion DATETIME, IDCobranza INT
 );
 
@@ -69,7 +69,8 @@ CREATE TABLE TbaProducto (
   Precio1 DECIMAL(18,6), IVA DECIMAL(18,6), Impuesto2 DECIMAL(18,6), Impuesto3 DECIMAL(18,6), Impuesto4 DECIMAL(18,6),
   Impuesto5 DECIMAL(18,6), Impuesto6 DECIMAL(18,6), Impuesto7 DECIMAL(18,6), Impuesto8 DECIMAL(18,6), Impuesto9 DECIMAL(18,6),
   Impuesto10 DECIMAL(18,6), Activo SMALLINT, Servicio SMALLINT, CodigoSAT NVARCHAR(20),
-  IDCarrier INT, IDBolsa INT, IDCategoria INT, FechaAlta DATETIME, Peso DECIMAL(18,6)
+  IDCarrier INT, IDBolsa INT, IDCategoria INT, FechaAlta DATETIME, Peso DECIMAL(18,6),
+  RFCTercero NVARCHAR(13), NombreTercero NVARCHAR(200)
 );
 
 CREATE TABLE TbaVentaDet (

@@ -72,6 +72,7 @@ Namespace XMLGenerador.cfdv33
     <XmlType(AnonymousType:=True, [Namespace]:="http://www.sat.gob.mx/cfd/3")> _
     Public Class ComprobanteConcepto
         Public Property Impuestos As ComprobanteConceptoImpuestos
+        Public Property ComplementoConcepto As ComprobanteConceptoComplementoConcepto
         <XmlAttribute()> Public Property ClaveProdServ As String
         <XmlAttribute()> Public Property NoIdentificacion As String
         <XmlAttribute()> Public Property Cantidad As String
@@ -128,6 +129,12 @@ Namespace XMLGenerador.cfdv33
         <XmlAttribute()> Public Property TipoFactor As String
         <XmlAttribute()> Public Property TasaOCuota As String
         <XmlAttribute()> Public Property Importe As String
+    End Class
+
+    ' A concept's complement (terceros:PorCuentadeTerceros) as raw elements.
+    <XmlType(AnonymousType:=True, [Namespace]:="http://www.sat.gob.mx/cfd/3")> _
+    Public Class ComprobanteConceptoComplementoConcepto
+        <XmlAnyElement()> Public Property Any As XmlElement()
     End Class
 
     ' Holds the stamp (TimbreFiscalDigital) and any other complement as raw elements.
