@@ -127,7 +127,7 @@ CREATE TABLE tSistema (
   RazonSocial NVARCHAR(200), NombreComercial NVARCHAR(200), Calle NVARCHAR(100), NoExt NVARCHAR(20), NoInt NVARCHAR(20),
   Colonia NVARCHAR(100), CP NVARCHAR(10), IDPoblacion INT, IDMunicipio INT, IDEstado INT, IDPais INT,
   eCalle NVARCHAR(100), eNoExt NVARCHAR(20), eNoInt NVARCHAR(20), eColonia NVARCHAR(100), eCP NVARCHAR(10),
-  eIDEstado INT, eIDMunicipio INT, eIDPais INT, varios NVARCHAR(MAX)
+  eIDEstado INT, eIDMunicipio INT, eIDPais INT, varios NVARCHAR(MAX), RutaFE NVARCHAR(260)
 );
 CREATE TABLE tPais (IDPais INT PRIMARY KEY, Descripcion NVARCHAR(100));
 CREATE TABLE tEstado (IDEstado INT PRIMARY KEY, Descripcion NVARCHAR(100));
@@ -157,4 +157,11 @@ CREATE TABLE tNominaDet (
   IDNominaDet INT IDENTITY(1,1) PRIMARY KEY,
   IDNomina INT, IDPercDeduc INT, Cantidad DECIMAL(18,6), ImporteU DECIMAL(18,6), ImporteTotal DECIMAL(18,6),
   IVAPorc DECIMAL(18,6), IVAImp DECIMAL(18,6)
+);
+
+-- Purchases (Compras: the withholding CFDI of a purchase)
+CREATE TABLE TbaProveedor (IDProveedor INT IDENTITY(1,1) PRIMARY KEY, Nombre NVARCHAR(200), RFC NVARCHAR(13), CURP NVARCHAR(18));
+CREATE TABLE TbaCompra (
+  IDCompra INT IDENTITY(1,1) PRIMARY KEY,
+  IDProveedor INT, Fecha DATETIME, SubTotal DECIMAL(18,6), RetencionISRImp DECIMAL(18,6), RetencionIVAImp DECIMAL(18,6)
 );

@@ -113,7 +113,7 @@ Public Class INomina
                       & "tEstado.Descripcion as estado, tPais.Descripcion as pais," _
                       & " tSistema.eCalle, tSistema.eNoExt, tSistema.eNoInt, tSistema.eColonia, tSistema.eCP, " _
                       & "etPoblacion.Descripcion as epoblacion, etMunicipio.Descripcion as emunicipio," _
-                      & "etEstado.Descripcion as eestado, etPais.Descripcion as epais, tSistema.varios" _
+                      & "etEstado.Descripcion as eestado, etPais.Descripcion as epais, tSistema.varios, tSistema.RutaFE" _
                       & " FROM tSistema left join tPoblacion on tPoblacion.IDPoblacion=tSistema.IDPoblacion" _
                       & " left join tMunicipio on tMunicipio.IDMunicipio=tSistema.IDMunicipio" _
                       & " left join tEstado on tEstado.IDEstado=tSistema.IDEstado" _
@@ -131,7 +131,7 @@ Public Class INomina
                 sql = "SELECT tNominaDet.Cantidad, tNominaDet.ImporteU, tNominaDet.ImporteTotal, tNominaDet.IVAPorc, tNominaDet.IVAImp," _
                       & "tTipoPercDeduc.Clave, tTipoPercDeduc.Descripcion, tTipoPercDeduc.EsPercepcion, tTipoPercDeduc.Comentario" _
                       & " FROM tNominaDet left join tTipoPercDeduc on tTipoPercDeduc.IDTipoPercDeduc=tNominaDet.IDPercDeduc" _
-                        & " Where tNomina.IDNomina=" & IDVenta
+                        & " Where tNominaDet.IDNomina=" & IDVenta
                 cmd.CommandText = sql
                 da.SelectCommand = cmd
                 da.Fill(ds, "Conceptos")
@@ -154,7 +154,7 @@ Public Class INomina
             End
         End Try
 
-        RutaFecha = ds.Tables("emisor").Rows(0).Item("RutaFE") & Format(ds.Tables("Venta").Rows(0).Item("Fecha"), "yyyy-MM") & "\"
+        RutaFecha = ds.Tables("emisor").Rows(0).Item("RutaFE") & Format(ds.Tables("Nomina").Rows(0).Item("Fecha"), "yyyy-MM") & "\"
 
         ' The output folder is created on demand. If it can't be created, the application is asked
         ' to exit.
