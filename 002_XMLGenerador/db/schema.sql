@@ -41,7 +41,7 @@ CREATE TABLE TbaCliente (
 
 CREATE TABLE TbaVenta (
   IDVenta INT IDENTITY(1,1) PRIMARY KEY,
-  IDCliente INT, Serie NVARCHAR(10), NoDoc INT, TipoDoc NVARCHAR(3), Fecha DATETIME, ImpresionHora DATETIME,
+  IDCliente INT, Serie NVARCHAR(10), NoDoc NVARCHAR(20), TipoDoc NVARCHAR(3), Fecha DATETIME, ImpresionHora DATETIME,
   CondPago NVARCHAR(1), FormaPago NVARCHAR(100), SubTotal DECIMAL(18,6), DescImporte DECIMAL(18,6), Total DECIMAL(18,6),
   TIVA DECIMAL(18,6), TImpuesto2 DECIMAL(18,6), TImpuesto3 DECIMAL(18,6), TImpuesto4 DECIMAL(18,6), TImpuesto5 DECIMAL(18,6),
   TImpuesto6 DECIMAL(18,6), TImpuesto7 DECIMAL(18,6), TImpuesto8 DECIMAL(18,6), TImpuesto9 DECIMAL(18,6), TImpuesto10 DECIMAL(18,6),

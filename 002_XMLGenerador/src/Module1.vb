@@ -869,7 +869,7 @@ Module Module1
                 Dim sets As New DataSet
                 da.Fill(sets, "Emisor")
                 If sets.Tables("Emisor").Rows(0).Item("PACTimbrar") = 4 Then
-                    Dim obj As New Account.BalanceAccount("https://services.sw.com.mx", _
+                    Dim obj As New Account.BalanceAccount(My.Settings.SWURL, _
                                 sets.Tables("Emisor").Rows(0).Item("PACUsuario").ToString, _
                                 sets.Tables("Emisor").Rows(0).Item("PACPass").ToString, 0, Nothing)
                     Dim resulSaldo As Account.AccountResponse = obj.ConsultarSaldo

@@ -152,7 +152,7 @@ Module GeneraDesdeParte
     ''' Mensaje takes a MsgBoxStyle and returns a MsgBoxResult, so callers can compare its result
     ''' against the MsgBoxResult values; valor1 and valor3 have no As clause and are Object.
     ''' </summary>
-    Friend Function Mensaje(ByVal valor1, ByVal valor2 As Microsoft.VisualBasic.MsgBoxStyle, ByVal valor3) As Microsoft.VisualBasic.MsgBoxResult
+    Friend Function Mensaje(ByVal valor1 As Object, ByVal valor2 As Microsoft.VisualBasic.MsgBoxStyle, ByVal valor3 As Object) As Microsoft.VisualBasic.MsgBoxResult
         Return (Nothing)
     End Function
     Friend Sub Rutina01()
@@ -188,7 +188,7 @@ Module GeneraDesdeParte
     Friend Function Funcion06(ByVal valor1, ByVal valor2)
         Return Nothing
     End Function
-    Friend Function Funcion07(ByVal valor1, ByVal valor2 As Integer, ByVal valor3 As Integer)
+    Friend Function Funcion07(ByVal valor1 As Object, ByVal valor2 As Integer, ByVal valor3 As Integer)
         Return Nothing
     End Function
     ''' <summary>
@@ -222,19 +222,19 @@ Module GeneraDesdeParte
     Friend Function Funcion14(ByVal valor1) As Integer
         Return Nothing
     End Function
-    Friend Function Funcion15(ByVal valor1, ByVal valor2 As Integer)
+    Friend Function Funcion15(ByVal valor1 As Object, ByVal valor2 As Integer)
         Return Nothing
     End Function
     ''' <summary>
     ''' Funcion16 takes two Object values and a Boolean, and its Integer result is 0 as written.
     ''' </summary>
-    Friend Function Funcion16(ByVal valor1, ByVal valor2, ByVal valor3 As Boolean) As Integer
+    Friend Function Funcion16(ByVal valor1 As Object, ByVal valor2 As Object, ByVal valor3 As Boolean) As Integer
         Return Nothing
     End Function
     Friend Function Funcion17(ByVal valor1)
         Return Nothing
     End Function
-    Friend Function Funcion18(ByVal valor1, ByVal valor2 As Integer)
+    Friend Function Funcion18(ByVal valor1 As Object, ByVal valor2 As Integer)
         Return Nothing
     End Function
 
@@ -246,14 +246,14 @@ Module GeneraDesdeParte
     ''' Rutina06, Rutina08 and Rutina09 share one shape: an Object, two Doubles, then another
     ''' Object.
     ''' </summary>
-    Friend Sub Rutina06(ByVal valor1, ByVal valor2 As Double, ByVal valor3 As Double, ByVal valor4)
+    Friend Sub Rutina06(ByVal valor1 As Object, ByVal valor2 As Double, ByVal valor3 As Double, ByVal valor4 As Object)
     End Sub
 
     ''' <summary>
     ''' Funcion20 takes a CompareMethod, which selects binary or text comparison, and returns
     ''' Integer, so its Return Nothing gives 0.
     ''' </summary>
-    Friend Function Funcion20(ByVal valor1, ByVal valor2, ByVal valor3 As Integer, ByVal valor4 As Microsoft.VisualBasic.CompareMethod) As Integer
+    Friend Function Funcion20(ByVal valor1 As Object, ByVal valor2 As Object, ByVal valor3 As Integer, ByVal valor4 As Microsoft.VisualBasic.CompareMethod) As Integer
         Return Nothing
     End Function
     Friend Sub Rutina07(ByVal valor1, ByVal valor2)
@@ -261,9 +261,9 @@ Module GeneraDesdeParte
     Friend Function Funcion21(ByVal valor1)
         Return Nothing
     End Function
-    Friend Sub Rutina08(ByVal valor1, ByVal valor2 As Double, ByVal valor3 As Double, ByVal valor4)
+    Friend Sub Rutina08(ByVal valor1 As Object, ByVal valor2 As Double, ByVal valor3 As Double, ByVal valor4 As Object)
     End Sub
-    Friend Function Funcion22(ByVal valor1, ByVal valor2 As Integer)
+    Friend Function Funcion22(ByVal valor1 As Object, ByVal valor2 As Integer)
         Return Nothing
     End Function
     Friend Function Funcion23(ByVal valor1, ByVal valor2)
@@ -306,7 +306,7 @@ Module GeneraDesdeParte
     ''' <summary>
     ''' Funcion33 returns True whatever its two Object arguments and Boolean flag are.
     ''' </summary>
-    Friend Function Funcion33(ByVal valor1, ByVal valor2, ByVal valor3 As Boolean) As Boolean
+    Friend Function Funcion33(ByVal valor1 As Object, ByVal valor2 As Object, ByVal valor3 As Boolean) As Boolean
         Return True
     End Function
     Friend Function Funcion34(ByVal valor1)
@@ -403,7 +403,7 @@ Module GeneraDesdeParte
     Friend Function Funcion62(ByVal valor1)
         Return Nothing
     End Function
-    Friend Sub Rutina09(ByVal valor1, ByVal valor2 As Double, ByVal valor3 As Double, ByVal valor4)
+    Friend Sub Rutina09(ByVal valor1 As Object, ByVal valor2 As Double, ByVal valor3 As Double, ByVal valor4 As Object)
     End Sub
     Friend Function Funcion63(ByVal valor1)
         Return Nothing

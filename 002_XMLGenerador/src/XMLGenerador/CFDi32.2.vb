@@ -238,7 +238,7 @@ Partial Public Class CFDi32
         Try
 
             If c = "0" Then
-                h.pl(rutaXml, df, cs, cv, False)
+                PdfFactura.GenerarPdf(rutaXml, df, cs, cv, False)
             End If
 
         Catch

@@ -67,7 +67,7 @@ Partial Public Class CFDi32
             Dim sw As StringWriter
             Dim ns As XmlSerializerNamespaces
             Try
-                Call ObtenDatos()
+                Call ej()
                 ' Any missing field stops the program before anything is sent to the provider.
                 If Me.datosFaltantes <> "" Then
                     MsgBox("Error en los siguientes datos " & Me.datosFaltantes)
@@ -87,7 +87,7 @@ Partial Public Class CFDi32
             Dim xml As String = sw.ToString()
             sw.Close()
             '--------Ajuste al WebService
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateRemoteCertificate
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf dw
             Dim cred As New System.Net.CredentialCache
             'consumir el ws
             Dim Timbrar As New Produccion.WSForcogsaService
@@ -111,7 +111,7 @@ Partial Public Class CFDi32
             Console.Write(lol.cfdi)
             '-------Fin timbrado
             If Not lol.cfdi Is Nothing AndAlso lol.cfdi.Trim().Length > 0 Then
-                GuardaArchivo(lol.cfdi, NombreXML)
+                ef(lol.cfdi, NombreXML)
             Else
                 MsgBox(lol.mensaje + "  Codigo de error: " + CStr(lol.codigo))
                 End
@@ -171,7 +171,7 @@ Partial Public Class CFDi32
             Dim fe As New QRCode
             ' Query string with re, rr, tt and id. tt uses six decimals, so a total of 1160
             ' becomes "1160.000000".
-            fe.GeneraQR("?re=" & escaparcadena(CStr(Datos.Tables("Emisor").Rows(0)("RFC"))) & "&rr=" & escaparcadena(CStr(Datos.Tables("Venta").Rows(0)("RFC"))) & "&tt=" & Format(Datos.Tables("Venta").Rows(0)("Total"), "#0.000000") & "&id=" & TimbreFiscal.UUID.ToString, NombreXML)
+            fe.GeneraQR("?re=" & eo(CStr(Datos.Tables("Emisor").Rows(0)("RFC"))) & "&rr=" & eo(CStr(Datos.Tables("Venta").Rows(0)("RFC"))) & "&tt=" & Format(Datos.Tables("Venta").Rows(0)("Total"), "#0.000000") & "&id=" & TimbreFiscal.UUID.ToString, NombreXML)
         Catch
         End Try
         '--------
@@ -220,12 +220,12 @@ Partial Public Class CFDi32
             If Renglones = "0" Then
                 If Not IsDBNull(Datos.Tables("Venta").Rows(0)("CondPago")) Then
                     If Datos.Tables("Venta").Rows(0)("CondPago") = "D" Then
-                        nomencladoORdenPagoyComplEgr.GeneraPDF(NombreXML, cadenaorigina, Datos, TimbreFiscal, True)
+                        PdfFactura.GenerarPdf(NombreXML, cadenaorigina, Datos, TimbreFiscal, True)
                     Else
-                        nomencladoORdenPagoyComplEgr.GeneraPDF(NombreXML, cadenaorigina, Datos, TimbreFiscal, True)
+                        PdfFactura.GenerarPdf(NombreXML, cadenaorigina, Datos, TimbreFiscal, True)
                     End If
                 Else
-                    nomencladoORdenPagoyComplEgr.GeneraPDF(NombreXML, cadenaorigina, Datos, TimbreFiscal, True)
+                    PdfFactura.GenerarPdf(NombreXML, cadenaorigina, Datos, TimbreFiscal, True)
                 End If
             End If
         Catch
@@ -242,7 +242,7 @@ Partial Public Class CFDi32
     ''' <summary>
     ''' Accepts a server certificate only when .NET found no chain, name or availability error.
     ''' </summary>
-    Public Shared Function ValidateRemoteCertificate(ByVal sender As Object, ByVal cert As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
+    Public Shared Function dw(ByVal sender As Object, ByVal cert As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
         Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
     End Function
     ''' <summary>
@@ -268,8 +268,8 @@ Partial Public Class CFDi32
         Dim test As String = ""
         Dim estatus As Boolean = False
         Try
-            pfx = LeeArchivo(System.IO.File.Open(Datos.Tables("emisor").Rows(0)("Certificado"), FileMode.Open))
-            key = LeeArchivo(System.IO.File.Open(Datos.Tables("emisor").Rows(0)("CertificadoLlavePrivada"), FileMode.Open))
+            pfx = ei(System.IO.File.Open(Datos.Tables("emisor").Rows(0)("Certificado"), FileMode.Open))
+            key = ei(System.IO.File.Open(Datos.Tables("emisor").Rows(0)("CertificadoLlavePrivada"), FileMode.Open))
             UUIDs(0) = datosFE.Tables("FE").Rows(0)("UUID")
         Catch ex As Exception
             MsgBox("Error al leer Certificados " & vbCrLf & ex.Message)
@@ -344,7 +344,7 @@ Partial Public Class CFDi32
                 End If
                 ' Any failure saving the acuse is ignored, and the result message below still
                 ' shows.
-                GuardaArchivo(respuest.acuse, RutaAcuse)
+                ef(respuest.acuse, RutaAcuse)
             Catch
             End Try
 
@@ -402,10 +402,10 @@ Partial Public Class CFDi32
         Dim valor As Object = 0
         Return valor
     End Function
-    Public Sub ConsultaSAT()
+    Public Sub VerificarTimbrado()
         Try
             ' Same query string as the QR, but the UUID comes from the stored FE row.
-            Dim reemplazos As String = "?re=" & escaparcadena(CStr(Datos.Tables("Emisor").Rows(0)("RFC"))) & "&rr=" & escaparcadena(CStr(Datos.Tables("Venta").Rows(0)("RFC"))) & "&tt=" & Format(Datos.Tables("Venta").Rows(0)("Total"), "#0.000000") & "&id=" & datosFE.Tables("fe").Rows(0)("UUID")
+            Dim reemplazos As String = "?re=" & eo(CStr(Datos.Tables("Emisor").Rows(0)("RFC"))) & "&rr=" & eo(CStr(Datos.Tables("Venta").Rows(0)("RFC"))) & "&tt=" & Format(Datos.Tables("Venta").Rows(0)("Total"), "#0.000000") & "&id=" & datosFE.Tables("fe").Rows(0)("UUID")
             Dim validacion As New XMLGenerador.ConsultaCFDI.ConsultaCFDIServiceClient
             Dim aa As New SAT.Services.ConsultaCFDIService.Acuse
             aa = validacion.Consulta(reemplazos)

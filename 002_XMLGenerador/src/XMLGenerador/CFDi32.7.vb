@@ -25,7 +25,7 @@ Partial Public Class CFDi32
     ''' md picks the digest: 0 signs with SHA-1 and 1 with MD5. Any other value leaves Signed empty,
     ''' so SelloDigitalCFDi becomes "" with no error.
     ''' </summary>
-    Public Sub sello(Optional ByVal md As Long = 0)
+    Public Sub ek(Optional ByVal md As Long = 0)
         Dim xPrivada As Object
         Dim xmlKey As String
         Dim rsa As New Chilkat.Rsa
@@ -61,7 +61,7 @@ Partial Public Class CFDi32
             passwdCertificado = dts.Tables("emisor").Rows(0)("CertificadoPassword")
 
             'cargamos el certificado
-            cargarCertificado(rutaCertificado)
+            q.acu(rutaCertificado)
             x509.LoadFromFile(rutaCertificado)
 
             ' The key file is PKCS#8 encrypted and opened with the password. It is then passed to
@@ -106,7 +106,7 @@ Partial Public Class CFDi32
             strCertificadoSAT = x509.GetEncoded.Substring(0, Len(x509.GetEncoded) - 2)
 
             'Retornamos los sellos para agregarlo al addenda
-            SelloDigitalCFDi = Signed
+            dm = Signed
             certificadoSAT = strCertificadoSAT
 
             Exit Sub

@@ -195,7 +195,7 @@ Partial Public Class CFDi32
         co.Close()
         Try
             If c = "0" Then
-                h.pl(z, df, cs, cv, False)
+                PdfFactura.GenerarPdf(z, df, cs, cv, False)
             End If
 
         Catch

@@ -197,7 +197,7 @@ Partial Public Class CFDi32
         If IsDBNull(cs.Tables("Emisor").Rows(0).Item("RFC")) Then
             dl = dl + "Emisor.RFC, "
         Else
-            cu.Emisor.rfc = cntsRFC(CType(cs.Tables("Emisor").Rows(0).Item("RFC"), String))
+            cu.Emisor.rfc = eo(CType(cs.Tables("Emisor").Rows(0).Item("RFC"), String))
         End If
 
         cu.Emisor.DomicilioFiscal = New cfdv32E.t_UbicacionFiscal
@@ -298,7 +298,7 @@ Partial Public Class CFDi32
             If IsDBNull(cs.Tables("Venta").Rows(0).Item("RFC")) Then
                 dl = dl + "Receptor.RFC, "
             Else
-                cu.Receptor.rfc = cntsRFC(CType(cs.Tables("Venta").Rows(0).Item("RFC"), String))
+                cu.Receptor.rfc = eo(CType(cs.Tables("Venta").Rows(0).Item("RFC"), String))
             End If
 
             cu.Receptor.Domicilio = New cfdv32E.t_Ubicacion
@@ -385,7 +385,7 @@ Partial Public Class CFDi32
                 ' drops to 0, so no per-tax withholding entries are written. Example: 1000.00 +
                 ' 160.00 = 1160.00 against a Total of 1053.33 gives 106.67. When the two agree, or
                 ' _NCTotal is off (sT = 1), the column sum stays and the breakdown is written.
-                If _NCTotal Then
+                If dp Then
                     sT = Format(cs.Tables("Venta").Rows(0).Item("ImporteConIVA") + cs.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + TotTras
                     If CType(Format(cs.Tables("Venta").Rows(0).Item("Total"), "##0.00##"), Double) <> sT Then
                         TotalRetenciones = sT - CType(Format(cs.Tables("Venta").Rows(0).Item("Total"), "##0.00##"), Double)

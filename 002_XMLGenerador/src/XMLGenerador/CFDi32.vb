@@ -138,6 +138,7 @@ Partial Public Class CFDi32
 				cq.SelectCommand = cr
 				ct = New DataSet
 				cq.Fill(ct, "FE")
+				Datos = cs : datosFE = ct : CNN = co : dts = cs : xmlCFD = cu : TimbreFiscal = cv
                 Try
                     ' Importe minus Cambio is the amount actually kept, e.g. 500 paid with 120
                     ' change gives 380. Notas is appended after a space only when it is not null.

@@ -91,12 +91,12 @@ Partial Public Class CFDi32OleDB
             stamped = servicio.Timbrar(xmlCfdi, authResult.token)
 
             If stamped.cfdi IsNot Nothing AndAlso stamped.cfdi.Trim().Length > 0 Then
-                nx(stamped.cfdi, rutaXml)
+                guardar_cadena(stamped.cfdi, rutaXml)
             Else
                 MsgBox(stamped.mensaje & "  Codigo de error: " & stamped.codigo)
                 ' When no stamped cfdi comes back, the unstamped XML is saved as
                 ' "RFC-folio-Error.xml", without the serie, and the application ends.
-                nx(xmlCfdi, mz & ml.Tables("emisor").Rows(0).Item("rfc") & "-" + ml.Tables("Venta").Rows(0).Item("folio") & "-" & "Error.xml")
+                guardar_cadena(xmlCfdi, mz & ml.Tables("emisor").Rows(0).Item("rfc") & "-" + ml.Tables("Venta").Rows(0).Item("folio") & "-" & "Error.xml")
                 End
             End If
         Catch ex As Exception
@@ -200,7 +200,7 @@ Partial Public Class CFDi32OleDB
         mh.Close()
         Try
             If c = "0" Then
-                h.pl(rutaXml, mx, ml, mo, True)
+                PdfFactura.GenerarPdf(rutaXml, mx, ml, mo, True)
             End If
 
         Catch

@@ -79,7 +79,7 @@ Partial Public Class CFDi32OleDB
             Try
 
                 'CREAS EL COMPROBANTE
-                Call mapeadoraComprobante32()
+                Call ob()
                 If camposfaltantesComprobante <> "" Then
                     MsgBox("Error en los siguientes datos " & camposfaltantesComprobante)
                     End
@@ -127,7 +127,7 @@ Partial Public Class CFDi32OleDB
             Console.Write(re.cfdi)
             If re.cfdi IsNot Nothing AndAlso re.cfdi.Trim.Length > 0 Then
                 ' Saves the provider's stamped cfdi, not the unstamped us string.
-                guardarXml(re.cfdi, ruta)
+                guardar_cadena(re.cfdi, ruta)
             Else
                 MsgBox(re.mensaje & "  Codigo de error: " & re.codigo)
                 End
@@ -226,12 +226,12 @@ Partial Public Class CFDi32OleDB
             If condpago = "0" Then
                 If IsDBNull(ds.Tables("Venta").Rows(0).Item("CondPago")) = False Then
                     If ds.Tables("Venta").Rows(0).Item("CondPago") = "D" Then
-                        Call rptFacturaPDF.imprimir(ruta, cadenatimbre, ds, tfd1, True)
+                        Call PdfFactura.GenerarPdf(ruta, cadenatimbre, ds, tfd1, True)
                     Else
-                        Call rptFacturaPDF.imprimir(ruta, cadenatimbre, ds, tfd1, True)
+                        Call PdfFactura.GenerarPdf(ruta, cadenatimbre, ds, tfd1, True)
                     End If
                 Else
-                    Call rptFacturaPDF.imprimir(ruta, cadenatimbre, ds, tfd1, True)
+                    Call PdfFactura.GenerarPdf(ruta, cadenatimbre, ds, tfd1, True)
                 End If
             End If
 
@@ -295,9 +295,9 @@ Partial Public Class CFDi32OleDB
 
             ' FileMode.Open throws if the certificate file is missing, and the Catch then ends the
             ' application.
-            cerCER = leerArchivo(File.Open(ds.Tables("emisor").Rows(0).Item("Certificado"), FileMode.Open))
+            cerCER = codificar_bytes(File.Open(ds.Tables("emisor").Rows(0).Item("Certificado"), FileMode.Open))
 
-            cerKEY = leerArchivo(File.Open(ds.Tables("emisor").Rows(0).Item("CertificadoLlavePrivada"), FileMode.Open))
+            cerKEY = codificar_bytes(File.Open(ds.Tables("emisor").Rows(0).Item("CertificadoLlavePrivada"), FileMode.Open))
 
             Folio(0) = dsComplemento.Tables("Cancelacion").Rows(0).Item("UUID")
         Catch ex As Exception
@@ -371,7 +371,7 @@ Partial Public Class CFDi32OleDB
                     rutadocalterno = rutaFE & ds.Tables("Emisor").Rows(0).Item("RFC") & ("-" + ds.Tables("Venta").Rows(0).Item("Serie") + "-" + ds.Tables("Venta").Rows(0).Item("NoDoc")) & "-AcuseCancelacion.txt"
                 End If
 
-                guardarXml(Respuestas.acuse, rutadocalterno)
+                guardar_cadena(Respuestas.acuse, rutadocalterno)
             Catch
             End Try
 

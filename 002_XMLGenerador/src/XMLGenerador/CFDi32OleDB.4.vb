@@ -168,7 +168,7 @@ Partial Public Class CFDi32OleDB
 
             Dim certificado As String
             certificado = cert.GetEncoded().Substring(0, Len(cert.GetEncoded()) - 2)
-            Sello2 = sello
+            ne = sello
             Cert2 = certificado
 
         Catch ex As Exception

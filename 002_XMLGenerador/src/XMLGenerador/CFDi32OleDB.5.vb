@@ -70,7 +70,7 @@ Partial Public Class CFDi32OleDB
             mn.noCertificado = ml.Tables("Venta").Rows(0).Item("CertificadoSerie")
         End If
 
-        mn.certificado = nr()
+        mn.certificado = extraerCertificado()
 
         'CondiciónesDePago
         If IsDBNull(ml.Tables("Venta").Rows(0).Item("CondPago")) Then
@@ -560,7 +560,7 @@ Partial Public Class CFDi32OleDB
             ' Signing happens only when no field was reported missing. ne is read into sello after
             ' nu(0) returns.
             If nd = "" Then
-                nu(0)
+                GeneraSello(0)
                 mn.sello = ne
             End If
         End If

@@ -68,7 +68,7 @@ Partial Public Class CFDi32OleDB
 
 
                 ' A non-empty nom_campo after this call ends the whole application.
-                ObtenerDatosComprobante()
+                od()
                 If nom_campo <> "" Then
                     MsgBox("Error en los siguientes datos " & nom_campo)
                     End
@@ -95,7 +95,7 @@ Partial Public Class CFDi32OleDB
             sww.Close()
             'Esto se agrega porque (supongo) la clase está en framework2
             literal = Replace(literal, "utf-16", "utf-8")
-            GuardaXML(literal, rutaXML)
+            guardar_cadena(literal, rutaXML)
         Catch ex As Exception
             MsgBox("Error en timbrado " + ex.Message)
             End
@@ -194,7 +194,7 @@ Partial Public Class CFDi32OleDB
         Try
             ' Printing runs only when Imprimir is "0".
             If Imprimir = "0" Then
-                h.pl(rutaXML, CadenaOriginal, Ds, timbre, False)
+                PdfFactura.GenerarPdf(rutaXML, CadenaOriginal, Ds, timbre, False)
             End If
         Catch
 

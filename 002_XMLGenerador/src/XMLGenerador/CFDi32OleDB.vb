@@ -96,6 +96,7 @@ Partial Public Class CFDi32OleDB
                 ' The UUID is kept in its own DataSet, separate from ml.
                 mm = New DataSet
                 mj.Fill(mm, "Cancelacion")
+                ds = ml : f32 = mn : conn = mh
 
                 Try
                     strInstruccion = "SELECT TbaVentaFPago.IDVenta, TbaFormaPago.Descripcion + CASE WHEN TbaVentaFPago.Notas IS NULL THEN '' ELSE ' ' + TbaVentaFPago.Notas END AS FormaPago, TbaVentaFPago.Importe - TbaVentaFPago.Cambio AS Importe, TbaFormaPago.IDFormaPago, TbaVentaFPago.IDVentaFPago, TbaVentaFPago.Notas, TbaMoneda.Descripcion AS Moneda, TbaMoneda.ImporteCobrar AS TipoCambio FROM TbaVentaFPago LEFT JOIN TbaFormaPago ON TbaVentaFPago.IDFormaPago = TbaFormaPago.IDFormaPago LEFT JOIN TbaMoneda ON TbaFormaPago.IDMoneda = TbaMoneda.IDMoneda Where TbaVentaFPago.IDVenta=" & IDVenta
@@ -157,7 +158,7 @@ Partial Public Class CFDi32OleDB
 
         Try
             ' Any exception from nw is swallowed, so construction still completes.
-            nw()
+            remove_spaces()
         Catch ex As Exception
         End Try
 
@@ -264,7 +265,7 @@ Partial Public Class CFDi32OleDB
             ' A null, empty or whitespace-only cfdi counts as a rejection.
             If TimbradoResp.cfdi IsNot Nothing AndAlso TimbradoResp.cfdi.Trim().Length > 0 Then
 
-                Call nx(TimbradoResp.cfdi, d)
+                Call guardar_cadena(TimbradoResp.cfdi, d)
             Else
                 MsgBox(TimbradoResp.mensaje & "  Codigo de error: " & TimbradoResp.codigo)
                 Using sw As System.IO.StreamWriter = System.IO.File.CreateText(mz & ml.Tables("emisor").Rows(0)("rfc") & ("-" + ml.Tables("Venta").Rows(0)("folio")) & "-Error.txt")
@@ -275,7 +276,7 @@ Partial Public Class CFDi32OleDB
 
                 ' The unstamped XML is kept beside the error text. Neither error file name
                 ' includes the serie.
-                Call nx(s, mz & ml.Tables("emisor").Rows(0)("rfc") & ("-" + ml.Tables("Venta").Rows(0)("folio")) & "-Error.xml")
+                Call guardar_cadena(s, mz & ml.Tables("emisor").Rows(0)("rfc") & ("-" + ml.Tables("Venta").Rows(0)("folio")) & "-Error.xml")
                 End
             End If
 
@@ -390,7 +391,7 @@ Partial Public Class CFDi32OleDB
         Try
             ' The printable format is generated only when c is "0".
             If c = "0" Then
-                Call PrintRepMaster.pl(d, mx, ml, mo, False)
+                Call PdfFactura.GenerarPdf(d, mx, ml, mo, False)
             End If
         Catch
         End Try

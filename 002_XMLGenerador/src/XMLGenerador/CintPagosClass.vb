@@ -85,6 +85,33 @@ Namespace XMLGenerador
             toText(18) = "DIECIOCHO"
             toText(19) = "DIECINUEVE"
 
+            ' The printers pass the whole pesos ("############0") and append "PESOS cc/100 M.N.", so the
+            ' words end in a space: 116 gives "CIENTO DIECISEIS ", 1000000 "UN MILLON DE ".
+            Dim decenas() As String = {"", "", "VEINTE", "TREINTA", "CUARENTA", "CINCUENTA", "SESENTA", "SETENTA", "OCHENTA", "NOVENTA"}
+            Dim centenas() As String = {"", "CIENTO", "DOSCIENTOS", "TRESCIENTOS", "CUATROCIENTOS", "QUINIENTOS", "SEISCIENTOS", "SETECIENTOS", "OCHOCIENTOS", "NOVECIENTOS"}
+            Dim letras As Func(Of Decimal, String) = Nothing
+            letras = Function(n As Decimal) As String
+                         If n >= 1000000 Then
+                             Return If(n < 2000000, "UN MILLON ", letras(Decimal.Truncate(n / 1000000)) & "MILLONES ") & letras(n Mod 1000000)
+                         ElseIf n >= 1000 Then
+                             Return If(n < 2000, "", letras(Decimal.Truncate(n / 1000))) & "MIL " & letras(n Mod 1000)
+                         ElseIf n = 100 Then
+                             Return "CIEN "
+                         ElseIf n > 100 Then
+                             Return centenas(Decimal.Truncate(n / 100)) & " " & letras(n Mod 100)
+                         ElseIf n >= 30 Then
+                             Return decenas(Decimal.Truncate(n / 10)) & If(n Mod 10 > 0, " Y " & letras(n Mod 10), " ")
+                         ElseIf n > 20 Then
+                             Return "VEINTI" & letras(n - 20)
+                         ElseIf n = 20 Then
+                             Return "VEINTE "
+                         End If
+                         Return If(n > 0, toText(n) & " ", "")
+                     End Function
+
+            Dim valor As Decimal = Decimal.Truncate(Math.Abs(CDec(Val(numero))))
+            Num2Text = If(valor = 0, "CERO ", letras(valor))
+            If valor >= 1000000 AndAlso valor Mod 1000000 = 0 Then Num2Text &= "DE "
 
             Return Num2Text
         End Function

@@ -56,4 +56,16 @@ Public Class Divise
         fromXmlTable = ts.Deserialize(New StringReader(xmlString))
     End Function
 End Class
+
+' The complement's parts that Divise names, missing from the repository; no member of them is read.
+Public Class subComplemento9
+End Class
+Public Class retirofondo9
+End Class
+Public Class sumaDeFondos9
+End Class
+Public Class transferencia101
+End Class
+Public Class identificacion10
+End Class
 End Namespace

@@ -1,7 +1,7 @@
 Namespace XMLGenerador
 ''' <summary>
-''' Cipher of Cnx.cfg and of the certificate name: oh encrypts (q.acr writes Cnx.cfg, q.acn stores
-''' the name) and oi decrypts (q.acp reads Cnx.cfg), both with the Utilerias cipher.
+''' Cipher of Cnx.cfg and of the certificate name: oh encrypts (PuntoVenta writes Cnx.cfg, MostrarCertificado stores
+''' the name) and oi decrypts (CadenaConexion reads Cnx.cfg), both with the Utilerias cipher.
 ''' </summary>
 Public Class Encriptacion
     Inherits Utilerias

@@ -47,7 +47,8 @@ Partial Module GeneradorPDF
     ''' read it.
     ''' </summary>
     Sub New()
-        Call ObEx8wkNKXeiqM9y6nQ.AakpkVkGGCJdMxJtuoW.Tm5HUAvzHH32J()
+        ' The obfuscator's start-up call (ObEx8wkNKXeiqM9y6nQ.AakpkVkGGCJdMxJtuoW.Tm5HUAvzHH32J) is left out:
+        ' its class is not in the repository and nothing in this module uses what it sets up.
         ' Takes the line break from Console.Out, so text built with saltoLinea uses the platform
         ' newline, CRLF on Windows.
         saltoLinea = Console.Out.NewLine

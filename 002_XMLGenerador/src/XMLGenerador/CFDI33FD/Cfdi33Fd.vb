@@ -1,3 +1,5 @@
+Imports XMLGenerador.Produccion
+
 Namespace XMLGenerador.CFDI33FD
 
     ''' <summary>
@@ -159,6 +161,11 @@ Namespace XMLGenerador.CFDI33FD
 
         Private results() As Object
 
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+
         Public ReadOnly Property Result() As wsCancelacionResponse
             Get
                 Return Nothing
@@ -178,6 +185,11 @@ Namespace XMLGenerador.CFDI33FD
 
         Private results() As Object
 
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+
         Public ReadOnly Property Result() As wsCancelacionResponse
             Get
                 Return Nothing
@@ -195,6 +207,11 @@ Namespace XMLGenerador.CFDI33FD
         Inherits System.ComponentModel.AsyncCompletedEventArgs
 
         Private results() As Object
+
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
 
         Public ReadOnly Property Result() As wsAutenticarResponse
             Get
@@ -214,6 +231,11 @@ Namespace XMLGenerador.CFDI33FD
         Inherits System.ComponentModel.AsyncCompletedEventArgs
 
         Private results() As Object
+
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
 
         Public ReadOnly Property Result() As wsTimbradoResponse
             Get

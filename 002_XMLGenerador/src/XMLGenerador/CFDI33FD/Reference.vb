@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports XMLGenerador.Produccion
 
 Namespace XMLGenerador.CFDI33FD
     

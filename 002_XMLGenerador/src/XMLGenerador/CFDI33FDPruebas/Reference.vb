@@ -4,6 +4,8 @@ Imports System.Diagnostics
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports XMLGenerador.CFDI33FD
+Imports XMLGenerador.Produccion
 
 Namespace XMLGenerador.CFDI33FDPruebas
 
@@ -174,7 +176,7 @@ Namespace XMLGenerador.CFDI33FDPruebas
             Me.results = results
         End Sub
 
-        Public ReadOnly Property Result() As wsTimbradoResponse
+        Public ReadOnly Property Result() As CFDI33FD.wsTimbradoResponse
             Get
                 ' This throws a TargetInvocationException wrapping Error if the call failed, or an
                 ' InvalidOperationException if it was cancelled. Handlers should check Error and
@@ -182,7 +184,7 @@ Namespace XMLGenerador.CFDI33FDPruebas
                 Me.RaiseExceptionIfNecessary
                 ' The cast fails with InvalidCastException if the first result is not a
                 ' wsTimbradoResponse.
-                Return CType(Me.results(0), wsTimbradoResponse)
+                Return CType(Me.results(0), CFDI33FD.wsTimbradoResponse)
             End Get
         End Property
     End Class
@@ -405,6 +407,8 @@ Namespace XMLGenerador.koneshCancelar
             Return False
         End Function
     End Class
+
+    Public Delegate Sub cancelarCompletedEventHandler(ByVal sender As Object, ByVal e As cancelarCompletedEventArgs)
 
     ''' <summary>
     ''' Typed result of the asynchronous cancelar call. Its Result is the string from the reply's

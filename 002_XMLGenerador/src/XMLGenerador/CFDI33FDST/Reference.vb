@@ -5,6 +5,7 @@ Imports System
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports XMLGenerador.CFDI33FDPruebas
 
 Namespace XMLGenerador.CFDI33FDST
     

@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 Imports System.ServiceModel
+Imports XMLGenerador.WSCancelacionService
 
 Namespace XMLGenerador.ConsultaTimbres
     

@@ -2,8 +2,8 @@ Imports System.Xml.Schema
 Imports System.Xml.Serialization
 
 ' The data types of the Formas Digitales proxy (wsForcogsa.asmx.vb), missing from the repository
-' (the CFDI33FD and WSCancelacionService copies of some of them cannot build without the rest of
-' those folders). Members as the service returns them and as the callers read them.
+' (CFDI33FD and the other Formas Digitales proxies point here for the types they lack). Members as
+' the service returns them and as the callers read them.
 Namespace XMLGenerador.Produccion
 
     <XmlType([Namespace]:="http://wservicios/")> Public Class wsAutenticarResponse
@@ -33,6 +33,20 @@ Namespace XMLGenerador.Produccion
     ' Cancelacion_2's signed request; only its Id is declared.
     <XmlType([Namespace]:="http://www.w3.org/2000/09/xmldsig#")> Public Class SignatureType
         <XmlAttribute(DataType:="ID")> Public Property Id As String
+    End Class
+
+    ' The XML Signature types that the CFDI33FD, CFDI33FDPruebas and WSCancelacionService copies of
+    ' SignatureType name and nobody reads: declared once here, without members.
+    <XmlType([Namespace]:="http://www.w3.org/2000/09/xmldsig#")> Public Class TransformType
+    End Class
+
+    <XmlType([Namespace]:="http://www.w3.org/2000/09/xmldsig#")> Public Class DigestMethodType
+    End Class
+
+    <XmlType([Namespace]:="http://www.w3.org/2000/09/xmldsig#")> Public Class KeyInfoType
+    End Class
+
+    <XmlType([Namespace]:="http://www.w3.org/2000/09/xmldsig#")> Public Class ObjectType
     End Class
 
     Public Class AutenticarCompletedEventArgs

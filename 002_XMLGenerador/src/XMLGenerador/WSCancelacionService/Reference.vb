@@ -1,6 +1,9 @@
 Option Strict On
 Option Explicit On
 
+Imports XMLGenerador.CFDI33FD
+Imports XMLGenerador.Produccion
+
 
 Namespace XMLGenerador.WSCancelacionService
     

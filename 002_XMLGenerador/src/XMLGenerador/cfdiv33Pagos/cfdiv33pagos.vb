@@ -93,4 +93,12 @@ Public Enum c_MetodoPago
     PPD
 End Enum
 
+' The SAT catalogue c_TipoFactor, which Pagos.vb's PagosPagoImpuestosTraslado names.
+<System.Xml.Serialization.XmlType([Namespace]:="http://www.sat.gob.mx/sitio_internet/cfd/catalogos")>  _
+Public Enum c_TipoFactor
+    Tasa
+    Cuota
+    Exento
+End Enum
+
 End Namespace

@@ -1,0 +1,156 @@
+Imports System.Xml
+Imports XMLGenerador
+
+''' <summary>
+''' CFDI 3.2 and the stamp check as Module1 starts them (IDVenta3FD=, IDVenta3CP=, IDVenta3CP2=,
+''' Verificar=, the start with no argument), and IDVenta4.0FD= through XMLGen.exe itself. Module1
+''' ends every job with End, which ends the process, so the jobs run in a process of their own:
+''' XMLGenArranque.exe runs Module1.Main with the given arguments and writes the message and input
+''' boxes it answers. Stand-ins: SQL Server with data/cfdi32.sql, and the PAC on port 8090, where
+''' XMLGen's app.config points the PAC and SAT services.
+''' </summary>
+<Collection("Cnx.cfg")>
+Public Class CFDi32Tests
+    Implements IDisposable
+
+    Private ReadOnly sql, pac As Process
+    Private ReadOnly cnxCfg, rutaFE, almacen As String
+
+    Public Sub New()
+        Dim puerto As Integer
+        sql = IniciarSqlServer("cfdi32.sql", puerto)
+        cnxCfg = EscribirCnx(puerto)
+        rutaFE = Path.Combine(Path.GetTempPath(), "fe32_" & puerto)
+        Ejecutar("UPDATE tbaSistema SET RutaFE=@p0, Certificado=@p1, CertificadoLlavePrivada=@p2", rutaFE & "\", Dato("csd.cer"), Dato("csd.key"))
+        almacen = Path.Combine(Path.GetTempPath(), "pac32_" & puerto)
+        pac = Iniciar("PAC.exe", "--port 8090 --store """ & almacen & """")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(cnxCfg)
+        Detener(sql)
+        Detener(pac)
+        For Each d In {rutaFE, almacen}
+            If Directory.Exists(d) Then Directory.Delete(d, True)
+        Next
+    End Sub
+
+    ''' <summary>Runs exe from the tests' folder (under Mono when running on it) and returns its
+    ''' output lines; respuestas answers XMLGenArranque's input boxes ("|"-separated).</summary>
+    Private Shared Function Correr(exe As String, args As String, Optional respuestas As String = "") As List(Of String)
+        Dim ruta = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe)
+        Dim enMono = Type.GetType("Mono.Runtime") IsNot Nothing
+        Dim inicio As New ProcessStartInfo(If(enMono, "mono", ruta), If(enMono, """" & ruta & """ ", "") & args) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        inicio.EnvironmentVariables("XMLGEN_RESPUESTAS") = respuestas
+        Using p = Process.Start(inicio)
+            Dim salida = p.StandardOutput.ReadToEndAsync()
+            If Not p.WaitForExit(120000) Then
+                p.Kill()
+                Throw New TimeoutException(exe & " " & args & " no terminó: " & salida.Result)
+            End If
+            Assert.Equal(0, p.ExitCode)
+            Return salida.Result.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).ToList()
+        End Using
+    End Function
+
+    Private Function Archivo(nombre As String) As String
+        Return Path.Combine(rutaFE, "2024-03", nombre)
+    End Function
+
+    <Theory>
+    <InlineData("IDVenta3CP")>
+    <InlineData("IDVenta3CP2")>
+    Public Sub CartaPorteEscribeEl32YSuPdfSinTimbre(comando As String)
+        ' Facturar33: the 3.2 XML with the placeholder seal and stamp, no PAC; the stamp row is updated.
+        Ejecutar("INSERT INTO TbaVentaFE (IDVenta, Version, Cancelado) VALUES (1, '3.2', -1)")
+        Assert.Empty(Correr("XMLGenArranque.exe", comando & "=1"))
+        Dim doc As New XmlDocument
+        doc.Load(Archivo("EKU9003173C9-A-15.xml"))
+        Dim raiz = doc.DocumentElement
+        Assert.Equal("http://www.sat.gob.mx/cfd/3", raiz.NamespaceURI)
+        Assert.Equal({"3.2", "A", "15", "sello", "Contado", "201.00", "233.16", "ingreso"},
+                     {"version", "serie", "folio", "sello", "condicionesDePago", "subTotal", "total", "tipoDeComprobante"}.Select(Function(a) raiz.GetAttribute(a)))
+        Assert.Equal(2, doc.GetElementsByTagName("Concepto", raiz.NamespaceURI).Count)
+        ' The printer (PdfFactura) writes the total in words with Letras.ack.
+        Dim pdf = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Archivo("EKU9003173C9-A-15.pdf")))
+        Assert.StartsWith("%PDF", pdf)
+        Assert.Contains("(DOSCIENTOS TREINTA Y TRES PESOS 16/100 M.N.)", pdf)
+        Assert.False(File.Exists(Archivo("EKU9003173C9-A-15.jpg")))
+        Dim fe = Consultar("SELECT UUID, Cancelado FROM TbaVentaFE WHERE IDVenta=1")
+        Assert.Equal("UUID", fe.Rows(0)("UUID"))
+        Assert.Equal(0, CInt(fe.Rows(0)("Cancelado")))
+    End Sub
+
+    <Fact>
+    Public Sub FacturarSeDetieneEnLaLicenciaDeChilkat()
+        ' Facturar fills the 3.2 CFDI (ej) and seals it (ek): the Chilkat stand-in refuses the unlock.
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(rutaFE, "2024-03")).FullName, "EKU9003173C9-A-15.xml"), "<anterior/>")
+        Assert.Equal({"MsgBox: UnlockComponent: the component is not unlocked. The unlock code was refused: this stand-in holds no licence key."},
+                     Correr("XMLGenArranque.exe", "IDVenta3FD=1"))
+        ' Before that it moved the earlier XML aside; nothing was stamped.
+        Assert.Equal("<anterior/>", File.ReadAllText(Archivo("EKU9003173C9-A-15(1).xml")))
+        Assert.False(File.Exists(Archivo("EKU9003173C9-A-15.xml")))
+        Assert.Equal(0, Consultar("SELECT UUID FROM TbaVentaFE").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CadenaOriginalQueFirmaElSello()
+        ' Behind the licence check: the string ek signs, from the sale as the 3.2 fill leaves it.
+        Dim cfdi As CFDi32 = Nothing
+        Assert.Empty(Mensajes(Sub()
+                                  cfdi = New CFDi32(1, 0)
+                                  GetType(CFDi32).GetMethod("en", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cfdi, Nothing)
+                              End Sub))
+        Dim cadena = cfdi.cadenaOriginal()
+        Assert.StartsWith("||3.2|2024-03-05T10:20:30|ingreso|Pago en una sola exhibición|Contado|201.00|0.00|", cadena)
+        Assert.Contains("|EKU9003173C9|ESCUELA KEMPER URGATE|Av. Juarez|10|", cadena)
+        Assert.Contains("|1.00|PZA|Tornillo|100.00|100.00|", cadena)
+        Assert.EndsWith("||", cadena)
+    End Sub
+
+    <Fact>
+    Public Sub XMLGenTimbraLaVentaDesdeSuArranque()
+        ' XMLGen.exe IDVenta4.0FD=1 NoPDF: Module1 → CFDi40 → Formas Digitales (stand-in) → TbaVentaFE.
+        Assert.Empty(Correr("XMLGen.exe", "IDVenta4.0FD=1 NoPDF"))
+        Dim doc As New XmlDocument
+        doc.Load(Archivo("EKU9003173C9-A-15.xml"))
+        Dim uuid = CType(doc.GetElementsByTagName("TimbreFiscalDigital", "http://www.sat.gob.mx/TimbreFiscalDigitalv11")(0), XmlElement).GetAttribute("UUID")
+        Assert.True(File.Exists(Path.Combine(almacen, uuid & ".xml")))
+        Dim fe = Consultar("SELECT UUID, Version FROM TbaVentaFE WHERE IDVenta=1")
+        Assert.Equal({uuid, "4.0"}, {CStr(fe.Rows(0)("UUID")), CStr(fe.Rows(0)("Version"))})
+        Assert.False(File.Exists(Archivo("EKU9003173C9-A-15.pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub VerificarMuestraLoQueRespondeElSAT()
+        ' Verificar= and the start with no argument (serie, folio, tipo) show the SAT's Estado for the
+        ' sale's last stamp.
+        Ejecutar("INSERT INTO TbaVentaFE (IDVenta, Version, UUID, Cancelado) VALUES (1, '3.2', @p0, 0)", Guid.NewGuid().ToString().ToUpper())
+        Assert.Equal({"MsgBox: No Encontrado"}, Correr("XMLGenArranque.exe", "Verificar=1"))
+        Assert.Empty(Correr("XMLGen.exe", "IDVenta4.0FD=1 NoPDF"))
+        Assert.Equal({"MsgBox: Vigente"}, Correr("XMLGenArranque.exe", "Verificar=1"))
+        Assert.Equal({"InputBox: Introduce la serie del documento, deja vacio sino lleva serie", "InputBox: Introduce el folio del documento",
+                      "InputBox: Introduce el tipo documento, I para Imprimir factura, F para factura", "MsgBox: Vigente"},
+                     Correr("XMLGenArranque.exe", "", "A|15|F"))
+    End Sub
+
+    <Fact>
+    Public Sub SinArgumentosYSinFolioTerminaEnSuMensaje()
+        Assert.Equal({"InputBox: Introduce la serie del documento, deja vacio sino lleva serie", "InputBox: Introduce el folio del documento",
+                      "MsgBox: El folio no puede estar en blanco"}, Correr("XMLGenArranque.exe", "", "A|"))
+    End Sub
+
+    <Theory>
+    <InlineData("0", "CERO ")>
+    <InlineData("21", "VEINTIUN ")>
+    <InlineData("100", "CIEN ")>
+    <InlineData("116", "CIENTO DIECISEIS ")>
+    <InlineData("1001", "MIL UN ")>
+    <InlineData("1000000", "UN MILLON DE ")>
+    <InlineData("2534091", "DOS MILLONES QUINIENTOS TREINTA Y CUATRO MIL NOVENTA Y UN ")>
+    Public Sub ImporteEnLetras(numero As String, letras As String)
+        ' As the printers call it: whole pesos, then "PESOS cc/100 M.N.".
+        Assert.Equal(letras, New Letras().ack(numero))
+    End Sub
+End Class

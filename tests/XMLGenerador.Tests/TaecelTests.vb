@@ -1,0 +1,138 @@
+Imports System.Collections.Specialized
+Imports System.Net
+Imports XMLGenerador
+
+''' <summary>
+''' Taecel airtime and service payments: the Taecel.* and Recarga= cases of Module1 run as XMLGen.exe
+''' (CorrerXMLGen) against the Taecel stand-in on the port of the TaecelURL setting (an unpaid account:
+''' only Fondear adds funds) and the SQL Server stand-in with data/taecel.sql.
+''' </summary>
+<Collection("Cnx.cfg")>
+Public Class TaecelTests
+    Implements IDisposable
+
+    Private Const Url As String = "http://127.0.0.1:8091/app/api/"
+    Private ReadOnly sql, taecel As Process
+    Private ReadOnly cnxCfg As String
+
+    Public Sub New()
+        Dim puerto As Integer
+        sql = IniciarSqlServer("taecel.sql", puerto)
+        cnxCfg = EscribirCnx(puerto)
+        Try
+            taecel = Iniciar("Taecel.exe", "--port 8091 --key KEYPRUEBA --nip 1234")
+        Catch
+            Detener(sql)
+            Throw
+        End Try
+        Dim ajustes = CType(GetType(RecargaSaldo).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), System.Configuration.ApplicationSettingsBase)
+        ajustes("TaecelURL") = Url
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(cnxCfg)
+        Detener(taecel)
+        Detener(sql)
+    End Sub
+
+    ' Only tests fund the account.
+    Private Shared Sub Fondear(bolsa As String, monto As String)
+        Using w As New WebClient
+            w.UploadValues("http://127.0.0.1:8091/__test/fund", New NameValueCollection From {{"key", "KEYPRUEBA"}, {"bolsa", bolsa}, {"monto", monto}})
+        End Using
+    End Sub
+
+    Private Shared Function Cuenta(sql As String) As Integer
+        Return Consultar(sql).Rows(0).Item(0)
+    End Function
+
+    <Fact>
+    Public Sub UpdateCargaElCatalogoSinDuplicar()
+        For vez = 1 To 2
+            Assert.Equal({"Catálogos taecel actualizados"}, CorrerXMLGen("Taecel.update"))
+            Assert.Equal({2, 4, 2, 3, 6}, {Cuenta("SELECT COUNT(*) FROM taecel_Bolsas"), Cuenta("SELECT COUNT(*) FROM taecel_categorias"),
+                                           Cuenta("SELECT COUNT(*) FROM taecel_TipoComision"), Cuenta("SELECT COUNT(*) FROM taecel_TipoCarriers"),
+                                           Cuenta("SELECT COUNT(*) FROM taecel_Carriers")})
+            ' Nine products of the stand-in (TEL020 was already there, with no stock row) besides P1; stock rows for the eight new ones.
+            Assert.Equal(10, Cuenta("SELECT COUNT(*) FROM TbaProducto"))
+            Assert.Equal(8, Cuenta("SELECT COUNT(*) FROM TbaExistencia"))
+        Next
+        Dim cfe = Consultar("SELECT p.Descripcion, p.CodigoSAT, p.IDCategoria, c.CargoTrans, c.IDTipoCargo FROM TbaProducto p INNER JOIN taecel_Carriers c ON c.IDCarrier=p.IDCarrier WHERE p.Codigo='CFE000'").Rows(0)
+        Assert.Equal({"CFE", "01010101", "3", "10", "2"}, {cfe(0), cfe(1), CStr(cfe(2)), CStr(CInt(cfe(3))), CStr(cfe(4))})
+    End Sub
+
+    <Fact>
+    Public Sub EjecutarSinSaldoBorraElRenglonSiNoSeReintenta()
+        Dim textos = CorrerXMLGen("Taecel.Ejecutar=1", {"n"})
+        Assert.Single(textos)
+        Assert.StartsWith("Error en solicitud Taecel(Saldo insuficiente en la bolsa Tiempo Aire", textos(0))
+        Assert.Equal({"P1"}, Consultar("SELECT p.Codigo FROM TbaVentaDet vd INNER JOIN TbaProducto p ON p.IDProducto=vd.IDProducto WHERE vd.IDVenta=1").Rows.Cast(Of DataRow).Select(Function(r) r(0)))
+    End Sub
+
+    <Fact>
+    Public Sub EjecutarConSaldoAnotaLaTransaccion()
+        Fondear("1", "100")
+        Assert.Empty(CorrerXMLGen("Taecel.Ejecutar=1"))
+        Assert.Equal({"Taecel=7000001,1", Nothing}, Consultar("SELECT Contrato FROM TbaVentaDet ORDER BY IDVentaDet").Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(0)), Nothing, r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub BalanceGuardaElSaldoDeLaBolsa()
+        Fondear("1", "150")
+        Assert.Empty(CorrerXMLGen("Taecel.Balance"))
+        Assert.Equal(150D, CDec(Consultar("SELECT Saldo FROM taecel_Bolsas WHERE IDBolsa=1").Rows(0).Item(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ReportaCompraMuestraLaReferencia()
+        Dim textos = CorrerXMLGen("Taecel.ReportaCompra", {"Escape"})
+        Assert.Single(textos)
+        Assert.Contains("con la siguiente referencia TC100001.", textos(0))
+    End Sub
+
+    <Fact>
+    Public Sub RegistroGuardaKeyYNipQueElServicioAcepta()
+        Dim textos = CorrerXMLGen("""Taecel.Registro=Ana.Luna,Correo=ana@example.com,Telefono=5511112222,nomComercial=Abarrotes Ana""")
+        Assert.Single(textos)
+        Dim sistema = Consultar("SELECT TaecelKEY, TaecelNIP FROM TbaSistema").Rows(0)
+        Assert.NotEqual("KEYPRUEBA", sistema(0))
+        Assert.Contains("Su nombre de usuario es: ana@example.com" & vbLf, textos(0))
+        Assert.EndsWith("NIP: " & sistema(1) & vbLf & "KEY: " & sistema(0), textos(0))
+        ' The new account is known to the service (and unpaid).
+        Assert.StartsWith("Saldo insuficiente", New RecargaSaldo().RecargaSaldo("5512345678", "TEL020", "0").Descripcion)
+    End Sub
+
+    <Fact>
+    Public Sub RegistroSinTelefonoTerminaEnSuMensaje()
+        Dim textos = CorrerXMLGen("Taecel.Registro=Ana.Luna,Correo=ana@example.com")
+        Assert.Equal({"Error al obtener balance" & vbLf & "Index was outside the bounds of the array."}, textos)
+        Assert.Equal("KEYPRUEBA", Consultar("SELECT TaecelKEY FROM TbaSistema").Rows(0).Item(0))
+    End Sub
+
+    <Fact>
+    Public Sub HelpMuestraComoFunciona()
+        Dim textos = CorrerXMLGen("Taecel.Help", {"3"})
+        Assert.Equal(2, textos.Count)
+        Assert.StartsWith("1. Compra de saldos", textos(0))
+        Assert.StartsWith("1. Reporta tu compra a taecel.com desde $50", textos(1))
+    End Sub
+
+    <Fact>
+    Public Sub RecargaSinSaldoMuestraElFault()
+        Dim textos = CorrerXMLGen("""Recarga=5512345678 TEL020 0""")
+        Assert.Single(textos)
+        Assert.StartsWith("Error" & vbLf & "Taecel" & vbLf & "Saldo insuficiente en la bolsa Tiempo Aire", textos(0))
+    End Sub
+
+    <Fact>
+    Public Sub RecargaConSaldoMuestraElStatusExitosa()
+        Fondear("1", "100")
+        Dim textos = CorrerXMLGen("""Recarga=5512345678 TEL020 0""")
+        Assert.Single(textos)
+        Dim lineas = textos(0).Split(vbLf)
+        Assert.Equal("Status", lineas(0))
+        Assert.Contains("Status: Exitosa", lineas)
+        Assert.Contains("Referencia: 5512345678", lineas)
+        Assert.Contains("Monto: 20.00", lineas)
+    End Sub
+End Class
