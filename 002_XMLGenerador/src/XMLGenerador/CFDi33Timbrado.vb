@@ -34,17 +34,6 @@ Partial Public Class CFDi33
         Cargar(IDVenta, If(IDVenta <> 0, 0, IDCobranza))
     End Sub
 
-    ''' <summary>Stamps the sale (or, when pago, its payment) through the PAC's production service.
-    ''' regen "1" (NoPDF) skips the PDF.</summary>
-    Public Sub generarxml(ByVal regen As String, ByVal pago As Boolean, ByVal cartaPorte As Boolean)
-        Generar(regen, pago, cartaPorte, False)
-    End Sub
-
-    ''' <summary>The P forms: the same document, stamped through the PAC's test (pruebas) service.</summary>
-    Public Sub generarxmlpenles(ByVal regen As String, ByVal pago As Boolean, ByVal cartaPorte As Boolean)
-        Generar(regen, pago, cartaPorte, True)
-    End Sub
-
     ''' <summary>IDVenta3E: the sale with each line of a product sold on behalf of a third party
     ''' (TbaProducto.RFCTercero) carrying terceros:PorCuentadeTerceros.</summary>
     Public Sub Terceros33(ByVal regen As String)
@@ -77,7 +66,7 @@ Partial Public Class CFDi33
     ''' (plain, third parties or carta porte, whichever gives that cadena) and takes the stored seal
     ''' and stamp; a sale changed since it was stamped is refused. No PDF: ImpresionCfdi keeps its
     ''' pages from one document to the next, and the XML command regenerates many in one run.</summary>
-    Public Sub generarXML()
+    Public Overloads Sub generarXML()
         If ds Is Nothing Then Exit Sub
         Dim fe = Llenar("FE", "SELECT TOP 1 CadenaOriginal, SelloDigital, UUID, FechaTimbrado, RfcProvCertif, noCertificadoSAT, selloSAT FROM TbaVentaFE " &
                         "WHERE IDVenta=@IDVenta AND Version=@Version AND UUID IS NOT NULL ORDER BY IDVentaFE DESC",

@@ -36,17 +36,6 @@ Partial Public Class CFDi40
         Cargar(IDVenta, IDCobranza)
     End Sub
 
-    ''' <summary>Stamps the sale (or, when pago, its payment) through the PAC's production service.
-    ''' regen "1" (NoPDF) skips the PDF.</summary>
-    Public Sub generarxml(ByVal regen As String, ByVal pago As Boolean, ByVal cartaPorte As Boolean)
-        Generar(regen, pago, cartaPorte, False)
-    End Sub
-
-    ''' <summary>The P forms: the same document, stamped through the PAC's test (pruebas) service.</summary>
-    Public Sub generarxmlpenles(ByVal regen As String, ByVal pago As Boolean, ByVal cartaPorte As Boolean)
-        Generar(regen, pago, cartaPorte, True)
-    End Sub
-
     ''' <summary>Cancels the last stamp of the sale (or of the payment) at the PAC, keeps the
     ''' acuse beside the XML and marks the TbaVentaFE row Cancelado = -1.</summary>
     Public Sub CancFact40(ByVal pruebas As Boolean)

@@ -65,6 +65,17 @@ Public MustInherit Class CFDiBase
         End Try
     End Sub
 
+    ''' <summary>Stamps the sale (or, when pago, its payment) through the PAC's production service.
+    ''' regen "1" (NoPDF) skips the PDF.</summary>
+    Public Sub generarxml(ByVal regen As String, ByVal pago As Boolean, ByVal cartaPorte As Boolean)
+        Generar(regen, pago, cartaPorte, False)
+    End Sub
+
+    ''' <summary>The P forms: the same document, stamped through the PAC's test (pruebas) service.</summary>
+    Public Sub generarxmlpenles(ByVal regen As String, ByVal pago As Boolean, ByVal cartaPorte As Boolean)
+        Generar(regen, pago, cartaPorte, True)
+    End Sub
+
     ''' <summary>Builds, seals, stamps (at the PAC's test service when pruebas), saves, records and,
     ''' unless regen is "1" (NoPDF), prints the sale or its payment.</summary>
     Protected Sub Generar(ByVal regen As String, ByVal pago As Boolean, ByVal cartaPorte As Boolean, ByVal pruebas As Boolean)
