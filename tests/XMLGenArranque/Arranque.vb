@@ -1,8 +1,9 @@
 ' Test launcher for XMLGenerador.Tests: runs XMLGen's start (Module1.Main) in this process with this
 ' process's arguments, as XMLGen.exe would (the program's End ends this process, not the test host),
-' and answers the boxes it shows: writes "MsgBox: <text>" or "InputBox: <prompt>" on stdout, closes
-' each message box and answers each input box with the next value of XMLGEN_RESPUESTAS
-' ("|"-separated; empty when none is left).
+' and answers the boxes it shows: writes "MsgBox: <text>" or "InputBox: <prompt>" on stdout (line breaks
+' as \n, "\" as \\) and answers each box with the next value of XMLGEN_RESPUESTAS ("|"-separated, one
+' per box in order; empty when none is left): for a message box the button to click ("OK", "Yes", "No",
+' "Cancel"...; empty or no such button: the box is closed), for an input box the text to enter.
 Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Reflection
@@ -28,12 +29,16 @@ Module Arranque
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                 If Not f.Visible OrElse Not vistos.Add(f) Then Continue For
                 Dim texto = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Dim respuesta = If(respuestas.Count > 0, respuestas.Dequeue(), "")
                 If texto IsNot Nothing Then
-                    Console.WriteLine("MsgBox: " & CStr(texto.GetValue(f)).Replace(vbCr, "").Replace(vbLf, "\n"))
-                    f.BeginInvoke(New Action(Sub() f.Close()))
+                    Console.WriteLine("MsgBox: " & UnaLinea(texto.GetValue(f)))
+                    Dim boton = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) respuesta <> "" AndAlso
+                        (String.Equals(b.Text.Replace("&", ""), respuesta, StringComparison.OrdinalIgnoreCase) OrElse b.DialogResult.ToString() = respuesta))
+                    f.BeginInvoke(New Action(Sub()
+                                                 If boton Is Nothing Then f.Close() Else boton.PerformClick()
+                                             End Sub))
                 Else
-                    Dim respuesta = If(respuestas.Count > 0, respuestas.Dequeue(), "")
-                    Console.WriteLine("InputBox: " & f.Controls.OfType(Of Label)().Select(Function(l) l.Text).FirstOrDefault())
+                    Console.WriteLine("InputBox: " & UnaLinea(f.Controls.OfType(Of Label)().Select(Function(l) l.Text).FirstOrDefault()))
                     f.BeginInvoke(New Action(Sub()
                                                  f.Controls.OfType(Of TextBox)().First().Text = respuesta
                                                  f.AcceptButton.PerformClick()
@@ -43,5 +48,9 @@ Module Arranque
         End While
         If fallo IsNot Nothing Then Console.WriteLine("Error: " & fallo.ToString())
         Return If(fallo Is Nothing, 0, 1)
+    End Function
+
+    Private Function UnaLinea(texto As String) As String
+        Return If(texto, "").Replace(vbCr, "").Replace("\", "\\").Replace(vbLf, "\n")
     End Function
 End Module

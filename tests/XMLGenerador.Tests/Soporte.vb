@@ -124,80 +124,30 @@ Friend Module Soporte
         Return puerto
     End Function
 
-    ''' <summary>Runs XMLGen.exe as its own program (mono, MONO_IOMAP=all, this test's DISPLAY) in the current
-    ''' folder, where EscribirCnx leaves Cnx.cfg. Each MsgBox/InputBox it opens is read from Mono's call trace
-    ''' and answered with xdotool, by its caption: respuestas in order (keys for a message box: "Return", "n",
-    ''' "Escape"; for an InputBox, the text to type before Return); Return when none is left. Returns the texts
-    ''' shown. Past the time limit it kills the program and fails.</summary>
+    ''' <summary>Runs XMLGen's start as its own program (XMLGenArranque.exe: Module1.Main with args, under Mono when
+    ''' running on it, MONO_IOMAP=all, this test's DISPLAY) in the current folder, where EscribirCnx leaves Cnx.cfg.
+    ''' respuestas answer its MsgBox/InputBox in order (for a message box the button: "No", "Cancel"...; for an
+    ''' InputBox the text to enter); a message box with none left is closed. Returns the texts shown. Past the
+    ''' time limit it kills the program and fails.</summary>
     Function CorrerXMLGen(args As String, Optional respuestas As String() = Nothing, Optional segundos As Integer = 120) As List(Of String)
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then Throw New InvalidOperationException("Sin DISPLAY: corra las pruebas con xvfb-run")
-        Xdotool("version")
-        Dim psi As New ProcessStartInfo("mono", "--trace=M:System.Windows.Forms.MessageBox:Show,M:Microsoft.VisualBasic.Interaction:InputBox """ &
-                                        Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XMLGen.exe") & """ " & args) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = Environment.CurrentDirectory}
+        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XMLGenArranque.exe")
+        Dim enMono = Type.GetType("Mono.Runtime") IsNot Nothing
+        Dim psi As New ProcessStartInfo(If(enMono, "mono", exe), If(enMono, """" & exe & """ ", "") & args) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = Environment.CurrentDirectory}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        ' ENTER: <method> (<types>)([STRING:0x..:<text>], [STRING:0x..:<caption>], ...
-        Dim entrada As New Text.RegularExpressions.Regex("ENTER: (?:System\.Windows\.Forms\.MessageBox:Show|Microsoft\.VisualBasic\.Interaction:(?<input>InputBox)) \([^)]*\)" &
-                                                          "\(\[STRING:0x[0-9a-f]+:(?<texto>.*?)\], \[STRING:0x[0-9a-f]+:(?<titulo>.*?)\]", Text.RegularExpressions.RegexOptions.Singleline)
-        Dim salida As New Text.StringBuilder
-        Dim textos As New List(Of String)
-        Using p As New Process With {.StartInfo = psi}
-            AddHandler p.OutputDataReceived, Sub(s, e)
-                                                 SyncLock salida
-                                                     If e.Data IsNot Nothing Then salida.Append(e.Data).Append(vbLf)
-                                                 End SyncLock
-                                             End Sub
-            AddHandler p.ErrorDataReceived, Sub(s, e)
-                                            End Sub
-            p.Start()
-            p.BeginOutputReadLine()
-            p.BeginErrorReadLine()
-            Dim limite = DateTime.Now.AddSeconds(segundos)
-            Do Until p.WaitForExit(200)
-                If DateTime.Now > limite Then
-                    p.Kill()
-                    Throw New TimeoutException("XMLGen " & args & " no terminó en " & segundos & " s; mensajes: " & String.Join(" | ", textos))
-                End If
-                Dim cajas As Text.RegularExpressions.MatchCollection
-                SyncLock salida
-                    cajas = entrada.Matches(salida.ToString())
-                End SyncLock
-                If cajas.Count = textos.Count Then Continue Do
-                Dim caja = cajas(textos.Count)
-                Dim buscar = "search --onlyvisible --name ""^" & Text.RegularExpressions.Regex.Replace(caja.Groups("titulo").Value, "[.\[\]()*+?{}|^$\\]", "\$0") & "$"""
-                Dim ventana = Xdotool(buscar).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
-                If ventana Is Nothing Then Continue Do
-                textos.Add(caja.Groups("texto").Value)
-                Dim respuesta = If(respuestas IsNot Nothing AndAlso textos.Count <= respuestas.Length, respuestas(textos.Count - 1), "")
-                Threading.Thread.Sleep(500)
-                If caja.Groups("input").Success Then
-                    If respuesta <> "" Then Xdotool("windowfocus --sync " & ventana & " type """ & respuesta & """")
-                    respuesta = "Return"
-                End If
-                ' The key again while the same box stays open (one sent before the box took the focus is lost).
-                Dim otraVez = DateTime.Now
-                While Xdotool(buscar).Contains(ventana) AndAlso Not p.HasExited AndAlso DateTime.Now < limite
-                    If DateTime.Now >= otraVez Then
-                        Xdotool("windowfocus --sync " & ventana & " key " & If(respuesta = "", "Return", respuesta))
-                        otraVez = DateTime.Now.AddSeconds(3)
-                    End If
-                    Threading.Thread.Sleep(100)
-                End While
-            Loop
-            p.WaitForExit()
+        psi.EnvironmentVariables("XMLGEN_RESPUESTAS") = If(respuestas Is Nothing, "", String.Join("|", respuestas))
+        Using p = Process.Start(psi)
+            Dim salida = p.StandardOutput.ReadToEndAsync()
+            If Not p.WaitForExit(segundos * 1000) Then
+                p.Kill()
+                Throw New TimeoutException("XMLGen " & args & " no terminó en " & segundos & " s: " & salida.Result)
+            End If
+            ' "MsgBox: <text>" / "InputBox: <prompt>", line breaks as \n and "\" as \\.
+            Return (From linea In salida.Result.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                    Let caja = Text.RegularExpressions.Regex.Match(linea, "^(?:MsgBox|InputBox): (.*)$")
+                    Where caja.Success
+                    Select Text.RegularExpressions.Regex.Replace(caja.Groups(1).Value, "\\(.)", Function(m) If(m.Groups(1).Value = "n", vbLf, m.Groups(1).Value))).ToList()
         End Using
-        Return textos
-    End Function
-
-    Private Function Xdotool(args As String) As String
-        Dim p As Process
-        Try
-            p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        Catch ex As System.ComponentModel.Win32Exception
-            Throw New InvalidOperationException("Falta xdotool (apt-get install xdotool): responde los mensajes de XMLGen.exe", ex)
-        End Try
-        Dim texto = p.StandardOutput.ReadToEndAsync()
-        If Not p.WaitForExit(10000) Then p.Kill()
-        Return texto.Result
     End Function
 End Module

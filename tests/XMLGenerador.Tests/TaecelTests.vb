@@ -63,7 +63,7 @@ Public Class TaecelTests
 
     <Fact>
     Public Sub EjecutarSinSaldoBorraElRenglonSiNoSeReintenta()
-        Dim textos = CorrerXMLGen("Taecel.Ejecutar=1", {"n"})
+        Dim textos = CorrerXMLGen("Taecel.Ejecutar=1", {"No"})
         Assert.Single(textos)
         Assert.StartsWith("Error en solicitud Taecel(Saldo insuficiente en la bolsa Tiempo Aire", textos(0))
         Assert.Equal({"P1"}, Consultar("SELECT p.Codigo FROM TbaVentaDet vd INNER JOIN TbaProducto p ON p.IDProducto=vd.IDProducto WHERE vd.IDVenta=1").Rows.Cast(Of DataRow).Select(Function(r) r(0)))
@@ -85,7 +85,7 @@ Public Class TaecelTests
 
     <Fact>
     Public Sub ReportaCompraMuestraLaReferencia()
-        Dim textos = CorrerXMLGen("Taecel.ReportaCompra", {"Escape"})
+        Dim textos = CorrerXMLGen("Taecel.ReportaCompra", {"Cancel"})
         Assert.Single(textos)
         Assert.Contains("con la siguiente referencia TC100001.", textos(0))
     End Sub
