@@ -11,28 +11,10 @@ Imports XMLGenerador
 ''' </summary>
 <Collection("Cnx.cfg")>
 Public Class CFDi32Tests
-    Implements IDisposable
-
-    Private ReadOnly sql, pac As Process
-    Private ReadOnly cnxCfg, rutaFE, almacen As String
+    Inherits PruebasCFDi
 
     Public Sub New()
-        Dim puerto As Integer
-        sql = IniciarSqlServer("cfdi32.sql", puerto)
-        cnxCfg = EscribirCnx(puerto)
-        rutaFE = Path.Combine(Path.GetTempPath(), "fe32_" & puerto)
-        Ejecutar("UPDATE tbaSistema SET RutaFE=@p0, Certificado=@p1, CertificadoLlavePrivada=@p2", rutaFE & "\", Dato("csd.cer"), Dato("csd.key"))
-        almacen = Path.Combine(Path.GetTempPath(), "pac32_" & puerto)
-        pac = Iniciar("PAC.exe", "--port 8090 --store """ & almacen & """")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        File.Delete(cnxCfg)
-        Detener(sql)
-        Detener(pac)
-        For Each d In {rutaFE, almacen}
-            If Directory.Exists(d) Then Directory.Delete(d, True)
-        Next
+        MyBase.New("cfdi32.sql", "32", 8090)
     End Sub
 
     ''' <summary>Runs exe from the tests' folder (under Mono when running on it) and returns its
@@ -54,7 +36,7 @@ Public Class CFDi32Tests
         End Using
     End Function
 
-    Private Function Archivo(nombre As String) As String
+    Private Overloads Function Archivo(nombre As String) As String
         Return Path.Combine(rutaFE, "2024-03", nombre)
     End Function
 

@@ -1,8 +1,5 @@
 Imports System.Data
-Imports System.Security.Cryptography
-Imports System.Security.Cryptography.X509Certificates
 Imports System.Xml
-Imports System.Xml.Xsl
 Imports XMLGenerador
 
 ''' <summary>
@@ -12,71 +9,22 @@ Imports XMLGenerador
 ''' </summary>
 <Collection("Cnx.cfg")>
 Public Class CFDi33Tests
-    Implements IDisposable
-
-    Private Const NsTfd As String = "http://www.sat.gob.mx/TimbreFiscalDigitalv11"
-    Private ReadOnly sql, pac As Process
-    Private ReadOnly cnxCfg, rutaFE, almacen, urlPac As String
+    Inherits PruebasCFDi
 
     Public Sub New()
-        Dim puerto As Integer
-        sql = IniciarSqlServer("cfdi40.sql", puerto)
-        cnxCfg = EscribirCnx(puerto)
-        rutaFE = Path.Combine(Path.GetTempPath(), "fe33_" & puerto)
-        Ejecutar("UPDATE tbaSistema SET RutaFE=@p0, Certificado=@p1, CertificadoLlavePrivada=@p2", rutaFE & "\", Dato("csd.cer"), Dato("csd.key"))
-        Dim puertoPac = PuertoLibre()
-        almacen = Path.Combine(Path.GetTempPath(), "pac33_" & puertoPac)
-        pac = Iniciar("PAC.exe", "--port " & puertoPac & " --store """ & almacen & """")
-        urlPac = "http://127.0.0.1:" & puertoPac
-        Configurar(urlPac, urlPac)
+        MyBase.New("cfdi40.sql", "33")
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        File.Delete(cnxCfg)
-        Detener(sql)
-        Detener(pac)
-        For Each d In {rutaFE, almacen}
-            If Directory.Exists(d) Then Directory.Delete(d, True)
-        Next
-    End Sub
-
-    Private Shared Sub Configurar(produccion As String, pruebas As String)
-        Dim ajustes = CType(GetType(CFDi33).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
-        ajustes("XMLGen_Produccion_WSForcogsaService") = produccion & "/fd/WSForcogsaService"
-        ajustes("XMLGen_CFDI33FDPruebas_WSForcogsaService") = pruebas & "/fd/WSForcogsaService"
-        ajustes("SWURL") = produccion & "/sw"
-        ajustes("SWURLPruebas") = pruebas & "/sw"
-        ajustes("XMLGen_PruebasSIFEI_SIFEIService") = pruebas & "/sifei/SIFEI33/SIFEI"
-    End Sub
-
-    Private Function Archivo(mes As String, nombre As String) As String
-        Return Path.Combine(rutaFE, mes, nombre)
-    End Function
 
     ''' <summary>The 3.3 XML: its seal verifies with the cadena original of XMLGen's 3.3 XSLT, its
     ''' stamp is one the PAC stand-in issued and TbaVentaFE holds it as 3.3; the PDF beside it.</summary>
     Private Function Verificar(rutaXml As String, filtro As String, id As Long, Optional conPdf As Boolean = True) As XmlDocument
-        Assert.True(File.Exists(rutaXml), "No existe " & rutaXml)
-        Dim doc As New XmlDocument
-        doc.Load(rutaXml)
+        Dim cadena As String = Nothing, tfd As XmlElement = Nothing
+        Dim doc = VerificarSello(rutaXml, "cadenaoriginal_3_3.xslt", cadena, tfd)
         Dim raiz = doc.DocumentElement
         Assert.Equal({"http://www.sat.gob.mx/cfd/3", "3.3", "30001000000500003416"}, {raiz.NamespaceURI, raiz.GetAttribute("Version"), raiz.GetAttribute("NoCertificado")})
-        Dim dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XSLT") & Path.DirectorySeparatorChar
-        Dim xslt As New XslCompiledTransform
-        Using r = XmlReader.Create(New StringReader(File.ReadAllText(dir & "cadenaoriginal_3_3.xslt").Replace("ruta\", dir)))
-            xslt.Load(r, XsltSettings.Default, New XmlUrlResolver)
-        End Using
-        Dim cadena As New StringWriter
-        xslt.Transform(doc, Nothing, cadena)
-        Dim rsa As RSA = New X509Certificate2(Convert.FromBase64String(raiz.GetAttribute("Certificado"))).PublicKey.Key
-        Assert.True(rsa.VerifyData(Text.Encoding.UTF8.GetBytes(cadena.ToString), Convert.FromBase64String(raiz.GetAttribute("Sello")), HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1))
-
-        Dim tfd = CType(doc.GetElementsByTagName("TimbreFiscalDigital", NsTfd)(0), XmlElement)
-        Dim uuid = tfd.GetAttribute("UUID")
-        Assert.True(File.Exists(Path.Combine(almacen, uuid & ".xml")), "El PAC no emitió " & uuid)
         Dim fe = Consultar("SELECT UUID, Version, selloSAT, CadenaOriginal FROM TbaVentaFE WHERE " & filtro & "=@p0", id)
         Assert.Equal(1, fe.Rows.Count)
-        Assert.Equal({uuid, "3.3", tfd.GetAttribute("SelloSAT"), cadena.ToString}, fe.Rows(0).ItemArray.Select(Function(v) v.ToString))
+        Assert.Equal({tfd.GetAttribute("UUID"), "3.3", tfd.GetAttribute("SelloSAT"), cadena}, fe.Rows(0).ItemArray.Select(Function(v) v.ToString))
         Dim pdf = Path.ChangeExtension(rutaXml, ".pdf")
         Assert.Equal(conPdf, File.Exists(pdf))
         If conPdf Then Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(File.ReadAllBytes(pdf), 0, 4))

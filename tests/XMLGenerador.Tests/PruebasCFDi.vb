@@ -1,0 +1,80 @@
+Imports System.Security.Cryptography
+Imports System.Security.Cryptography.X509Certificates
+Imports System.Xml
+Imports System.Xml.Xsl
+Imports XMLGenerador
+
+''' <summary>
+''' Shared by the CFDI test classes: the SQL Server stand-in with data/&lt;datos&gt;, Cnx.cfg, RutaFE and
+''' the test CSD in tbaSistema, and the PAC stand-in with its store folder; on a free port, to which
+''' XMLGen's settings are pointed, unless puertoPac names the port.
+''' </summary>
+Public MustInherit Class PruebasCFDi
+    Implements IDisposable
+
+    Protected Const NsTfd As String = "http://www.sat.gob.mx/TimbreFiscalDigitalv11"
+    Private ReadOnly sql, pac As Process
+    Private ReadOnly cnxCfg As String
+    Protected ReadOnly rutaFE, almacen, urlPac As String
+
+    Protected Sub New(datos As String, version As String, Optional puertoPac As Integer = 0)
+        Dim puerto As Integer
+        sql = IniciarSqlServer(datos, puerto)
+        cnxCfg = EscribirCnx(puerto)
+        rutaFE = Path.Combine(Path.GetTempPath(), "fe" & version & "_" & puerto)
+        Ejecutar("UPDATE tbaSistema SET RutaFE=@p0, Certificado=@p1, CertificadoLlavePrivada=@p2", rutaFE & "\", Dato("csd.cer"), Dato("csd.key"))
+        Dim libre = puertoPac = 0
+        If libre Then puertoPac = PuertoLibre()
+        almacen = Path.Combine(Path.GetTempPath(), "pac" & version & "_" & If(libre, puertoPac, puerto))
+        pac = Iniciar("PAC.exe", "--port " & puertoPac & " --store """ & almacen & """")
+        urlPac = "http://127.0.0.1:" & puertoPac
+        ' What app.config gives the program, with the stand-in's port.
+        If libre Then Configurar(urlPac, urlPac)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(cnxCfg)
+        Detener(sql)
+        Detener(pac)
+        For Each d In {rutaFE, almacen}
+            If Directory.Exists(d) Then Directory.Delete(d, True)
+        Next
+    End Sub
+
+    Protected Shared Sub Configurar(produccion As String, pruebas As String)
+        Dim ajustes = CType(GetType(CFDi40).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        ajustes("XMLGen_Produccion_WSForcogsaService") = produccion & "/fd/WSForcogsaService"
+        ajustes("XMLGen_CFDI33FDPruebas_WSForcogsaService") = pruebas & "/fd/WSForcogsaService"
+        ajustes("SWURL") = produccion & "/sw"
+        ajustes("SWURLPruebas") = pruebas & "/sw"
+        ajustes("XMLGen_PruebasSIFEI_SIFEIService") = pruebas & "/sifei/SIFEI33/SIFEI"
+    End Sub
+
+    Protected Function Archivo(mes As String, nombre As String) As String
+        Return Path.Combine(rutaFE, mes, nombre)
+    End Function
+
+    ''' <summary>The stamped XML at rutaXml: its seal verifies with the cadena original of XMLGen's
+    ''' XSLT/&lt;xsltCadena&gt; (returned in cadena), and its stamp (tfd) is one the PAC stand-in issued.</summary>
+    Protected Function VerificarSello(rutaXml As String, xsltCadena As String, ByRef cadena As String, ByRef tfd As XmlElement) As XmlDocument
+        Assert.True(File.Exists(rutaXml), "No existe " & rutaXml)
+        Dim doc As New XmlDocument
+        doc.Load(rutaXml)
+        Dim raiz = doc.DocumentElement
+        Dim dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XSLT") & Path.DirectorySeparatorChar
+        Dim xslt As New XslCompiledTransform
+        Using r = XmlReader.Create(New StringReader(File.ReadAllText(dir & xsltCadena).Replace("ruta\", dir)))
+            xslt.Load(r, XsltSettings.Default, New XmlUrlResolver)
+        End Using
+        Dim escrito As New StringWriter
+        xslt.Transform(doc, Nothing, escrito)
+        cadena = escrito.ToString
+        Dim rsa As RSA = New X509Certificate2(Convert.FromBase64String(raiz.GetAttribute("Certificado"))).PublicKey.Key
+        Assert.True(rsa.VerifyData(Text.Encoding.UTF8.GetBytes(cadena), Convert.FromBase64String(raiz.GetAttribute("Sello")), HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1))
+
+        tfd = CType(doc.GetElementsByTagName("TimbreFiscalDigital", NsTfd)(0), XmlElement)
+        Dim uuid = tfd.GetAttribute("UUID")
+        Assert.True(File.Exists(Path.Combine(almacen, uuid & ".xml")), "El PAC no emitió " & uuid)
+        Return doc
+    End Function
+End Class
