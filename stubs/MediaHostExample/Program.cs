@@ -2,11 +2,10 @@
 // lists each one's index, name, extensions and search text, and for a file named on the command
 // line opens a window with the matching plug-in's preview and the host's controls for what that
 // preview offers (IMediaZoom, IMediaPreviewPlayer, IMediaVideoPlayer).
-//   mono MediaHostExample.exe [file [--screenshot out.png]]
+//   mono MediaHostExample.exe [file]
 using System;
 using System.Collections.Generic;
 using System.Drawing;
-using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -44,8 +43,7 @@ namespace MediaHostExample
                 Console.Error.WriteLine("File not found: {0}", file);
                 return 3;
             }
-            int shot = Array.IndexOf(args, "--screenshot");
-            Application.Run(new PreviewForm(plugin, file, shot > 0 && shot + 1 < args.Length ? args[shot + 1] : null));
+            Application.Run(new PreviewForm(plugin, file));
             return 0;
         }
     }
@@ -57,7 +55,7 @@ namespace MediaHostExample
         private readonly string file;
         private readonly FlowLayoutPanel bar = new FlowLayoutPanel { Dock = DockStyle.Top, Height = 32 };
 
-        public PreviewForm(PluginBase plugin, string file, string screenshot)
+        public PreviewForm(PluginBase plugin, string file)
         {
             this.plugin = plugin;
             this.file = file;
@@ -72,17 +70,6 @@ namespace MediaHostExample
             this.AddVideoSizeControls(this.preview as IMediaVideoPlayer);
             this.Shown += (s, e) => this.preview.ShowPreview(new FileMetadata(this.file, this.plugin));
             this.FormClosing += (s, e) => this.preview.StopPreview();
-            if (screenshot != null)
-            {
-                var timer = new Timer { Interval = 2000 };
-                timer.Tick += (s, e) =>
-                {
-                    timer.Stop();
-                    this.SaveScreenshot(screenshot);
-                    this.Close();
-                };
-                this.Shown += (s, e) => timer.Start();
-            }
         }
 
         private void AddZoomControls(IMediaZoom zoom)
@@ -161,19 +148,6 @@ namespace MediaHostExample
             button.Click += click;
             this.bar.Controls.Add(button);
             return button;
-        }
-
-        private void SaveScreenshot(string path)
-        {
-            Rectangle r = this.RectangleToScreen(this.ClientRectangle);
-            using (var bitmap = new Bitmap(r.Width, r.Height))
-            {
-                using (Graphics g = Graphics.FromImage(bitmap))
-                {
-                    g.CopyFromScreen(r.Location, Point.Empty, r.Size);
-                }
-                bitmap.Save(path, ImageFormat.Png);
-            }
         }
     }
 }

@@ -2,12 +2,11 @@
 ' SW.Services client stand-in documents (stubs/SW.Services/Services.vb), under /sw:
 '   POST /sw/security/authenticate {"user","password"} -> data {"token"}
 '   GET  /sw/account/balance  -> data {"saldoTimbres"}  (starts at --saldo, default 100; each stamp takes one)
-'   POST /sw/cfdi/stamp  {"xml"}  -> data {"cfdi","tfd","uuid"}
-'   POST /sw/cfdi/cancel {"rfc","uuid","motivo","folioSustitucion"} -> data {"acuse","estatus":"201"}
+'   POST /sw/cfdi/stamp  {"xml"}  -> data {"cfdi"}
+'   POST /sw/cfdi/cancel {"rfc","uuid","motivo"} -> data {"acuse"}
 ' Every answer is {"status":"success"|"error","message","messageDetail","data"}; errors carry HTTP 400
 ' (401 for a missing or unknown token) and "codigo - mensaje" in message.
 Imports System.Net
-Imports System.Xml
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
@@ -32,13 +31,10 @@ Namespace PAC
                         If Saldo <= 0 Then Throw New ErrorPAC("402", "Sin saldo de timbres")
                         Dim cfdi = Timbrado.Timbrar(If(CStr(entrada("xml")), ""))
                         Threading.Interlocked.Decrement(Saldo)
-                        Dim doc As New XmlDocument()
-                        doc.LoadXml(cfdi)
-                        Dim tfd = CType(doc.GetElementsByTagName("TimbreFiscalDigital", NsTfd)(0), XmlElement)
-                        Return Respuesta("success", "", New JObject From {{"cfdi", cfdi}, {"tfd", tfd.OuterXml}, {"uuid", tfd.GetAttribute("UUID")}})
+                        Return Respuesta("success", "", New JObject From {{"cfdi", cfdi}})
                     Case "/cfdi/cancel"
                         Dim acuse = Timbrado.Cancelar(CStr(entrada("rfc")), {CStr(entrada("uuid"))})
-                        Return Respuesta("success", "", New JObject From {{"acuse", acuse}, {"estatus", "201"}})
+                        Return Respuesta("success", "", New JObject From {{"acuse", acuse}})
                 End Select
                 estado = 404
                 Return Respuesta("error", "404 - Ruta desconocida: " & ruta, Nothing)

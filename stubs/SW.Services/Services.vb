@@ -7,9 +7,9 @@
 '        -> data {"token": "..."}; later calls send the header "Authorization: Bearer <token>".
 '   GET  {base}/account/balance        -> data {"saldoTimbres": n}
 '   POST {base}/cfdi/stamp             {"xml": "<cfdi:Comprobante ...>"}
-'        -> data {"cfdi": "<stamped CFDI>", "tfd": "<tfd:TimbreFiscalDigital .../>", "uuid": "..."}
-'   POST {base}/cfdi/cancel            {"rfc": "...", "uuid": "...", "motivo": "02", "folioSustitucion": ""}
-'        -> data {"acuse": "<Acuse .../>", "estatus": "..."}
+'        -> data {"cfdi": "<stamped CFDI>"}
+'   POST {base}/cfdi/cancel            {"rfc": "...", "uuid": "...", "motivo": "02"}
+'        -> data {"acuse": "<Acuse .../>"}
 ' A failure (HTTP error, no connection, status "error") comes back as a response with status
 ' "error", the message, and data Nothing; the client never throws.
 Imports System.IO
@@ -29,14 +29,12 @@ Namespace SW.Services
 
     Public MustInherit Class Services
         Private ReadOnly url, user, password As String
-        Private ReadOnly proxy As IWebProxy
         Private token As String
 
-        Protected Sub New(ByVal url As String, ByVal user As String, ByVal password As String, ByVal proxyPort As Integer, ByVal proxy As String)
+        Protected Sub New(ByVal url As String, ByVal user As String, ByVal password As String)
             Me.url = url.TrimEnd("/"c)
             Me.user = user
             Me.password = password
-            If Not String.IsNullOrEmpty(proxy) Then Me.proxy = New WebProxy(proxy, proxyPort)
         End Sub
 
         ''' <summary>Sends the request (body Nothing = GET) and reads the JSON answer into T.</summary>
@@ -48,7 +46,6 @@ Namespace SW.Services
                     token = CStr(auth.data("token"))
                 End If
                 Dim request = CType(WebRequest.Create(url & path), HttpWebRequest)
-                If proxy IsNot Nothing Then request.Proxy = proxy
                 If token IsNot Nothing Then request.Headers(HttpRequestHeader.Authorization) = "Bearer " & token
                 request.Accept = "application/json"
                 If body Is Nothing Then
@@ -103,8 +100,9 @@ Namespace SW.Services.Account
     Public Class BalanceAccount
         Inherits Services
 
-        Public Sub New(ByVal url As String, ByVal user As String, ByVal password As String, Optional ByVal proxyPort As Integer = 0, Optional ByVal proxy As String = Nothing)
-            MyBase.New(url, user, password, proxyPort, proxy)
+        ' The caller passes no proxy (0, Nothing).
+        Public Sub New(ByVal url As String, ByVal user As String, ByVal password As String, ByVal proxyPort As Integer, ByVal proxy As String)
+            MyBase.New(url, user, password)
         End Sub
 
         Public Function ConsultarSaldo() As AccountResponse
@@ -118,8 +116,6 @@ Namespace SW.Services.Stamp
 
     Public Class StampData
         Public cfdi As String
-        Public tfd As String
-        Public uuid As String
     End Class
 
     Public Class StampResponse
@@ -129,11 +125,11 @@ Namespace SW.Services.Stamp
     Public Class StampService
         Inherits Services
 
-        Public Sub New(ByVal url As String, ByVal user As String, ByVal password As String, Optional ByVal proxyPort As Integer = 0, Optional ByVal proxy As String = Nothing)
-            MyBase.New(url, user, password, proxyPort, proxy)
+        Public Sub New(ByVal url As String, ByVal user As String, ByVal password As String)
+            MyBase.New(url, user, password)
         End Sub
 
-        ''' <summary>Sends the sealed CFDI; the answer holds the stamped CFDI, its TimbreFiscalDigital and UUID.</summary>
+        ''' <summary>Sends the sealed CFDI; the answer holds the stamped CFDI.</summary>
         Public Function Timbrar(ByVal xml As String) As StampResponse
             Return Send(Of StampResponse, StampData)("/cfdi/stamp", New With {.xml = xml})
         End Function
@@ -145,7 +141,6 @@ Namespace SW.Services.Cancelation
 
     Public Class CancelationData
         Public acuse As String
-        Public estatus As String
     End Class
 
     Public Class CancelationResponse
@@ -155,12 +150,12 @@ Namespace SW.Services.Cancelation
     Public Class CancelationService
         Inherits Services
 
-        Public Sub New(ByVal url As String, ByVal user As String, ByVal password As String, Optional ByVal proxyPort As Integer = 0, Optional ByVal proxy As String = Nothing)
-            MyBase.New(url, user, password, proxyPort, proxy)
+        Public Sub New(ByVal url As String, ByVal user As String, ByVal password As String)
+            MyBase.New(url, user, password)
         End Sub
 
-        Public Function Cancelar(ByVal rfc As String, ByVal uuid As String, ByVal motivo As String, Optional ByVal folioSustitucion As String = "") As CancelationResponse
-            Return Send(Of CancelationResponse, CancelationData)("/cfdi/cancel", New With {.rfc = rfc, .uuid = uuid, .motivo = motivo, .folioSustitucion = If(folioSustitucion, "")})
+        Public Function Cancelar(ByVal rfc As String, ByVal uuid As String, ByVal motivo As String) As CancelationResponse
+            Return Send(Of CancelationResponse, CancelationData)("/cfdi/cancel", New With {.rfc = rfc, .uuid = uuid, .motivo = motivo})
         End Function
     End Class
 

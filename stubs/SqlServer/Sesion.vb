@@ -1,7 +1,7 @@
 ' Stand-in for one SQL Server client connection: the TDS 7.4 exchange that System.Data.SqlClient
 ' (Mono's) holds with the server: PRELOGIN (no encryption), LOGIN7, SQL batches, RPC
-' sp_executesql with typed parameters, transaction requests and ATTENTION; answers with typed
-' result sets, row counts and ERROR tokens.
+' sp_executesql with typed parameters and ATTENTION; answers with typed result sets, row counts
+' and ERROR tokens.
 Imports System.Net.Sockets
 Imports System.Numerics
 Imports System.Text.RegularExpressions
@@ -10,7 +10,6 @@ Public Class Sesion
     Private ReadOnly red As NetworkStream
     Private ReadOnly motor As Motor
     Private tamanoPaquete As Integer = 4096
-    Private enTransaccion As Boolean
 
     Public Sub New(cliente As TcpClient, motor As Motor)
         red = cliente.GetStream()
@@ -20,17 +19,14 @@ Public Class Sesion
     Public Sub Atender()
         Try
             Do
-                Dim tipo As Byte, estado As Byte
-                Dim datos = LeerMensaje(tipo, estado)
+                Dim tipo As Byte
+                Dim datos = LeerMensaje(tipo)
                 If datos Is Nothing Then Exit Do
-                ' A connection taken again from the pool starts clean (status RESETCONNECTION).
-                If (estado And &H8) <> 0 Then Deshacer()
                 Select Case tipo
                     Case 18 : Enviar(Prelogin(), 4)
                     Case 16 : Enviar(Login(New Lector(datos)), 4)
                     Case 1 : Enviar(Lote(New Lector(datos)), 4)
                     Case 3 : Enviar(Rpc(New Lector(datos)), 4)
-                    Case 14 : Enviar(Transaccion(New Lector(datos)), 4)
                     Case 6 : Enviar(Done(&HFD, &H20, 0, 0), 4)
                     Case Else : Enviar(Falla(New NotSupportedException("Paquete TDS " & tipo & " no soportado"), &HFD), 4)
                 End Select
@@ -38,29 +34,18 @@ Public Class Sesion
         Catch ex As IOException
         Catch ex As ObjectDisposedException
         Finally
-            Deshacer()
             red.Close()
         End Try
     End Sub
 
-    Private Sub Deshacer()
-        If enTransaccion Then
-            enTransaccion = False
-            Try
-                motor.Ejecutar("ROLLBACK", New Dictionary(Of String, Object))
-            Catch
-            End Try
-        End If
-    End Sub
-
     ' ---- packets ----
 
-    Private Function LeerMensaje(ByRef tipo As Byte, ByRef estado As Byte) As Byte()
+    Private Function LeerMensaje(ByRef tipo As Byte) As Byte()
         Dim todo As New MemoryStream
         Dim cab(7) As Byte
         Do
             If Not Leer(cab, 8) Then Return Nothing
-            If todo.Length = 0 Then tipo = cab(0) : estado = cab(1)
+            If todo.Length = 0 Then tipo = cab(0)
             Dim largo = cab(2) * 256 + cab(3) - 8
             Dim cuerpo(largo - 1) As Byte
             If Not Leer(cuerpo, largo) Then Return Nothing
@@ -166,31 +151,6 @@ Public Class Sesion
             parametros(p.Key) = p.Value
         Next
         Return Responder(CStr(valores(0).Value), parametros, True)
-    End Function
-
-    Private Function Transaccion(l As Lector) As Escritor
-        SaltarCabeceras(l)
-        Dim pedido = l.U16()
-        Dim e As New Escritor
-        Dim descriptor = BitConverter.GetBytes(1L)
-        Try
-            Select Case pedido
-                Case 5
-                    motor.Ejecutar("BEGIN", New Dictionary(Of String, Object))
-                    enTransaccion = True
-                    e.EnvCambio(8, e.BBytes(descriptor), e.BBytes({}))
-                Case 7, 8
-                    enTransaccion = False
-                    motor.Ejecutar(If(pedido = 7, "COMMIT", "ROLLBACK"), New Dictionary(Of String, Object))
-                    e.EnvCambio(If(pedido = 7, 9, 10), e.BBytes({}), e.BBytes(descriptor))
-                Case Else
-                    Throw New NotSupportedException("Petición de transacción " & pedido & " no soportada")
-            End Select
-        Catch ex As Exception
-            Return Falla(ex, &HFD)
-        End Try
-        e.Append(Done(&HFD, 0, 0, 0).ToArray())
-        Return e
     End Function
 
     ' Runs the batch and writes its result sets and counts; an error ends the batch.

@@ -1,9 +1,9 @@
 ' Stand-in for the Taecel airtime and service-payment REST API (https://taecel.com/app/api/) as XMLGen
 ' calls it (Module1's Taecel.* cases and RecargaSaldo): POST with form fields, answers in JSON.
-' Plain and unpaid: its accounts start without funds, so every sale (RequestTXN) is refused for want of
-' funds. Only tests fund an account, through POST /__test/fund (key, bolsa, monto); nothing else does.
+' Plain and unpaid: its accounts start without funds and nothing here adds any, so every sale (RequestTXN)
+' is refused for want of funds.
 ' Catalogue, transactions, purchase report reference and registration come from its own state here.
-' key and nip travel as XMLGen's Utilerias.Encriptar leaves them; the stand-in encodes its own to compare.
+' key and nip travel as XMLGen's Utilerias.Encrypt leaves them; the stand-in encodes its own to compare.
 '
 ' Start: Taecel.exe [--port 8091] [--key K --nip N]   (K, N: the account's key and NIP as in TbaSistema)
 Imports System.Globalization
@@ -46,7 +46,7 @@ Module Program
         End Sub
     End Class
 
-    Private Const Clave As String = "CLAVE_PLACEHOLDER"   ' the clave of XMLGen's Utilerias.Encriptar
+    Private Const Clave As String = "CLAVE_PLACEHOLDER"   ' the clave of XMLGen's Utilerias.Encrypt
     Private ReadOnly Bolsas As New Dictionary(Of String, String) From {{"1", "Tiempo Aire"}, {"2", "Pago de Servicios"}}
     Private ReadOnly Categorias As New Dictionary(Of String, String) From {{"1", "Tiempo Aire"}, {"2", "Paquetes de Datos"}, {"3", "Pago de Servicios"}, {"4", "Pines"}}
     Private ReadOnly ComisionTipo As New Dictionary(Of String, String) From {{"1", "Porcentaje"}, {"2", "Monto fijo"}}
@@ -116,15 +116,6 @@ Module Program
         Dim f = HttpUtility.ParseQueryString(New StreamReader(ctx.Request.InputStream, Encoding.UTF8).ReadToEnd())
 
         Select Case path
-            Case "/__test/fund"
-                ' Only tests call this: adds funds to a bag of the account with that (plain) key.
-                Dim cta = Cuentas.FirstOrDefault(Function(c) c.Key = f("key"))
-                Dim monto As Decimal
-                If cta Is Nothing OrElse Not cta.Saldos.ContainsKey(f("bolsa") & "") OrElse Not Decimal.TryParse(f("monto"), NumberStyles.Number, CultureInfo.InvariantCulture, monto) Then
-                    Return Falla("Cuenta, bolsa o monto no válidos")
-                End If
-                cta.Saldos(f("bolsa")) += monto
-                Return Exito(New JObject From {{"Saldo", Importe(cta.Saldos(f("bolsa")))}})
             Case "/app/api/RegistroCuenta"
                 Return Registro(f)
         End Select
@@ -219,7 +210,7 @@ Module Program
                 {"CarrierID", p.Carrier.ID}, {"BolsaID", p.Carrier.BolsaID}, {"CategoriaID", p.Carrier.CategoriaID}}))}}
     End Function
 
-    ' The text XMLGen's Utilerias.Encriptar sends for key and nip: TripleDES-ECB under the MD5 of its clave, Base64.
+    ' The text XMLGen's Utilerias.Encrypt sends for key and nip: TripleDES-ECB under the MD5 of its clave, Base64.
     Private Function Cifrar(texto As String) As String
         If Trim(texto) = "" Then Return ""
         Using des As New TripleDESCryptoServiceProvider, md5 As New MD5CryptoServiceProvider

@@ -1,45 +1,56 @@
-Imports System.Collections.Specialized
-Imports System.Net
+Imports System.Reflection
 Imports XMLGenerador
 
 ''' <summary>
 ''' Taecel airtime and service payments: the Taecel.* and Recarga= cases of Module1 run as XMLGen.exe
-''' (CorrerXMLGen) against the Taecel stand-in on the port of the TaecelURL setting (an unpaid account:
-''' only Fondear adds funds) and the SQL Server stand-in with data/taecel.sql.
+''' (CorrerXMLGen) against the Taecel stand-in, hosted in this process on the port of the TaecelURL setting
+''' (an unpaid account: only Fondear, here, sets its funds), and the SQL Server stand-in with data/taecel.sql.
 ''' </summary>
 <Collection("Cnx.cfg")>
 Public Class TaecelTests
     Implements IDisposable
 
     Private Const Url As String = "http://127.0.0.1:8091/app/api/"
-    Private ReadOnly sql, taecel As Process
+    Private ReadOnly sql As Process
     Private ReadOnly cnxCfg As String
 
     Public Sub New()
+        Fondear("1", 0D)
+        Fondear("2", 0D)
         Dim puerto As Integer
         sql = IniciarSqlServer("taecel.sql", puerto)
         cnxCfg = EscribirCnx(puerto)
-        Try
-            taecel = Iniciar("Taecel.exe", "--port 8091 --key KEYPRUEBA --nip 1234")
-        Catch
-            Detener(sql)
-            Throw
-        End Try
         Dim ajustes = CType(GetType(RecargaSaldo).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), System.Configuration.ApplicationSettingsBase)
         ajustes("TaecelURL") = Url
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         File.Delete(cnxCfg)
-        Detener(taecel)
         Detener(sql)
     End Sub
 
-    ' Only tests fund the account.
-    Private Shared Sub Fondear(bolsa As String, monto As String)
-        Using w As New WebClient
-            w.UploadValues("http://127.0.0.1:8091/__test/fund", New NameValueCollection From {{"key", "KEYPRUEBA"}, {"bolsa", bolsa}, {"monto", monto}})
-        End Using
+    ' The stand-in's Main, started once for the whole run in this process (it listens until the process ends).
+    Private Shared ReadOnly Taecel As New Lazy(Of Type)(
+        Function()
+            Dim programa = Assembly.Load("Taecel").GetType("Program")
+            Dim hilo As New Threading.Thread(Sub() programa.GetMethod("Main").Invoke(Nothing, {New String() {"--port", "8091", "--key", "KEYPRUEBA", "--nip", "1234"}})) With {.IsBackground = True}
+            hilo.Start()
+            For intento = 1 To 100
+                Try
+                    Using c As New Net.Sockets.TcpClient("127.0.0.1", 8091)
+                    End Using
+                    Exit For
+                Catch ex As Net.Sockets.SocketException
+                    Threading.Thread.Sleep(100)
+                End Try
+            Next
+            Return programa
+        End Function)
+
+    ' Only tests fund the account: the balance of a bag of the account KEYPRUEBA, set in the stand-in's state.
+    Private Shared Sub Fondear(bolsa As String, monto As Decimal)
+        Dim cuenta = CType(Taecel.Value.GetField("Cuentas", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Collections.IList)(0)
+        CType(cuenta.GetType().GetField("Saldos").GetValue(cuenta), Collections.IDictionary)(bolsa) = monto
     End Sub
 
     Private Shared Function Cuenta(sql As String) As Integer
@@ -71,14 +82,16 @@ Public Class TaecelTests
 
     <Fact>
     Public Sub EjecutarConSaldoAnotaLaTransaccion()
-        Fondear("1", "100")
+        Fondear("1", 100D)
         Assert.Empty(CorrerXMLGen("Taecel.Ejecutar=1"))
-        Assert.Equal({"Taecel=7000001,1", Nothing}, Consultar("SELECT Contrato FROM TbaVentaDet ORDER BY IDVentaDet").Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(0)), Nothing, r(0))))
+        Dim contratos = Consultar("SELECT Contrato FROM TbaVentaDet ORDER BY IDVentaDet").Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(0)), Nothing, r(0))).ToList()
+        Assert.Matches("^Taecel=7\d{6},1$", contratos(0))
+        Assert.Null(contratos(1))
     End Sub
 
     <Fact>
     Public Sub BalanceGuardaElSaldoDeLaBolsa()
-        Fondear("1", "150")
+        Fondear("1", 150D)
         Assert.Empty(CorrerXMLGen("Taecel.Balance"))
         Assert.Equal(150D, CDec(Consultar("SELECT Saldo FROM taecel_Bolsas WHERE IDBolsa=1").Rows(0).Item(0)))
     End Sub
@@ -126,7 +139,7 @@ Public Class TaecelTests
 
     <Fact>
     Public Sub RecargaConSaldoMuestraElStatusExitosa()
-        Fondear("1", "100")
+        Fondear("1", 100D)
         Dim textos = CorrerXMLGen("""Recarga=5512345678 TEL020 0""")
         Assert.Single(textos)
         Dim lineas = textos(0).Split(vbLf)

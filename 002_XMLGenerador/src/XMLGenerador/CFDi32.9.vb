@@ -380,11 +380,11 @@ Partial Public Class CFDi32
             End Try
             Dim sT As Double = 0
             Try
-                ' With _NCTotal set, the expected total is the subtotal plus the transferred
+                ' With dp set, the expected total is the subtotal plus the transferred
                 ' taxes. If the stored Total differs, the gap becomes TotalRetenciones and sT
                 ' drops to 0, so no per-tax withholding entries are written. Example: 1000.00 +
                 ' 160.00 = 1160.00 against a Total of 1053.33 gives 106.67. When the two agree, or
-                ' _NCTotal is off (sT = 1), the column sum stays and the breakdown is written.
+                ' dp is off (sT = 1), the column sum stays and the breakdown is written.
                 If dp Then
                     sT = Format(cs.Tables("Venta").Rows(0).Item("ImporteConIVA") + cs.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + TotTras
                     If CType(Format(cs.Tables("Venta").Rows(0).Item("Total"), "##0.00##"), Double) <> sT Then

@@ -3,7 +3,7 @@ Imports System.IO
 Namespace XMLGenerador
 Partial Public Class CFDi32
 
-    ''' <summary>The stamp GeneraXML and ConsultaSAT (CFDi32.4) read: cv, joined in the constructor.</summary>
+    ''' <summary>The stamp GeneraXML and VerificarTimbrado (CFDi32.4) read: cv, joined in the constructor.</summary>
     Private TimbreFiscal As TimbreFiscalDigital
 
     ''' <summary>

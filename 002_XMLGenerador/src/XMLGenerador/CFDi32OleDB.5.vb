@@ -558,7 +558,7 @@ Partial Public Class CFDi32OleDB
             End If
 
             ' Signing happens only when no field was reported missing. ne is read into sello after
-            ' nu(0) returns.
+            ' GeneraSello(0) returns.
             If nd = "" Then
                 GeneraSello(0)
                 mn.sello = ne

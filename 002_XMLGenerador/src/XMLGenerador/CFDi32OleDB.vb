@@ -157,7 +157,7 @@ Partial Public Class CFDi32OleDB
         End If
 
         Try
-            ' Any exception from nw is swallowed, so construction still completes.
+            ' Any exception from remove_spaces is swallowed, so construction still completes.
             remove_spaces()
         Catch ex As Exception
         End Try

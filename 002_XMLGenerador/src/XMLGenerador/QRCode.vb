@@ -21,10 +21,6 @@ Public Class QRCode
         GeneraQR(texto, rutaXml)
     End Sub
 
-    Public Sub createQrcode(ByVal texto As String, ByVal rutaXml As String)
-        GeneraQR(texto, rutaXml)
-    End Sub
-
     Public Sub Save(ByVal texto As String, ByVal rutaXml As String)
         GeneraQR(texto, rutaXml)
     End Sub
@@ -32,16 +28,5 @@ Public Class QRCode
     Public Sub ImprimirPDF(ByVal texto As String, ByVal rutaXml As String)
         GeneraQR(texto, rutaXml)
     End Sub
-
-    Public Sub CodeText(ByVal texto As String, ByVal rutaXml As String)
-        GeneraQR(texto, rutaXml)
-    End Sub
-End Class
-End Namespace
-
-Namespace QRCodeDemo
-''' <summary>The name CFDi32.10 uses for the same class.</summary>
-Public Class QRCode
-    Inherits Global.XMLGenerador.QRCode
 End Class
 End Namespace

@@ -54,12 +54,10 @@ Namespace XMLGenerador
             Dim res As New RespuestaSaldo
             If CBool(objRespuesta("success")) = True Then
                 res.status = StatusSoap.Success
-                res.Err = 0
                 res.Descripcion = objRespuesta("data")("Status").ToString
                 res.response = New XElement("ventaResponse", New XElement("Resultado", objRespuesta("data").ToString)).ToString
             Else
                 res.status = StatusSoap.ConErrores
-                res.Err = 1
                 res.Descripcion = objRespuesta("message").ToString
                 res.response = New XElement("Fault", New XElement("faultcode", "Taecel"), New XElement("faultstring", res.Descripcion)).ToString
             End If
@@ -80,7 +78,6 @@ Namespace XMLGenerador
         Public status As RecargaSaldo.StatusSoap
         Public response As String
         Public Descripcion As String
-        Public Err As Integer
     End Class
 
 End Namespace

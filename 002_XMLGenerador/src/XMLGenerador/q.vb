@@ -579,6 +579,15 @@ Module q
         End Try
         Return (True)
     End Function
+    ''' <summary>
+    ''' acy selects the sale query in aco, acz selects the payment query, and ada selects the
+    ''' warehouse query.
+    ''' </summary>
+    Public Enum r
+        acy = 1
+        acz = 2
+        ada = 3
+    End Enum
 
 
 End Module

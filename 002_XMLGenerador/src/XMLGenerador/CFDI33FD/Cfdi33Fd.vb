@@ -1,5 +1,3 @@
-Imports XMLGenerador.Produccion
-
 Namespace XMLGenerador.CFDI33FD
 
     ''' <summary>
@@ -13,8 +11,8 @@ Namespace XMLGenerador.CFDI33FD
      System.CodeDom.Compiler.GeneratedCode("System.Xml", "4.7.2612.0"),
      System.Diagnostics.DebuggerStepThrough()>
     Public Class ReferenceType
-        Private transformsField() As TransformType
-        Private digestMethodField As DigestMethodType
+        Private transformsField() As Produccion.TransformType
+        Private digestMethodField As Produccion.DigestMethodType
         Private digestValueField() As Byte
         Private idField As String
         Private uRIField As String
@@ -29,19 +27,19 @@ Namespace XMLGenerador.CFDI33FD
         ''' xsi:nil.
         ''' </summary>
         <System.Xml.Serialization.XmlArrayItem("Transform", IsNullable:=False)>
-        Public Property Transforms() As TransformType()
+        Public Property Transforms() As Produccion.TransformType()
             Get
                 Return Nothing
             End Get
-            Set(value As TransformType())
+            Set(value As Produccion.TransformType())
             End Set
         End Property
 
-        Public Property DigestMethod() As DigestMethodType
+        Public Property DigestMethod() As Produccion.DigestMethodType
             Get
                 Return Nothing
             End Get
-            Set(value As DigestMethodType)
+            Set(value As Produccion.DigestMethodType)
             End Set
         End Property
 
@@ -166,7 +164,7 @@ Namespace XMLGenerador.CFDI33FD
             Me.results = results
         End Sub
 
-        Public ReadOnly Property Result() As wsCancelacionResponse
+        Public ReadOnly Property Result() As Produccion.wsCancelacionResponse
             Get
                 Return Nothing
             End Get
@@ -190,7 +188,7 @@ Namespace XMLGenerador.CFDI33FD
             Me.results = results
         End Sub
 
-        Public ReadOnly Property Result() As wsCancelacionResponse
+        Public ReadOnly Property Result() As Produccion.wsCancelacionResponse
             Get
                 Return Nothing
             End Get
@@ -213,7 +211,7 @@ Namespace XMLGenerador.CFDI33FD
             Me.results = results
         End Sub
 
-        Public ReadOnly Property Result() As wsAutenticarResponse
+        Public ReadOnly Property Result() As Produccion.wsAutenticarResponse
             Get
                 Return Nothing
             End Get

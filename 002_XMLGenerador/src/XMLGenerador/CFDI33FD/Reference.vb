@@ -2,7 +2,6 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
-Imports XMLGenerador.Produccion
 
 Namespace XMLGenerador.CFDI33FD
     
@@ -109,7 +108,7 @@ Namespace XMLGenerador.CFDI33FD
         
         '''<remarks/>
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://wservicios/", ResponseNamespace:="http://wservicios/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function Cancelacion_2(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal rfcEmisor As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal fecha As String, <System.Xml.Serialization.XmlElementAttribute("folios", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal folios() As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal signatureType As SignatureType, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal token As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> wsCancelacionResponse
+        Public Function Cancelacion_2(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal rfcEmisor As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal fecha As String, <System.Xml.Serialization.XmlElementAttribute("folios", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal folios() As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal signatureType As SignatureType, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal token As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> Produccion.wsCancelacionResponse
             ' Invoke serializes the arguments in this order as unqualified child elements of the
             ' wrapped request, writing each folio as its own repeated folios element with no
             ' wrapper, and blocks until the reply arrives. results(0) holds the deserialized
@@ -118,7 +117,7 @@ Namespace XMLGenerador.CFDI33FD
             Dim results() As Object = Me.Invoke("Cancelacion_2", New Object() {rfcEmisor, fecha, folios, signatureType, token})
             ' If the reply has no return element, CType turns Nothing into Nothing rather than
             ' throwing, so callers should check the response for Nothing.
-            Return CType(results(0), wsCancelacionResponse)
+            Return CType(results(0), Produccion.wsCancelacionResponse)
         End Function
         
         '''<remarks/>
@@ -152,13 +151,13 @@ Namespace XMLGenerador.CFDI33FD
         
         '''<remarks/>
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://wservicios/", ResponseNamespace:="http://wservicios/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function Cancelacion_1(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal rfcEmisor As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal fecha As String, <System.Xml.Serialization.XmlElementAttribute("folios", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal folios() As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, DataType:="base64Binary", IsNullable:=true)> ByVal publicKey() As Byte, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, DataType:="base64Binary", IsNullable:=true)> ByVal privateKey() As Byte, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal password As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal token As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> wsCancelacionResponse
+        Public Function Cancelacion_1(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal rfcEmisor As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal fecha As String, <System.Xml.Serialization.XmlElementAttribute("folios", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal folios() As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, DataType:="base64Binary", IsNullable:=true)> ByVal publicKey() As Byte, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, DataType:="base64Binary", IsNullable:=true)> ByVal privateKey() As Byte, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal password As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal token As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> Produccion.wsCancelacionResponse
             ' Follows the same flow as Cancelacion_2, but the signing material travels as key
             ' bytes, base64-encoded in the request, together with their password. Because both key
             ' parameters are nullable, a Nothing key is sent as a nil element rather than left
             ' out.
             Dim results() As Object = Me.Invoke("Cancelacion_1", New Object() {rfcEmisor, fecha, folios, publicKey, privateKey, password, token})
-            Return CType(results(0), wsCancelacionResponse)
+            Return CType(results(0), Produccion.wsCancelacionResponse)
         End Function
         
         '''<remarks/>
@@ -187,12 +186,12 @@ Namespace XMLGenerador.CFDI33FD
         
         '''<remarks/>
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://wservicios/", ResponseNamespace:="http://wservicios/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function Autenticar(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal usuario As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal contrasena As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> wsAutenticarResponse
+        Public Function Autenticar(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal usuario As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal contrasena As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> Produccion.wsAutenticarResponse
             ' Sends the user and password as two request elements. The returned
             ' wsAutenticarResponse carries what Timbrar and the Cancelacion methods expect as
             ' their token argument.
             Dim results() As Object = Me.Invoke("Autenticar", New Object() {usuario, contrasena})
-            Return CType(results(0), wsAutenticarResponse)
+            Return CType(results(0), Produccion.wsAutenticarResponse)
         End Function
         
         '''<remarks/>
@@ -288,13 +287,13 @@ Namespace XMLGenerador.CFDI33FD
         ''' </summary>
         Private signatureValueField() As Byte
         
-        Private keyInfoField As KeyInfoType
+        Private keyInfoField As Produccion.KeyInfoType
         
         ''' <summary>
         ''' Each array item becomes its own Object element with no wrapping element, and a Nothing
         ''' array writes no Object elements at all.
         ''' </summary>
-        Private objectField() As ObjectType
+        Private objectField() As Produccion.ObjectType
         
         ''' <summary>
         ''' Declared as an xs:ID attribute, and it is left off the element while the value is
@@ -324,7 +323,7 @@ Namespace XMLGenerador.CFDI33FD
         End Property
         
         '''<remarks/>
-        Public Property KeyInfo() As KeyInfoType
+        Public Property KeyInfo() As Produccion.KeyInfoType
             Get
                 Return Me.keyInfoField
             End Get
@@ -335,7 +334,7 @@ Namespace XMLGenerador.CFDI33FD
         
         '''<remarks/>
         <System.Xml.Serialization.XmlElementAttribute("Object")>  _
-        Public Property [Object]() As ObjectType()
+        Public Property [Object]() As Produccion.ObjectType()
             Get
                 Return Me.objectField
             End Get

@@ -4,8 +4,6 @@ Imports System.Diagnostics
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
-Imports XMLGenerador.CFDI33FD
-Imports XMLGenerador.Produccion
 
 Namespace XMLGenerador.CFDI33FDPruebas
 
@@ -29,9 +27,9 @@ Namespace XMLGenerador.CFDI33FDPruebas
 
         Private signatureValueField() As Byte
 
-        Private keyInfoField As KeyInfoType
+        Private keyInfoField As Produccion.KeyInfoType
 
-        Private objectField() As ObjectType
+        Private objectField() As Produccion.ObjectType
 
         Private idField As String
 
@@ -58,7 +56,7 @@ Namespace XMLGenerador.CFDI33FDPruebas
             End Set
         End Property
 
-        Public Property KeyInfo() As KeyInfoType
+        Public Property KeyInfo() As Produccion.KeyInfoType
             Get
                 Return Me.keyInfoField
             End Get
@@ -73,7 +71,7 @@ Namespace XMLGenerador.CFDI33FDPruebas
         ''' keyword.
         ''' </summary>
         <System.Xml.Serialization.XmlElementAttribute("Object")> _
-        Public Property [Object]() As ObjectType()
+        Public Property [Object]() As Produccion.ObjectType()
             Get
                 Return Me.objectField
             End Get
@@ -108,15 +106,15 @@ Namespace XMLGenerador.CFDI33FDPruebas
      System.Xml.Serialization.XmlTypeAttribute(Namespace:="http://www.w3.org/2000/09/xmldsig#")> _
     Public Class SignedInfoType
 
-        Private canonicalizationMethodField As CanonicalizationMethodType
+        Private canonicalizationMethodField As CFDI33FD.CanonicalizationMethodType
 
-        Private signatureMethodField As SignatureMethodType
+        Private signatureMethodField As CFDI33FD.SignatureMethodType
 
-        Private referenceField As ReferenceType
+        Private referenceField As CFDI33FD.ReferenceType
 
         Private idField As String
 
-        Public Property CanonicalizationMethod() As CanonicalizationMethodType
+        Public Property CanonicalizationMethod() As CFDI33FD.CanonicalizationMethodType
             Get
                 Return Me.canonicalizationMethodField
             End Get
@@ -125,7 +123,7 @@ Namespace XMLGenerador.CFDI33FDPruebas
             End Set
         End Property
 
-        Public Property SignatureMethod() As SignatureMethodType
+        Public Property SignatureMethod() As CFDI33FD.SignatureMethodType
             Get
                 Return Me.signatureMethodField
             End Get
@@ -134,7 +132,7 @@ Namespace XMLGenerador.CFDI33FDPruebas
             End Set
         End Property
 
-        Public Property Reference() As ReferenceType
+        Public Property Reference() As CFDI33FD.ReferenceType
             Get
                 Return Me.referenceField
             End Get
@@ -206,10 +204,10 @@ Namespace XMLGenerador.CFDI33FDPruebas
             Me.results = results
         End Sub
 
-        Public ReadOnly Property Result() As wsCancelacionResponse
+        Public ReadOnly Property Result() As Produccion.wsCancelacionResponse
             Get
                 Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0), wsCancelacionResponse)
+                Return CType(Me.results(0), Produccion.wsCancelacionResponse)
             End Get
         End Property
     End Class
@@ -230,10 +228,10 @@ Namespace XMLGenerador.CFDI33FDPruebas
             Me.results = results
         End Sub
 
-        Public ReadOnly Property Result() As wsCancelacionResponse
+        Public ReadOnly Property Result() As Produccion.wsCancelacionResponse
             Get
                 Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0), wsCancelacionResponse)
+                Return CType(Me.results(0), Produccion.wsCancelacionResponse)
             End Get
         End Property
     End Class
@@ -254,10 +252,10 @@ Namespace XMLGenerador.CFDI33FDPruebas
             Me.results = results
         End Sub
 
-        Public ReadOnly Property Result() As wsAutenticarResponse
+        Public ReadOnly Property Result() As Produccion.wsAutenticarResponse
             Get
                 Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0), wsAutenticarResponse)
+                Return CType(Me.results(0), Produccion.wsAutenticarResponse)
             End Get
         End Property
     End Class

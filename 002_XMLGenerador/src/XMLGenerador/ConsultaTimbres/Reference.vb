@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.ServiceModel
-Imports XMLGenerador.WSCancelacionService
 
 Namespace XMLGenerador.ConsultaTimbres
     

@@ -5,7 +5,6 @@ Imports System
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
-Imports XMLGenerador.PruebasSIFEI
 
 Namespace XMLGenerador.SIFEIPruebaCancelacion
     

@@ -1,9 +1,6 @@
 Option Strict On
 Option Explicit On
 
-Imports XMLGenerador.CFDI33FD
-Imports XMLGenerador.Produccion
-
 
 Namespace XMLGenerador.WSCancelacionService
     
@@ -34,14 +31,14 @@ Namespace XMLGenerador.WSCancelacionService
         ''' </summary>
         Private signatureValueField() As Byte
         
-        Private keyInfoField As KeyInfoType
+        Private keyInfoField As Produccion.KeyInfoType
         
         ''' <summary>
         ''' The Object element name is given in the property attribute because the property is named
         ''' [Object], bracketed to escape the Visual Basic keyword; with no XmlArray wrapper, each
         ''' array entry maps to one Object element sitting directly inside the signature.
         ''' </summary>
-        Private objectField() As ObjectType
+        Private objectField() As Produccion.ObjectType
         
         Private idField As String
         
@@ -71,7 +68,7 @@ Namespace XMLGenerador.WSCancelacionService
         
         '''<remarks/>
         <System.Xml.Serialization.XmlElementAttribute(Order:=2)>  _
-        Public Property KeyInfo() As KeyInfoType
+        Public Property KeyInfo() As Produccion.KeyInfoType
             Get
                 Return Me.keyInfoField
             End Get
@@ -82,7 +79,7 @@ Namespace XMLGenerador.WSCancelacionService
         
         '''<remarks/>
         <System.Xml.Serialization.XmlElementAttribute("Object", Order:=3)>  _
-        Public Property [Object]() As ObjectType()
+        Public Property [Object]() As Produccion.ObjectType()
             Get
                 Return Me.objectField
             End Get
@@ -130,12 +127,12 @@ Namespace XMLGenerador.WSCancelacionService
         ''' </summary>
         Private canonicalizationMethodField As CanonicalizationMethodType
         
-        Private signatureMethodField As SignatureMethodType
+        Private signatureMethodField As CFDI33FD.SignatureMethodType
         
         ''' <summary>
         ''' Typed as one ReferenceType, not an array, so this object holds at most one Reference.
         ''' </summary>
-        Private referenceField As ReferenceType
+        Private referenceField As CFDI33FD.ReferenceType
         
         Private idField As String
         
@@ -152,7 +149,7 @@ Namespace XMLGenerador.WSCancelacionService
         
         '''<comentarios/>
         <System.Xml.Serialization.XmlElementAttribute(Order:=1)>  _
-        Public Property SignatureMethod() As SignatureMethodType
+        Public Property SignatureMethod() As CFDI33FD.SignatureMethodType
             Get
                 Return Me.signatureMethodField
             End Get
@@ -163,7 +160,7 @@ Namespace XMLGenerador.WSCancelacionService
         
         '''<comentarios/>
         <System.Xml.Serialization.XmlElementAttribute(Order:=2)>  _
-        Public Property Reference() As ReferenceType
+        Public Property Reference() As CFDI33FD.ReferenceType
             Get
                 Return Me.referenceField
             End Get

@@ -7,7 +7,6 @@ Imports System.Diagnostics
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
-Imports XMLGenerador.WSCancelacionService
 
 Namespace XMLGenerador.WSCancelacionService2
     
