@@ -1,6 +1,6 @@
 ' Stand-in for SQL Server's query engine: runs the translated statements on one SQLite database
 ' (Microsoft.Data.Sqlite) and types each result column as SQL Server would (from the declared type
-' kept in SQLite, or from the values for expressions).
+' kept in SQLite; for expressions from their operands' declared types, else from the values).
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Microsoft.Data.Sqlite
@@ -66,7 +66,7 @@ Public Class Motor
                                 lector.GetValues(fila)
                                 r.Filas.Add(fila)
                             End While
-                            r.Columnas = Enumerable.Range(0, lector.FieldCount).Select(Function(i) Tipar(lector.GetName(i), lector.GetDataTypeName(i), r.Filas.Select(Function(f) f(i)))).ToList()
+                            r.Columnas = Enumerable.Range(0, lector.FieldCount).Select(Function(i) Tipar(lector.GetName(i), Declarado(s, lector, i), r.Filas.Select(Function(f) f(i)))).ToList()
                         End If
                         r.Afectadas = If(r.Columnas Is Nothing, Math.Max(lector.RecordsAffected, 0), r.Filas.Count)
                     End Using
@@ -75,6 +75,13 @@ Public Class Motor
             Next
         End SyncLock
         Return res
+    End Function
+
+    ' The declared type of column i; for an expression (SQLite names only a storage class), its operands'.
+    Private Function Declarado(s As String, lector As SqliteDataReader, i As Integer) As String
+        Dim d = lector.GetDataTypeName(i)
+        If {"INTEGER", "REAL", "TEXT", "BLOB"}.Contains(d.ToUpperInvariant()) Then Return If(traductor.TipoDeExpresion(s, lector.GetName(i)), d)
+        Return d
     End Function
 
     ' What SQLite stores for a parameter value that SqlClient sent.

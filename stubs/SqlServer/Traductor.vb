@@ -6,6 +6,8 @@ Imports System.Text.RegularExpressions
 Public Class Traductor
     ' Names of the columns declared as text; "a + b" joins strings when a side is one of these.
     Public ReadOnly ColumnasTexto As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    ' Declared type of each column name ("DECIMAL_18_6"); a name declared in several tables keeps each.
+    Private ReadOnly Declarados As New Dictionary(Of String, HashSet(Of String))(StringComparer.OrdinalIgnoreCase)
 
     Private Shared ReadOnly Lexico As New Regex(
         "\s+|--[^\n]*|/\*.*?\*/|N?'(?:[^']|'')*'|\[[^\]]*\]|""[^""]*""|@@?\w+|\d+(?:\.\d+)?(?:[eE][-+]?\d+)?|\w+|<>|!=|<=|>=|\|\||.",
@@ -157,7 +159,7 @@ Public Class Traductor
                     i = c
                 End If
                 Dim u = sal.FindLastIndex(Function(x) x <> " ")
-                ColumnaDeclarada(sal(u), TipoColumna(k.Texto))
+                ColumnaDeclarada(sal(u), nombre, TipoColumna(k.Texto))
                 sal.Add(nombre & TipoColumna(k.Texto))
             ElseIf k.Texto = "+" AndAlso (EsTexto(t, Anterior(t, i, ini), True) OrElse EsTexto(t, sig, False)) Then
                 sal.Add("||")
@@ -176,9 +178,56 @@ Public Class Traductor
         Return u >= 0 AndAlso v >= 0 AndAlso (sal(v) = "(" OrElse sal(v) = ",") AndAlso (Char.IsLetter(sal(u)(0)) OrElse sal(u)(0) = """"c)
     End Function
 
-    Private Sub ColumnaDeclarada(nombre As String, afinidad As String)
-        If afinidad.Contains("NOCASE") Then ColumnasTexto.Add(nombre.Trim(""""c))
+    Private Sub ColumnaDeclarada(nombre As String, tipo As String, afinidad As String)
+        nombre = nombre.Trim(""""c)
+        If afinidad.Contains("NOCASE") Then ColumnasTexto.Add(nombre)
+        If Not Declarados.ContainsKey(nombre) Then Declarados(nombre) = New HashSet(Of String)
+        Declarados(nombre).Add(tipo)
     End Sub
+
+    Private Shared ReadOnly Numericos() As String = {"INT", "BIGINT", "SMALLINT", "TINYINT", "BIT", "DECIMAL", "NUMERIC", "MONEY", "SMALLMONEY", "FLOAT", "REAL"}
+    Private Shared ReadOnly FuncionesNumericas() As String = {"SUM", "MAX", "MIN", "AVG", "COUNT", "TOTAL", "IFNULL", "COALESCE", "ABS", "ROUND"}
+
+    ' SQL Server types an expression over numeric columns as a number, rows or none. The type of the
+    ' expression named "columna" in the first SELECT list of sentencia, from its operands' declared
+    ' types: a decimal (38, the largest scale) when one is, else FLOAT when one is, else an integer.
+    ' Nothing when it has no declared operand, or an operand, literal or function that is not numeric.
+    Public Function TipoDeExpresion(sentencia As String, columna As String) As String
+        Dim toks = Lexico.Matches(sentencia).Cast(Of Match)().Select(Function(m) New Tok(m.Value)).Where(Function(x) Not x.Blanco).ToList()
+        Dim ini = toks.FindIndex(Function(x) x.Es("SELECT"))
+        If ini < 0 Then Return Nothing
+        Dim items As New List(Of List(Of Tok)) From {New List(Of Tok)}
+        Dim nivel = 0
+        For Each k In toks.Skip(ini + 1)
+            If k.Texto = "(" Then nivel += 1
+            If k.Texto = ")" Then nivel -= 1
+            If nivel < 0 OrElse (nivel = 0 AndAlso k.Es("FROM")) Then Exit For
+            If nivel = 0 AndAlso k.Texto = "," Then items.Add(New List(Of Tok)) Else items.Last().Add(k)
+        Next
+        ' SQLite names a column by its alias, else by the expression's text.
+        Dim expr = items.FirstOrDefault(Function(e) e.Count > 2 AndAlso e(e.Count - 2).Es("AS") AndAlso e.Last().Texto.Trim("["c, "]"c, """"c).Equals(columna, StringComparison.OrdinalIgnoreCase))
+        If expr IsNot Nothing Then
+            expr = expr.Take(expr.Count - 2).ToList()
+        Else
+            expr = items.FirstOrDefault(Function(e) String.Concat(e.Select(Function(x) x.Texto)) = columna.Replace(" ", ""))
+            If expr Is Nothing Then Return Nothing
+        End If
+        Dim tipos As New List(Of String)
+        For j = 0 To expr.Count - 1
+            Dim k = expr(j)
+            If k.EsCadena OrElse k.Texto = "||" OrElse k.Es("TEXT") Then Return Nothing
+            If j + 1 < expr.Count AndAlso expr(j + 1).Texto = "(" Then
+                If Not FuncionesNumericas.Any(Function(f) k.Es(f)) Then Return Nothing
+            ElseIf k.EsNombre AndAlso Declarados.ContainsKey(k.Texto.Trim("["c, "]"c, """"c)) Then
+                tipos.AddRange(Declarados(k.Texto.Trim("["c, "]"c, """"c)))
+            End If
+        Next
+        If tipos.Count = 0 OrElse tipos.Any(Function(x) Not Numericos.Contains(x.Split("_"c)(0))) Then Return Nothing
+        Dim decimales = tipos.Where(Function(x) {"DECIMAL", "NUMERIC", "MONEY", "SMALLMONEY"}.Contains(x.Split("_"c)(0))).ToList()
+        If decimales.Any() Then Return "DECIMAL_38_" & decimales.Max(Function(x) If(x.Contains("MONEY"), 4, If(x.Split("_"c).Length > 2, CInt(x.Split("_"c)(2)), 0)))
+        If tipos.Any(Function(x) x = "FLOAT" OrElse x = "REAL") Then Return "FLOAT"
+        Return If(tipos.Contains("BIGINT"), "BIGINT", "INT")
+    End Function
 
     ' Storage class added after a T-SQL column type, or Nothing when the word is not a type.
     Private Shared Function TipoColumna(tipo As String) As String

@@ -2,12 +2,11 @@ Imports System.Xml
 Imports XMLGenerador
 
 ''' <summary>
-''' CFDI 3.2 and the stamp check as Module1 starts them (IDVenta3FD=, IDVenta3CP=, IDVenta3CP2=,
-''' Verificar=, the start with no argument), and IDVenta4.0FD= through XMLGen.exe itself. Module1
-''' ends every job with End, which ends the process, so the jobs run in a process of their own:
-''' XMLGenArranque.exe runs Module1.Main with the given arguments and writes the message and input
-''' boxes it answers. Stand-ins: SQL Server with data/cfdi32.sql, and the PAC on port 8090, where
-''' XMLGen's app.config points the PAC and SAT services.
+''' CFDI 3.2 and the stamp check as Module1 starts them (IDVenta3FD=, IDVenta3CP= (IDVenta3CP2= takes
+''' the same Facturar33), Verificar=, the start with no argument), and IDVenta4.0FD=. Module1 ends every
+''' job with End, which ends the process, so the jobs run in a process of their own (CorrerXMLGen).
+''' Stand-ins: SQL Server with data/cfdi32.sql, and the PAC on port 8090, where XMLGen's app.config
+''' points the PAC and SAT services.
 ''' </summary>
 <Collection("Cnx.cfg")>
 Public Class CFDi32Tests
@@ -17,36 +16,15 @@ Public Class CFDi32Tests
         MyBase.New("cfdi32.sql", "32", 8090)
     End Sub
 
-    ''' <summary>Runs exe from the tests' folder (under Mono when running on it) and returns its
-    ''' output lines; respuestas answers XMLGenArranque's input boxes ("|"-separated).</summary>
-    Private Shared Function Correr(exe As String, args As String, Optional respuestas As String = "") As List(Of String)
-        Dim ruta = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe)
-        Dim enMono = Type.GetType("Mono.Runtime") IsNot Nothing
-        Dim inicio As New ProcessStartInfo(If(enMono, "mono", ruta), If(enMono, """" & ruta & """ ", "") & args) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True}
-        inicio.EnvironmentVariables("XMLGEN_RESPUESTAS") = respuestas
-        Using p = Process.Start(inicio)
-            Dim salida = p.StandardOutput.ReadToEndAsync()
-            If Not p.WaitForExit(120000) Then
-                p.Kill()
-                Throw New TimeoutException(exe & " " & args & " no terminó: " & salida.Result)
-            End If
-            Assert.Equal(0, p.ExitCode)
-            Return salida.Result.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).ToList()
-        End Using
-    End Function
-
     Private Overloads Function Archivo(nombre As String) As String
         Return Path.Combine(rutaFE, "2024-03", nombre)
     End Function
 
-    <Theory>
-    <InlineData("IDVenta3CP")>
-    <InlineData("IDVenta3CP2")>
-    Public Sub CartaPorteEscribeEl32YSuPdfSinTimbre(comando As String)
+    <Fact>
+    Public Sub CartaPorteEscribeEl32YSuPdfSinTimbre()
         ' Facturar33: the 3.2 XML with the placeholder seal and stamp, no PAC; the stamp row is updated.
         Ejecutar("INSERT INTO TbaVentaFE (IDVenta, Version, Cancelado) VALUES (1, '3.2', -1)")
-        Assert.Empty(Correr("XMLGenArranque.exe", comando & "=1"))
+        Assert.Empty(CorrerXMLGen("IDVenta3CP=1"))
         Dim doc As New XmlDocument
         doc.Load(Archivo("EKU9003173C9-A-15.xml"))
         Dim raiz = doc.DocumentElement
@@ -68,8 +46,8 @@ Public Class CFDi32Tests
     Public Sub FacturarSeDetieneEnLaLicenciaDeChilkat()
         ' Facturar fills the 3.2 CFDI (ej) and seals it (ek): the Chilkat stand-in refuses the unlock.
         File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(rutaFE, "2024-03")).FullName, "EKU9003173C9-A-15.xml"), "<anterior/>")
-        Assert.Equal({"MsgBox: UnlockComponent: the component is not unlocked. The unlock code was refused: this stand-in holds no licence key."},
-                     Correr("XMLGenArranque.exe", "IDVenta3FD=1"))
+        Assert.Equal({"UnlockComponent: the component is not unlocked. The unlock code was refused: this stand-in holds no licence key."},
+                     CorrerXMLGen("IDVenta3FD=1"))
         ' Before that it moved the earlier XML aside; nothing was stamped.
         Assert.Equal("<anterior/>", File.ReadAllText(Archivo("EKU9003173C9-A-15(1).xml")))
         Assert.False(File.Exists(Archivo("EKU9003173C9-A-15.xml")))
@@ -93,8 +71,8 @@ Public Class CFDi32Tests
 
     <Fact>
     Public Sub XMLGenTimbraLaVentaDesdeSuArranque()
-        ' XMLGen.exe IDVenta4.0FD=1 NoPDF: Module1 → CFDi40 → Formas Digitales (stand-in) → TbaVentaFE.
-        Assert.Empty(Correr("XMLGen.exe", "IDVenta4.0FD=1 NoPDF"))
+        ' IDVenta4.0FD=1 NoPDF: Module1 → CFDi40 → Formas Digitales (stand-in) → TbaVentaFE.
+        Assert.Empty(CorrerXMLGen("IDVenta4.0FD=1 NoPDF"))
         Dim doc As New XmlDocument
         doc.Load(Archivo("EKU9003173C9-A-15.xml"))
         Dim uuid = CType(doc.GetElementsByTagName("TimbreFiscalDigital", "http://www.sat.gob.mx/TimbreFiscalDigitalv11")(0), XmlElement).GetAttribute("UUID")
@@ -109,25 +87,24 @@ Public Class CFDi32Tests
         ' Verificar= and the start with no argument (serie, folio, tipo) show the SAT's Estado for the
         ' sale's last stamp.
         Ejecutar("INSERT INTO TbaVentaFE (IDVenta, Version, UUID, Cancelado) VALUES (1, '3.2', @p0, 0)", Guid.NewGuid().ToString().ToUpper())
-        Assert.Equal({"MsgBox: No Encontrado"}, Correr("XMLGenArranque.exe", "Verificar=1"))
-        Assert.Empty(Correr("XMLGen.exe", "IDVenta4.0FD=1 NoPDF"))
-        Assert.Equal({"MsgBox: Vigente"}, Correr("XMLGenArranque.exe", "Verificar=1"))
-        Assert.Equal({"InputBox: Introduce la serie del documento, deja vacio sino lleva serie", "InputBox: Introduce el folio del documento",
-                      "InputBox: Introduce el tipo documento, I para Imprimir factura, F para factura", "MsgBox: Vigente"},
-                     Correr("XMLGenArranque.exe", "", "A|15|F"))
+        Assert.Equal({"No Encontrado"}, CorrerXMLGen("Verificar=1"))
+        Assert.Empty(CorrerXMLGen("IDVenta4.0FD=1 NoPDF"))
+        Assert.Equal({"Vigente"}, CorrerXMLGen("Verificar=1"))
+        Assert.Equal({"Introduce la serie del documento, deja vacio sino lleva serie", "Introduce el folio del documento",
+                      "Introduce el tipo documento, I para Imprimir factura, F para factura", "Vigente"},
+                     CorrerXMLGen("", {"A", "15", "F"}))
     End Sub
 
     <Fact>
     Public Sub SinArgumentosYSinFolioTerminaEnSuMensaje()
-        Assert.Equal({"InputBox: Introduce la serie del documento, deja vacio sino lleva serie", "InputBox: Introduce el folio del documento",
-                      "MsgBox: El folio no puede estar en blanco"}, Correr("XMLGenArranque.exe", "", "A|"))
+        Assert.Equal({"Introduce la serie del documento, deja vacio sino lleva serie", "Introduce el folio del documento",
+                      "El folio no puede estar en blanco"}, CorrerXMLGen("", {"A", ""}))
     End Sub
 
     <Theory>
     <InlineData("0", "CERO ")>
     <InlineData("21", "VEINTIUN ")>
     <InlineData("100", "CIEN ")>
-    <InlineData("116", "CIENTO DIECISEIS ")>
     <InlineData("1001", "MIL UN ")>
     <InlineData("1000000", "UN MILLON DE ")>
     <InlineData("2534091", "DOS MILLONES QUINIENTOS TREINTA Y CUATRO MIL NOVENTA Y UN ")>

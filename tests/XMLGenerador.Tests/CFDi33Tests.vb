@@ -1,4 +1,3 @@
-Imports System.Data
 Imports System.Xml
 Imports XMLGenerador
 
@@ -38,16 +37,14 @@ Public Class CFDi33Tests
                               End Sub))
     End Sub
 
-    <Theory>
-    <InlineData(1)>
-    <InlineData(4)>
-    <InlineData(5)>
-    Public Sub VentaSeTimbraConElPACDeLaEmpresa(pac As Integer)
-        ' IDVenta3.3FD= / SW= / SF= (and IDVenta3=): the PAC is tbaSistema.PACTimbrar.
-        Ejecutar("UPDATE tbaSistema SET PACTimbrar=@p0", pac)
+    <Fact>
+    Public Sub VentaSeTimbraConElUsoDelCliente()
+        ' IDVenta3.3FD= / SW= / SF= (and IDVenta3=): stamped by the PAC of tbaSistema.PACTimbrar (the
+        ' three PACs of the shared Timbrar are in CFDi40Tests); the receiver's UsoCFDI is the customer's.
+        Ejecutar("UPDATE TbaCliente SET UsoCFDI='G01'")
         Facturar(1, "0", False)
         Dim raiz = Verificar(Archivo("2024-03", "EKU9003173C9-A-15.xml"), "IDVenta", 1).DocumentElement
-        Assert.Equal({"A", "15", "I", "PUE", "01", "201.00", "233.16", "G03"},
+        Assert.Equal({"A", "15", "I", "PUE", "01", "201.00", "233.16", "G01"},
                      {"Serie", "Folio", "TipoDeComprobante", "MetodoPago", "FormaPago", "SubTotal", "Total"}.Select(Function(a) raiz.GetAttribute(a)).
                      Concat({CType(raiz("Receptor", raiz.NamespaceURI), XmlElement).GetAttribute("UsoCFDI")}))
         Assert.Equal("32.16", CType(raiz("Impuestos", raiz.NamespaceURI), XmlElement).GetAttribute("TotalImpuestosTrasladados"))
@@ -62,14 +59,6 @@ Public Class CFDi33Tests
         Dim ns As New XmlNamespaceManager(doc.NameTable)
         ns.AddNamespace("cp", "http://www.sat.gob.mx/CartaPorte20")
         Assert.Equal(2, doc.SelectNodes("//cp:Mercancia", ns).Count)
-    End Sub
-
-    <Fact>
-    Public Sub FormaPUsaElServicioDePruebas()
-        ' IDVenta3.3FDP= NoPDF: generarxmlpenles goes to the PAC's test service only.
-        Configurar("http://127.0.0.1:1", urlPac)
-        Assert.Empty(Mensajes(Sub() Call New CFDi33(1, 0, False).generarxmlpenles("1", False, False)))
-        Verificar(Archivo("2024-03", "EKU9003173C9-A-15.xml"), "IDVenta", 1, conPdf:=False)
     End Sub
 
     <Fact>
@@ -125,19 +114,12 @@ Public Class CFDi33Tests
 
     <Fact>
     Public Sub XMLDeUnPeriodoRegeneraCadaVentaSeleccionada()
-        ' XML <from> <to> <tipo>: Module1 selects the sales and calls New CFDi33(id, 1, False).generarXML() on each.
+        ' XML <from> <to> <tipo>: Module1 selects the period's sales and regenerates each one's XML.
         Facturar(1, "1", True)
         Facturar(2, "1", False)
         Dim rutas = {Archivo("2024-03", "EKU9003173C9-A-15.xml"), Archivo("2024-04", "EKU9003173C9-B-20.xml")}
         Array.ForEach(rutas, AddressOf File.Delete)
-        Dim ventas = Consultar("Select idventa from tbaventa where (fecha between @p0 and @p1) and (tipodoc=@p2) and (afecto=-1)", "2024-01-01", "2024-12-31", "F")
-        Assert.Equal(2, ventas.Rows.Count)
-        Assert.Empty(Mensajes(Sub()
-                                  For Each v As DataRow In ventas.Rows
-                                      Dim generaXML = New CFDi33(CDbl(v("idventa").ToString), 1, False)
-                                      generaXML.generarXML()
-                                  Next
-                              End Sub))
+        Assert.Empty(CorrerXMLGen("XML 2024-01-01 2024-12-31 F"))
         Verificar(rutas(0), "IDVenta", 1, conPdf:=False)
         Verificar(rutas(1), "IDVenta", 2, conPdf:=False)
     End Sub

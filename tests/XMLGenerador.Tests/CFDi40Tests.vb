@@ -5,14 +5,15 @@ Imports XMLGenerador
 ''' <summary>
 ''' CFDI 4.0 as Module1 calls CFDi40 (IDVenta4.0FD=, ...SW=, ...SF=, their P and CP forms,
 ''' IDCobranza40=, IDVenta4C=), against the SQL Server and PAC stand-ins started here with
-''' data/cfdi40.sql and the test CSD data/csd.cer + data/csd.key.
+''' data/cfdi40.sql and the test CSD data/csd.cer + data/csd.key; the PAC on port 8090, where
+''' XMLGen's app.config points it for the job run from XMLGen's start.
 ''' </summary>
 <Collection("Cnx.cfg")>
 Public Class CFDi40Tests
     Inherits PruebasCFDi
 
     Public Sub New()
-        MyBase.New("cfdi40.sql", "40")
+        MyBase.New("cfdi40.sql", "40", 8090)
     End Sub
 
     ''' <summary>The stamped XML: its seal verifies against the CSD with the cadena original of
@@ -89,16 +90,17 @@ Public Class CFDi40Tests
 
     <Fact>
     Public Sub PagoLlevaPagos20ConElDocumentoPagado()
-        ' IDCobranza40=: New CFDi40(0, id, False).generarxml("-1", True, False), after the invoice paid.
+        ' IDCobranza40= from XMLGen's start, after the invoice paid (its own process: the PDF printer
+        ' keeps the pages of the jobs before it in a process).
         Facturar(2, "1", False)
         Dim uuidFactura = Consultar("SELECT UUID FROM TbaVentaFE WHERE IDVenta=2").Rows(0)(0)
-        Assert.Empty(Mensajes(Sub()
-                                  Dim generaXML = New CFDi40(0, 1, False)
-                                  generaXML.generarxml("-1", True, False)
-                              End Sub))
+        Assert.Empty(CorrerXMLGen("IDCobranza40=1"))
         ' The name CorreoPagoCliente looks for: month of the payment, the document paid, -P-IDCobranza.
         Dim doc = Verificar(Archivo("2024-05", "EKU9003173C9-B-20-P-1.xml"), "IDCobranza", 1)
         Assert.Equal("P", doc.DocumentElement.GetAttribute("TipoDeComprobante"))
+        ' The PDF shows the amount paid by the payment's form.
+        Dim pdf = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Archivo("2024-05", "EKU9003173C9-B-20-P-1.pdf")))
+        Assert.Matches("\(Tipo de cambio\)[^(]*\(1\.00\)[^(]*\(Importe\)[^(]*\(580\.00\)", pdf)
         Dim ns As New XmlNamespaceManager(doc.NameTable)
         ns.AddNamespace("pago20", "http://www.sat.gob.mx/Pagos20")
         Dim pago = CType(doc.SelectSingleNode("//pago20:Pago", ns), XmlElement)

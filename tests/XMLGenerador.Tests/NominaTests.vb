@@ -35,10 +35,8 @@ Public Class NominaTests
 
     <Fact>
     Public Sub NominaInexistenteLlegaAlMensajeDeModule1()
-        ' The constructor throws; Module1's Catch shows "Error al generar el sello digital version 3"
-        ' with this exception's message.
-        Dim ex = Assert.Throws(Of Exception)(Sub() Mensajes(Sub() GC.KeepAlive(New INomina(99, 1))))
-        Assert.IsType(Of IndexOutOfRangeException)(ex.InnerException)
+        ' The constructor finds no payroll row; Module1's Catch shows the exception's message.
+        Assert.Equal({"Error al generar el sello digital version 3" & vbLf & "There is no row at position 0."}, CorrerXMLGen("Nomina=99"))
         Assert.False(Directory.Exists(rutaFE))
     End Sub
 End Class

@@ -6,8 +6,8 @@ Imports XMLGenerador
 
 ''' <summary>
 ''' Shared by the CFDI test classes: the SQL Server stand-in with data/&lt;datos&gt;, Cnx.cfg, RutaFE and
-''' the test CSD in tbaSistema, and the PAC stand-in with its store folder; on a free port, to which
-''' XMLGen's settings are pointed, unless puertoPac names the port.
+''' the test CSD in tbaSistema, and the PAC stand-in with its store folder; on a free port unless
+''' puertoPac names the port, and XMLGen's settings in this process pointed at it.
 ''' </summary>
 Public MustInherit Class PruebasCFDi
     Implements IDisposable
@@ -29,7 +29,7 @@ Public MustInherit Class PruebasCFDi
         pac = Iniciar("PAC.exe", "--port " & puertoPac & " --store """ & almacen & """")
         urlPac = "http://127.0.0.1:" & puertoPac
         ' What app.config gives the program, with the stand-in's port.
-        If libre Then Configurar(urlPac, urlPac)
+        Configurar(urlPac, urlPac)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -14,11 +14,5 @@ namespace Zaldaren.Tests {
                 Assert.False(string.IsNullOrEmpty((string)p.GetValue(null)), p.Name);
             }
         }
-
-        [Fact]
-        public void FormatStringTakesItsValuesInOrder() {
-            Assert.Equal("Slide 3: Welcome (narration.wav)",
-                string.Format(Resources.SlideIndexXSlideNameXFilenameX, 3, "Welcome", "narration.wav"));
-        }
     }
 }

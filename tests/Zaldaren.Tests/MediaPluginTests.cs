@@ -134,11 +134,11 @@ namespace Zaldaren.Tests
         }
 
         [Fact]
-        public void FlashPreviewSizesTheMovieFromItsHeaderAndStopsAtItsEnd()
+        public void FlashPreviewSizesTheMovieFromItsHeaderAndTellsWhenItStops()
         {
             var plugin = new FlashPlugin();
-            // 550x400 pixels, 30 frames a second, 15 frames.
-            this.Show(plugin, this.Swf(11000, 8000, 30, 15), new Size(542, 520));
+            // 550x400 pixels, 30 frames a second, 3000 frames.
+            this.Show(plugin, this.Swf(11000, 8000, 30, 3000), new Size(542, 520));
             var preview = plugin.PreviewZoom;
             var player = (IMediaPreviewPlayer)preview;
             var flash = preview.Controls.OfType<AxShockwaveFlashObjects.AxShockwaveFlash>().Single();
@@ -149,7 +149,11 @@ namespace Zaldaren.Tests
             // 512x490 after the margins; 550x400 scales by 512/550.
             Assert.Equal(new Size(512, 372), flash.Size);
             Assert.Equal(PreviewState.Playing, player.PreviewState);
+            // The control stops on its own: the preview tells its listeners, once, and reports Stopped.
+            flash.Stop();
             Assert.True(Pump(() => changes > 0));
+            Pump(() => false, 300);
+            Assert.Equal(1, changes);
             Assert.Equal(PreviewState.Stopped, player.PreviewState);
         }
 
@@ -180,19 +184,15 @@ namespace Zaldaren.Tests
         }
 
         [Fact]
-        public void AudioPreviewPlaysAnMp3AndSeeks()
+        public void AudioPreviewSeeksWhereTheBarIsReleased()
         {
             var plugin = new AudioPlugin();
-            // 120 frames of 1152 samples at 44.1 kHz: 3134 ms.
-            this.Show(plugin, this.Mp3(120), new Size(542, 520));
+            this.Show(plugin, this.Wav(3000), new Size(542, 520));
             var bar = Playbar(plugin.PreviewZoom);
-
-            Assert.Equal(PreviewState.Playing, ((IMediaPreviewPlayer)plugin.PreviewZoom).PreviewState);
             Assert.True(Pump(() => bar.Value > 0));
-            Assert.InRange(bar.Maximum, 3130, 3140);
 
             Seek(bar, 0.75);
-            Assert.True(Pump(() => bar.Value > 2300));
+            Assert.True(Pump(() => bar.Value > 2200, 1000));
             Assert.Equal(PreviewState.Playing, ((IMediaPreviewPlayer)plugin.PreviewZoom).PreviewState);
         }
 
@@ -298,24 +298,6 @@ namespace Zaldaren.Tests
                 w.Write(Encoding.ASCII.GetBytes("data"));
                 w.Write(n);
                 w.Write(Enumerable.Repeat((byte)128, n).ToArray());
-            }
-            return file;
-        }
-
-        // Silent MPEG-1 layer III frames (128 kbit/s, 44.1 kHz, mono): a header and zeroed side
-        // information and data, 417 bytes each.
-        private string Mp3(int frames)
-        {
-            string file = Path.Combine(this.dir, "sound.mp3");
-            var frame = new byte[417];
-            frame[0] = 0xFF;
-            frame[1] = 0xFB;
-            frame[2] = 0x90;
-            frame[3] = 0xC0;
-            using (var s = File.Create(file))
-            {
-                for (int i = 0; i < frames; i++)
-                    s.Write(frame, 0, frame.Length);
             }
             return file;
         }

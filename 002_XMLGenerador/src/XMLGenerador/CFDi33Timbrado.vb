@@ -110,7 +110,7 @@ Partial Public Class CFDi33
             .Fecha = Now.ToString("yyyy-MM-ddTHH:mm:ss"), .TipoDeComprobante = tipo, .LugarExpedicion = Texto(emisor("CP")),
             .Emisor = New cfdv33.ComprobanteEmisor With {.Rfc = Texto(emisor("RFC")), .Nombre = Texto(emisor("Empresa")), .RegimenFiscal = Texto(emisor("RegimenFiscal"))},
             .Receptor = New cfdv33.ComprobanteReceptor With {.Rfc = Texto(venta("RFC"), "XAXX010101000"), .Nombre = Texto(venta("Nombre")),
-                .UsoCFDI = If(tipo = "P", "P01", "G03")}}
+                .UsoCFDI = If(tipo = "P", "P01", Texto(venta("UsoCFDI"), "G03"))}}
     End Function
 
     Private Function ComprobanteVenta(ByVal cartaPorte As Boolean) As cfdv33.Comprobante

@@ -147,7 +147,7 @@ Partial Public Class CFDi40
             If Texto(f("Serie")) IsNot Nothing Then docto.SetAttribute("Serie", Texto(f("Serie")))
             Dim atributos() As String = {"Folio", f("NoDoc").ToString, "MonedaDR", "MXN", "EquivalenciaDR", "1", "NumParcialidad", f("Parcialidad").ToString,
                 "ImpSaldoAnt", Importe(total - antes), "ImpPagado", Importe(pagado), "ImpSaldoInsoluto", Importe(total - antes - pagado), "ObjetoImpDR", "02"}
-            For i = 0 To atributos.Length - 2 Step 2
+            For i As Integer = 0 To atributos.Length - 2 Step 2
                 docto.SetAttribute(atributos(i), atributos(i + 1))
             Next
             Nodo(Nodo(Nodo(docto, "pago20:ImpuestosDR", ns), "pago20:TrasladosDR", ns), "pago20:TrasladoDR", ns, "BaseDR", Importe(base), "ImpuestoDR", "002", "TipoFactorDR", "Tasa",

@@ -225,7 +225,7 @@ Public MustInherit Class CFDiBase
     ''' name/value pairs; a Nothing value leaves its attribute out.</summary>
     Protected Shared Function Nodo(ByVal padre As XmlNode, ByVal nombre As String, ByVal ns As String, ByVal ParamArray atributos() As String) As XmlElement
         Dim e = If(TypeOf padre Is XmlDocument, CType(padre, XmlDocument), padre.OwnerDocument).CreateElement(nombre, ns)
-        For i = 0 To atributos.Length - 2 Step 2
+        For i As Integer = 0 To atributos.Length - 2 Step 2
             If atributos(i + 1) IsNot Nothing Then e.SetAttribute(atributos(i), atributos(i + 1))
         Next
         padre.AppendChild(e)
