@@ -26,8 +26,10 @@ Friend Module Soporte
         Return p
     End Function
 
-    ''' <summary>The SQL Server stand-in on a free port with the schema and data/&lt;datos&gt;.</summary>
+    ''' <summary>The SQL Server stand-in on a free port with the schema and data/&lt;datos&gt;. The pooled
+    ''' connections go first: one to an earlier stand-in on the same port would read from a closed socket.</summary>
     Function IniciarSqlServer(datos As String, ByRef puerto As Integer) As Process
+        SqlConnection.ClearAllPools()
         Dim linea As String = Nothing
         Dim p = Iniciar("SqlServer.exe", "--port 0 """ & Dato(datos) & """", linea)
         ' First line: "Escuchando en 127.0.0.1:<port>".
