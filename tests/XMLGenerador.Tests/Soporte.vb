@@ -145,6 +145,8 @@ Friend Module Soporte
                 p.Kill()
                 Throw New TimeoutException("XMLGen " & args & " no terminó en " & segundos & " s: " & salida.Result)
             End If
+            ' XMLGenArranque ends with 1 when Module1.Main throws.
+            Assert.True(p.ExitCode = 0, "XMLGen " & args & " terminó con " & p.ExitCode & ": " & salida.Result)
             ' "MsgBox: <text>" / "InputBox: <prompt>", line breaks as \n and "\" as \\.
             Return (From linea In salida.Result.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
                     Let caja = Text.RegularExpressions.Regex.Match(linea, "^(?:MsgBox|InputBox): (.*)$")
