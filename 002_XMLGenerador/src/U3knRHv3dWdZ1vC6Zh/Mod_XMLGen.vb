@@ -133,7 +133,7 @@ Namespace U3knRHv3dWdZ1vC6Zh
 
                 Case Cadenas.Obtener(75032)
                     Try
-                        If My.Application.CommandLineArgs.Count > 2 Then
+                        If My.Application.CommandLineArgs.Count > 3 Then
                             Dim arg1 As String = My.Application.CommandLineArgs(1)
                             Dim arg2 As String = My.Application.CommandLineArgs(2)
                             Dim arg3 As String = My.Application.CommandLineArgs(3)
@@ -186,6 +186,7 @@ Namespace U3knRHv3dWdZ1vC6Zh
                                     MsgBox(Cadenas.Obtener(75308), MsgBoxStyle.Exclamation, Cadenas.Obtener(75388))
                                 End If
                             Catch ex As Exception
+                                Throw
                             End Try
                         End If
                     Catch ex As Exception
@@ -646,6 +647,7 @@ Namespace U3knRHv3dWdZ1vC6Zh
                         End Using
                         MsgBox(respuestaIP(1), MsgBoxStyle.Exclamation, Cadenas.Obtener(74996))
                     Catch ex As Exception
+                        MsgBox(ex.Message)
                     End Try
 
                 Case Cadenas.Obtener(77506)
@@ -705,7 +707,7 @@ Namespace U3knRHv3dWdZ1vC6Zh
                             Dim contenido As String = respuesta.Content
                             Dim json As JObject = JObject.Parse(contenido)
                             If CType(json(Cadenas.Obtener(79208)), Boolean?) Then
-                                For Each elemento As JToken In json(Cadenas.Obtener(79226))
+                                For Each elemento As JToken In {json(Cadenas.Obtener(79226))}
                                     Dim token As String = json(Cadenas.Obtener(79226))(Cadenas.Obtener(79238)).ToString()
                                     clienteRest = New RestClient(Cadenas.Obtener(78898))
                                     solicitud = New RestRequest(Cadenas.Obtener(79256), Method.POST)
@@ -978,6 +980,7 @@ Namespace U3knRHv3dWdZ1vC6Zh
                             MsgBox(Cadenas.Obtener(75612) & My.Application.CommandLineArgs(0) & Cadenas.Obtener(75662), MsgBoxStyle.Exclamation, Cadenas.Obtener(75388))
                         End If
                     Catch ex As Exception
+                        MsgBox(ex.Message)
                     End Try
 
                 Case Cadenas.Obtener(86238)
