@@ -35,6 +35,7 @@ Module XMLGen
     Dim brush As New Root.Reports.BrushProp(report, Color.White)
     Dim pen As New Root.Reports.PenProp(report, 0.2, Color.Gray)
     Dim logo As FileStream
+    Dim qr As FileStream
     Dim finpgal As Integer 'Indica que renglones le estan quedando por dibujar en la hoja para indicarle que continue en otra
     Dim contHojas As Integer = 0
     Dim pagina As Integer = 0
@@ -56,9 +57,22 @@ Module XMLGen
                 enXml = True
             End If
             archivo = ruta
-            ' sr2 is module-level and only appended to, so its full contents are printed as the
+            ' sr2 is module-level and cleared here, so only this call's text is printed as the
             ' original chain.
+            sr2.Length = 0
             sr2.Append(adventencias)
+            pagina = 0
+            contHojas = 0
+            report = New Root.Reports.Report(New Root.Reports.PdfFormatter)
+            defFont = New Root.Reports.FontDef(report, Root.Reports.FontDef.StandardFont.Helvetica)
+            fontCabeza = New Root.Reports.FontPropMM(defFont, 2.0, Color.Black)
+            font3 = New Root.Reports.FontPropMM(defFont, 2.0, Color.Black)
+            font2 = New Root.Reports.FontPropMM(defFont, 2.0, Color.DarkBlue)
+            fontrojo = New Root.Reports.FontPropMM(defFont, 2.0, Color.Red)
+            font4 = New Root.Reports.FontPropMM(defFont, 1.0, Color.Black)
+            font5 = New Root.Reports.FontPropMM(defFont, 1.5, Color.Black)
+            brush = New Root.Reports.BrushProp(report, Color.White)
+            pen = New Root.Reports.PenProp(report, 0.2, Color.Gray)
             sw = New StreamReader(archivo)
             tfd = timbre
 
@@ -79,6 +93,10 @@ Module XMLGen
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If sw IsNot Nothing Then
+                sw.Close()
+            End If
         End Try
 
         'DIRECTORIO DEL LOGO
@@ -115,7 +133,7 @@ Module XMLGen
 
         Catch ex As Exception
             ' Any failure leaves logo as Nothing, and the pages are still produced without it.
-            MsgBox("No se encontro el archivo 'logo.jpg'", MsgBoxStyle.Information, MsgBoxStyle.OkOnly)
+            MsgBox("No se encontro el archivo 'logo.jpg'", MsgBoxStyle.Information Or MsgBoxStyle.OkOnly)
 
         End Try
 
@@ -128,11 +146,12 @@ Module XMLGen
             Dim nCadenaOriginal As Integer = 0
             Dim scadenaOrginal As String = sr2.ToString
             ' Page count for the item list is a ceiling of rows over 35 per page, e.g. 70 items
-            ' give 2 pages and 71 give 3; the result is the N printed as "Pág. n de N".
+            ' give 2 pages and 71 give 3; it is the item part of the N printed as "Pág. n de N".
             paginas = factura.Conceptos.Length \ 35
             If (ds.Tables("Conceptos").Rows.Count() Mod 35) > 0 Then
                 paginas += 1
             End If
+            Dim paginasDetalle As Integer = paginas
             'DETERMINANDO PAGINAS OBTENIDAS POR CADENA ORIGINAL Y XML
             nCadenaOriginal = scadenaOrginal.Length \ 90
 
@@ -150,6 +169,13 @@ Module XMLGen
             ' Highest slot index, used by AddCadOriginalYDigital as the starting point when it
             ' needs extra pages for the chain.
             sumatotales = paginas + 1
+            ' The printed total adds only the pages the chain needs past the 15 lines that fit
+            ' on the last item page.
+            Dim lineasCadena As Integer = (scadenaOrginal.Length + 89) \ 90
+            paginas = paginasDetalle
+            If lineasCadena > 15 Then
+                paginas += 1 + (lineasCadena - 1) \ 38
+            End If
 
 
             'CREAR CABECERA - DETALLE
@@ -175,6 +201,15 @@ Module XMLGen
 
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
+        Finally
+            If logo IsNot Nothing Then
+                logo.Close()
+                logo = Nothing
+            End If
+            If qr IsNot Nothing Then
+                qr.Close()
+                qr = Nothing
+            End If
         End Try
     End Sub
 
@@ -230,12 +265,12 @@ Module XMLGen
             End If
             renglon += 1
             nFilas += 1
-            ' When this exit fires, espaPartida keeps its value from the previous item, so the
-            ' drawing loop below stops at the item before the one that filled the page.
+            ' espaPartida is the index of the last item measured, so the drawing loop below
+            ' draws every item counted in the box, including the one that filled the page.
+            espaPartida = renglon - contHojas - 1
             If nRenglones >= 40 Then
                 Exit While
             End If
-            espaPartida = nFilas
 
         End While
 
@@ -493,14 +528,14 @@ Module XMLGen
                 Dim fileSS As String
                 pos = InStrRev(archivo, ".")
                 fileSS = Left(archivo, pos)
-                ' Reuses the logo variable for the QR stream; any failure opening or placing it is
+                ' Opens the QR image in its own stream; any failure opening or placing it is
                 ' ignored and the PDF is still saved.
-                logo = New FileStream(fileSS + "jpg", FileMode.Open)
+                qr = New FileStream(fileSS + "jpg", FileMode.Open)
 
                 If (pasodato = 0) Then
-                    pages(pagina).AddRightMM(196, 69 + renglones, New RepImageMM(logo, 32, 32))
+                    pages(pagina).AddRightMM(196, 69 + renglones, New RepImageMM(qr, 32, 32))
                 Else
-                    pages(pagina).AddRightMM(196, 69 + renglones, New RepImageMM(logo, 32, 32))
+                    pages(pagina).AddRightMM(196, 69 + renglones, New RepImageMM(qr, 32, 32))
                 End If
             Catch ex As Exception
             End Try
@@ -663,9 +698,8 @@ Module XMLGen
             If factura.Impuestos.totalImpuestosRetenidos <> 0 Then
                 If factura.Impuestos.Retenciones Is Nothing = False Then
                     pages(pagina).AddRightMM(178, contadornfilas, New RepString(font3, "Retenciones:"))
-                    ' Only the first retention entry's amount is printed, although the label
-                    ' appears whenever the retained total is nonzero.
-                    pages(pagina).AddRightMM(199, contadornfilas, New RepString(font3, Format(CDec(factura.Impuestos.Retenciones(0).importe), "standard")))
+                    ' The retained total is printed whenever it is nonzero.
+                    pages(pagina).AddRightMM(199, contadornfilas, New RepString(font3, Format(CDec(factura.Impuestos.totalImpuestosRetenidos), "standard")))
                     contadornfilas = contadornfilas + 4
                 End If
 
@@ -718,7 +752,7 @@ Module XMLGen
         ContP = Left(Format(CDec(ds.Tables("Venta").Rows(0)("Total")), "standard").ToString(), Format(CDec(ds.Tables("Venta").Rows(0)("Total")), "standard").ToString().Length() - 3)
         Dim latotal As String = letras.ack(Format(CDec(ContP), "############0")) & "PESOS " & Right(Format(ds.Tables("Venta").Rows(0)("Total"), "standard"), 2) & "/100 M.N."
         pages(pagina).AddMM(10, 174 - dr + finpgal, New RepString(font3, (Mid(latotal, 1, 55))))
-        pages(pagina).AddMM(10, 174 - dr + finpgal, New RepString(font3, (Mid(latotal, 56))))
+        pages(pagina).AddMM(10, 178 - dr + finpgal, New RepString(font3, (Mid(latotal, 56))))
         pages(pagina).AddMM(10, 182 - dr + finpgal, New RepString(font3, "EFECTOS FISCALES AL PAGO " & factura.formaDePago.ToString()))
 
 
@@ -786,7 +820,7 @@ Module XMLGen
         If factura.Impuestos.totalImpuestosRetenidos <> 0 Then
             If factura.Impuestos.Retenciones Is Nothing = False Then
                 pages(pagina).AddRightMM(178, contadornfilas, New RepString(font3, "Retenciones:"))
-                pages(pagina).AddRightMM(199, contadornfilas, New RepString(font3, Format(CDec(factura.Impuestos.Retenciones(0).importe), "standard")))
+                pages(pagina).AddRightMM(199, contadornfilas, New RepString(font3, Format(CDec(factura.Impuestos.totalImpuestosRetenidos), "standard")))
                 contadornfilas = contadornfilas + 4
             End If
         End If
@@ -847,8 +881,8 @@ Module XMLGen
         pages(pagina).AddMM(166, 21, New RepString(font2, "Fecha de Expedición")) 'LeYENDA DE FECHA DE EXPEDICION
 
 
-        ' paginas is fixed before drawing starts, so continuation pages added for the chain can
-        ' show a page number above it.
+        ' paginas is fixed before drawing starts and counts the item pages and the chain's
+        ' continuation pages.
         pages(pagina).AddRightMM(164, 21, New RepString(font4, "Pág. " & pagina & " de " & paginas & "."))
 
         'LOGO
@@ -1043,7 +1077,7 @@ Module XMLGen
         pages(pagina).AddMM(9, 85, New RepRectMM(pen, brush, 191, 23))
         ' The receiver name is split at 105 characters across two lines.
         pages(pagina).AddMM(10, 66, New RepString(font3, (Mid(factura.Receptor.nombre.ToString(), 1, 105))))
-        pages(pagina).AddMM(10, 69, New RepString(font3, (Mid(factura.Receptor.nombre.ToString(), 106, factura.Emisor.nombre.ToString().Length()))))
+        pages(pagina).AddMM(10, 69, New RepString(font3, (Mid(factura.Receptor.nombre.ToString(), 106, factura.Receptor.nombre.ToString().Length()))))
 
         pages(pagina).AddMM(10, 72, New RepString(font3, factura.Receptor.rfc.ToString))
 
