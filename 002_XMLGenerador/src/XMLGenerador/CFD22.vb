@@ -78,7 +78,7 @@ Public Class CFD22
             Adaptador.Fill(Datos, "Venta")
 
             ' "top 1" makes the first tbaSistema row the issuer configuration.
-            sSQL = "Select top 1 RFC, Empresa, Calle, NoInt, NoExt, Referencia, Colonia, CP, Municipio, Poblacion, Estado, Pais, IVAxDefecto, Certificado, CertificadoLlavePrivada, CertificadoPassword, RutaFE, eCalle, eNoInt, eNoExt, eReferencia, eColonia, eCP, eMunicipio, ePoblacion, eEstado, ePais, Imp2Nombre, Imp3Nombre, Imp4Nombre, Imp5Nombre, Imp6Nombre, Imp7Nombre,Imp8Nombre,Imp9Nombre, Imp10Nombre, Imp2Porc, Imp3Porc, Imp4Porc, Imp5Porc,regimenfiscal From tbaSistema"
+            sSQL = "Select top 1 RFC, Empresa, Calle, NoInt, NoExt, Referencia, Colonia, CP, Municipio, Poblacion, Estado, Pais, IVAxDefecto, Certificado, CertificadoLlavePrivada, CertificadoPassword, RutaFE, eCalle, eNoInt, eNoExt, eReferencia, eColonia, eCP, eMunicipio, ePoblacion, eEstado, ePais, Imp2Nombre, Imp3Nombre, Imp4Nombre, Imp5Nombre, Imp6Nombre, Imp7Nombre,Imp8Nombre,Imp9Nombre, Imp10Nombre, Imp2Porc, Imp3Porc, Imp4Porc, Imp5Porc, Imp6Porc, Imp7Porc, Imp8Porc, Imp9Porc, Imp10Porc,regimenfiscal From tbaSistema"
             Comando.CommandText = sSQL
             Adaptador.SelectCommand = Comando
             Adaptador.Fill(Datos, "Emisor")
@@ -127,9 +127,9 @@ Public Class CFD22
 
             End Try
         Catch ex As Exception
-            ' This is only a message. The constructor continues, and the path built below still
-            ' reads Datos.
+            ' After the message the application ends, because the path built below reads Datos.
             MsgBox("Error al conectar a la base de datos" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical)
+            End
         End Try
 
         Try
@@ -162,9 +162,9 @@ Public Class CFD22
                 Directory.CreateDirectory(RutaCFD)
             Catch
                 MessageBox.Show("No se pudo crear el directorio donde se van a almacenar el CFDI." & vbLf & RutaCFD, "Crear Directorio", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                ' Application.Exit returns to this code, so construction completes and the caller
-                ' still gets the instance.
+                ' The application ends here, so the caller never gets the instance.
                 Application.Exit()
+                End
             End Try
         End If
     End Sub
@@ -313,7 +313,10 @@ Public Class CFD22
             ' Deserializing replaces the whole object, so the string computed below reflects the
             ' file's contents.
             oComprobante = DirectCast(Serializador.Deserialize(LectorXML), Comprobante)
+            LectorXML.Close()
         Catch ex As Exception
+            If LectorXML IsNot Nothing Then LectorXML.Close()
+            Conexion.Close()
             MsgBox(ex.ToString())
             ' Returns without saving the string and seal.
             Return
@@ -506,8 +509,10 @@ Public Class CFD22
         ' Spaces next to a pipe are dropped, so "| Juan |" becomes "|Juan|".
         sCadena = Replace(sCadena, " |", "|")
         sCadena = Replace(sCadena, "| ", "|")
-        ' This is a single pass, so three spaces become two, not one.
-        sCadena = Replace(sCadena, "  ", " ")
+        ' This repeats until no double space remains, so any run of spaces becomes one.
+        Do While sCadena.Contains("  ")
+            sCadena = Replace(sCadena, "  ", " ")
+        Loop
         sCadena = Replace(sCadena, "'", "")
         ' The closing "||" pairs with the leading "||" added at the start of the method.
         sCadena = sCadena & "||"
@@ -584,7 +589,7 @@ Public Class CFD22
 
         oComprobante.version = "2.2"
 
-        If Not IsDBNull(Datos.Tables("Venta").Rows(0).Item("Serie")) And Datos.Tables("Venta").Rows(0).Item("Serie") <> "" Then oComprobante.serie = CStr(Datos.Tables("Venta").Rows(0).Item("Serie"))
+        If Not IsDBNull(Datos.Tables("Venta").Rows(0).Item("Serie")) AndAlso Datos.Tables("Venta").Rows(0).Item("Serie") <> "" Then oComprobante.serie = CStr(Datos.Tables("Venta").Rows(0).Item("Serie"))
 
         Dim dRetenidos As Double = 0
         Dim dTrasladados As Double = 0
@@ -997,9 +1002,10 @@ Public Class CFD22
             dRetenidos = 0
             dTrasladados = 0
 
-            ' The transferred total is TIVA plus TImpuesto2 through TImpuesto10. If any term fails
-            ' to add, the empty Catch leaves dTrasladados at 0 and no transfer entries are built.
-            Try : dTrasladados = CDbl(Datos.Tables("Venta").Rows(0).Item("TIVA") + Datos.Tables("Venta").Rows(0).Item("TImpuesto2") + Datos.Tables("Venta").Rows(0).Item("TImpuesto3") + Datos.Tables("Venta").Rows(0).Item("TImpuesto4") + Datos.Tables("Venta").Rows(0).Item("TImpuesto5") + Datos.Tables("Venta").Rows(0).Item("TImpuesto6") + Datos.Tables("Venta").Rows(0).Item("TImpuesto7") + Datos.Tables("Venta").Rows(0).Item("TImpuesto8") + Datos.Tables("Venta").Rows(0).Item("TImpuesto9") + Datos.Tables("Venta").Rows(0).Item("TImpuesto10")) : Catch : End Try
+            ' The transferred total is TIVA plus TImpuesto2 through TImpuesto10, with null terms
+            ' counted as zero. If any other term fails to add, the empty Catch leaves dTrasladados
+            ' at 0 and no transfer entries are built.
+            Try : dTrasladados = ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TIVA")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto2")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto3")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto4")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto5")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto6")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto7")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto8")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto9")) + ImporteImpuesto(Datos.Tables("Venta").Rows(0).Item("TImpuesto10")) : Catch : End Try
             ' If this sum fails, dRetenidos stays 0 and no withholding entries are built.
             Try : dRetenidos = CDbl(Val(Datos.Tables("Venta").Rows(0).Item("RetencionIVAImp")) + Val(Datos.Tables("Venta").Rows(0).Item("RetencionISRImp"))) : Catch : End Try
 
@@ -1154,6 +1160,11 @@ Public Class CFD22
         End If
 
     End Sub
+
+    Private Function ImporteImpuesto(ByVal Valor As Object) As Double
+        If IsDBNull(Valor) Then Return 0
+        Return CDbl(Valor)
+    End Function
 
 End Class
 End Namespace
