@@ -33,9 +33,9 @@ Partial Public Class CFDi32
         Buscara(0) = "<" 'Esto será buscado para ser reemplazado
         Buscara(1) = ">"
         Buscara(2) = "'" 'comilla simple
-        Reemplazoa(0) = "&lt"
-        Reemplazoa(1) = "&gt"
-        Reemplazoa(2) = "&apos"
+        Reemplazoa(0) = "&lt;"
+        Reemplazoa(1) = "&gt;"
+        Reemplazoa(2) = "&apos;"
 
         Dim x As Integer
         For x = 0 To 2
@@ -52,7 +52,7 @@ Partial Public Class CFDi32
 
     Public Sub ObtenerCadenaOriginalSAT()
 
-        ' When Serie is null, this folder two levels above the startup path stays as
+        ' This folder two levels above the startup path is the initial value of
         ' RutaCertificado.
         Dim RutaCertificado As String = New IO.DirectoryInfo(Application.StartupPath + "\..\..").FullName
         Dim RutaFacturaE As String = ""
@@ -62,8 +62,7 @@ Partial Public Class CFDi32
         Try
             Try
                 'RUTA FE
-                If Not IsDBNull(dsConfiguracion.Tables("Venta").Rows(0).Item("Serie")) Then
-                    If dsConfiguracion.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+                    If Not IsDBNull(dsConfiguracion.Tables("Venta").Rows(0).Item("Serie")) AndAlso dsConfiguracion.Tables("Venta").Rows(0).Item("Serie") <> "" Then
                         ' dirComprobantes is joined with no separator, so it must already end with
                         ' one. Example: RFC-A-15.xml.
                         RutaCertificado = dirComprobantes & dsConfiguracion.Tables("emisor").Rows(0).Item("rfc") & "-" + dsConfiguracion.Tables("Venta").Rows(0).Item("serie") + "-" + dsConfiguracion.Tables("Venta").Rows(0).Item("NoDoc") & ".xml"
@@ -90,7 +89,6 @@ Partial Public Class CFDi32
                         End If
 
                     End If
-                End If
             Catch
                 ' End stops the whole application, not just this method.
                 MsgBox("error al acceder rutaFE")
@@ -114,7 +112,7 @@ Partial Public Class CFDi32
             'Fin Complemento 
 
             Try
-                ' Any failure in this block is swallowed, and the invoice is still serialized and
+                ' Any failure in this block is passed on, so the invoice is not serialized and
                 ' saved without the stamp element.
                 oComprobante.Complemento = New XMLGenerador.cfdv32E.ComprobanteComplemento
 
@@ -145,6 +143,7 @@ Partial Public Class CFDi32
 
                 oComprobante.Complemento.Any = elementos
             Catch ex As Exception
+                Throw
 
             End Try
 
