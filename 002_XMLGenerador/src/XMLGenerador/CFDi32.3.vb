@@ -36,8 +36,7 @@ Partial Public Class CFDi32
         Try
             Try
 
-                If IsDBNull(DS.Tables("Venta").Rows(0).Item("Serie")) = False Then
-                    If DS.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+                    If IsDBNull(DS.Tables("Venta").Rows(0).Item("Serie")) = False AndAlso DS.Tables("Venta").Rows(0).Item("Serie") <> "" Then
                         rutaReal = rutaCFDi & DS.Tables("emisor").Rows(0).Item("rfc") & "-" + DS.Tables("Venta").Rows(0).Item("serie") + "-" + DS.Tables("Venta").Rows(0).Item("NoDoc") & ".xml"
                         tmpValidacion = rutaReal
                         If File.Exists(rutaReal) = True Then
@@ -56,7 +55,6 @@ Partial Public Class CFDi32
                             System.IO.File.Move(rutaReal, tmpValidacion)
                         End If
                     End If
-                End If
             Catch ex As Exception
                 MsgBox("error al acceder rutaFE")
                 End
@@ -140,7 +138,7 @@ Partial Public Class CFDi32
             timbreFiscal.selloCFD = XmlDoctmp("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloCFD").ToString
             timbreFiscal.selloSAT = XmlDoctmp("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloSAT").ToString
             timbreFiscal.version = XmlDoctmp("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("version").ToString
-            cadenaOriginalTimbre = "||" & timbreFiscal.version.ToString & "|" & timbreFiscal.FechaTimbrado.ToString & "|" & timbreFiscal.selloCFD.ToString & "|" & timbreFiscal.noCertificadoSAT.ToString & "||"
+            cadenaOriginalTimbre = "||" & timbreFiscal.version.ToString & "|" & timbreFiscal.UUID.ToString & "|" & timbreFiscal.FechaTimbrado.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "|" & timbreFiscal.selloCFD.ToString & "|" & timbreFiscal.noCertificadoSAT.ToString & "||"
         Catch ex As Exception
             MsgBox("No se pudo obtener el timbre " & ex.Message)
             End
@@ -157,9 +155,10 @@ Partial Public Class CFDi32
 
             Dim qrcode As New QRCode
             ''Generamos CBB-QR
-            qrcode.createQrcode("?re=" & EscaparXml(DS.Tables("Emisor").Rows(0).Item("RFC")) & "&rr=" & EscaparXml(DS.Tables("Venta").Rows(0).Item("RFC")) & "&tt=" & Format(DS.Tables("Venta").Rows(0).Item("Total"), "#0.000000") & "&id=" & timbreFiscal.UUID.ToString, rutaReal)
+            qrcode.createQrcode("?re=" & EscaparXml(DS.Tables("Emisor").Rows(0).Item("RFC")) & "&rr=" & EscaparXml(DS.Tables("Venta").Rows(0).Item("RFC")) & "&tt=" & Format(DS.Tables("Venta").Rows(0).Item("Total"), "0000000000.000000") & "&id=" & timbreFiscal.UUID.ToString, rutaReal)
 
-        Catch
+        Catch ex As Exception
+            MsgBox("No se pudo generar el código QR " & ex.Message)
         End Try
 
         Dim cadgraba As String = "UPDATE tbaVentaFE SET CadenaOriginal = @CadenaOriginal, SelloDigital = @SelloDigital" & _
@@ -182,6 +181,7 @@ Partial Public Class CFDi32
                     sqlCmd.ExecuteNonQuery()
                 Catch ex As Exception
                     MsgBox(ex.Message.ToString)
+                    Throw
                 End Try
             End Using
 
