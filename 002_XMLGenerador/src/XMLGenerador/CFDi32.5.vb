@@ -53,9 +53,10 @@ Partial Public Class CFDi32
 
         Catch ex As XmlException
             Console.WriteLine(ex.Message)
+            Return ex.Message
         End Try
 
-        ' This is returned even when the XML could not be parsed.
+        ' This is returned only when the XML was parsed and saved.
         Return "Se guardo"
     End Function
 
