@@ -14,7 +14,7 @@ Partial Public Class CFDi32
 
         ' Serie is optional: when it is empty, serie is left unset and nothing is recorded as
         ' missing.
-        If Not IsDBNull(cs.Tables("Venta").Rows(0).Item("Serie")) And cs.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+        If Not IsDBNull(cs.Tables("Venta").Rows(0).Item("Serie")) AndAlso cs.Tables("Venta").Rows(0).Item("Serie") <> "" Then
             cu.serie = cs.Tables("Venta").Rows(0).Item("Serie")
         End If
         ' VB's Or evaluates both sides. DBNull.ToString gives "", so the second test alone already
@@ -36,8 +36,8 @@ Partial Public Class CFDi32
             cu.fecha = Format(cs.Tables("Venta").Rows(0).Item("Fecha"), "yyyy-MM-dd") & "T" & Format(cs.Tables("Venta").Rows(0).Item("ImpresionHora"), "HH:mm:ss")
         End If
         ' A missing FacturaOriginal table throws inside the Try and falls back to a single
-        ' payment. A present but empty table leaves formaDePago unset. A row with a null or empty
-        ' Parcialidad becomes installment 1.
+        ' payment, as does a present but empty table. A row with a null or empty Parcialidad
+        ' becomes installment 1.
         Try
             If cs.Tables("FacturaOriginal").Rows.Count > 0 Then
                 If Not IsDBNull(cs.Tables("FacturaOriginal").Rows(0).Item("Parcialidad")) Then
@@ -49,6 +49,8 @@ Partial Public Class CFDi32
                 Else
                     cu.formaDePago = "Parcialidad 1 DE X"
                 End If
+            Else
+                cu.formaDePago = "Pago en una sola exhibición"
             End If
         Catch
             cu.formaDePago = "Pago en una sola exhibición"
@@ -74,7 +76,7 @@ Partial Public Class CFDi32
         Else
             ' The subtotal is the sum of both amount columns, for example 800 with IVA plus 200
             ' without IVA gives 1000.
-            cu.subTotal = cs.Tables("Venta").Rows(0).Item("ImporteConIVA") + cs.Tables("Venta").Rows(0).Item("ImporteSinIVA")
+            cu.subTotal = ceroSiNulo(cs.Tables("Venta").Rows(0).Item("ImporteConIVA")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("ImporteSinIVA"))
         End If
         If IsDBNull(cs.Tables("Venta").Rows(0).Item("DescImporte")) Then
             dl &= "DescImporte, "
@@ -338,7 +340,7 @@ Partial Public Class CFDi32
                 If Not IsDBNull(cs.Tables("Conceptos").Rows(renglon).Item("PrecioU")) Then
                     ' The unit value is net of the per-unit discount, for example PrecioU 100
                     ' minus DescImp 15 gives "85.00".
-                    cu.Conceptos(renglon).valorUnitario = Format(cs.Tables("Conceptos").Rows(renglon).Item("PrecioU") - cs.Tables("Conceptos").Rows(renglon).Item("DescImp"), "##0.00##")
+                    cu.Conceptos(renglon).valorUnitario = Format(cs.Tables("Conceptos").Rows(renglon).Item("PrecioU") - If(IsDBNull(cs.Tables("Conceptos").Rows(renglon).Item("DescImp")), 0, cs.Tables("Conceptos").Rows(renglon).Item("DescImp")), "##0.00##")
                 End If
                 If Not IsDBNull(cs.Tables("Conceptos").Rows(renglon).Item("Descripcion")) Then
                     cu.Conceptos(renglon).descripcion = eo(cs.Tables("Conceptos").Rows(renglon).Item("Descripcion"))
@@ -360,21 +362,21 @@ Partial Public Class CFDi32
             Dim TotalImpuestos As Double = 0
             Dim DepDblIVARetenido As Double = 0
 
-            ' If any of TIVA through TImpuesto10 is DBNull, the sum throws and TotalImpuestos
-            ' stays 0. No Traslados are then written, and the whole transferred-tax and local-tax
-            ' block below is skipped.
+            ' A DBNull among TIVA through TImpuesto10 counts as 0. If the sum still throws,
+            ' TotalImpuestos stays 0. No Traslados are then written, and the whole transferred-tax
+            ' and local-tax block below is skipped.
             Try
-                TotalImpuestos = cs.Tables("Venta").Rows(0).Item("TIVA") + cs.Tables("Venta").Rows(0).Item("TImpuesto2") +
-                                    cs.Tables("Venta").Rows(0).Item("TImpuesto3") + cs.Tables("Venta").Rows(0).Item("TImpuesto4") +
-                                    cs.Tables("Venta").Rows(0).Item("TImpuesto5") + cs.Tables("Venta").Rows(0).Item("TImpuesto6") +
-                                    cs.Tables("Venta").Rows(0).Item("TImpuesto7") + cs.Tables("Venta").Rows(0).Item("TImpuesto8") +
-                                    cs.Tables("Venta").Rows(0).Item("TImpuesto9") + cs.Tables("Venta").Rows(0).Item("TImpuesto10")
+                TotalImpuestos = If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TIVA")), 0, cs.Tables("Venta").Rows(0).Item("TIVA")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto2")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto2")) +
+                                    If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto3")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto3")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto4")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto4")) +
+                                    If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto5")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto5")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto6")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto6")) +
+                                    If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto7")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto7")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto8")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto8")) +
+                                    If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto9")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto9")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto10")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto10"))
 
             Catch
             End Try
 
             Try
-                DepDblIVARetenido = Val(cs.Tables("Venta").Rows(0).Item("RetencionIVAImp")) + Val(cs.Tables("Venta").Rows(0).Item("RetencionISRImp")) + Val(cs.Tables("Venta").Rows(0).Item("RetencionOtrasImp"))
+                DepDblIVARetenido = If(IsDBNull(cs.Tables("Venta").Rows(0).Item("RetencionIVAImp")), 0, Val(cs.Tables("Venta").Rows(0).Item("RetencionIVAImp"))) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("RetencionISRImp")), 0, Val(cs.Tables("Venta").Rows(0).Item("RetencionISRImp"))) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("RetencionOtrasImp")), 0, Val(cs.Tables("Venta").Rows(0).Item("RetencionOtrasImp")))
             Catch
             End Try
 
