@@ -129,8 +129,8 @@ Partial Public Class CFDi32
         ' In VB, <> "" treats Nothing as empty and skips the field. The IsNot Nothing checks still
         ' append "" and leave an empty field between pipes.
         If xmlCFD.formaDePago <> "" Then cadena = cadena & "|" & xmlCFD.formaDePago
-        ' These four fields are always appended, even when empty.
-        cadena = cadena & "|" & xmlCFD.condicionesDePago
+        ' subTotal, total, metodoDePago and LugarExpedicion are always appended, even when empty.
+        If xmlCFD.condicionesDePago <> "" Then cadena = cadena & "|" & xmlCFD.condicionesDePago
         cadena = cadena & "|" & xmlCFD.subTotal.ToString
         If xmlCFD.descuento IsNot Nothing Then cadena = cadena & "|" & xmlCFD.descuento
         If xmlCFD.TipoCambio IsNot Nothing Then cadena = cadena & "|" & xmlCFD.TipoCambio
@@ -220,8 +220,8 @@ Partial Public Class CFDi32
         If xmlCFD.Impuestos.totalImpuestosTrasladados IsNot Nothing Then cadena = cadena & "|" & xmlCFD.Impuestos.totalImpuestosTrasladados
         'ComplementoConceptoDetallista
         If soloComplemento = True Then
-            ' Any exception in this block is caught and ignored, so whatever was already appended
-            ' stays in the string that gets signed.
+            ' Any exception in this block is passed on to the caller, so no partial string is
+            ' returned for signing.
             Try
                 If dts.Tables("Retenciones").Rows.Count > 0 Then
                     Dim TasaIVA As Double = 0
@@ -249,16 +249,19 @@ Partial Public Class CFDi32
                     Next
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
         End If
 
         cadena = Replace(cadena, vbTab, " ")
         cadena = Replace(cadena, vbCr, " ")
         cadena = Replace(cadena, vbLf, " ")
+        Do While cadena.Contains("  ")
+            cadena = Replace(cadena, "  ", " ")
+        Loop
         cadena = Replace(cadena, " |", "|")
         cadena = Replace(cadena, "| ", "|")
-        ' Each Replace makes a single pass. Three spaces become two, not one.
+        ' Runs of spaces are already collapsed to one above.
         cadena = Replace(cadena, "  ", " ")
 
         'Agregamos 2 pipes
