@@ -13,7 +13,7 @@ Partial Public Class CFDi32
     Private Sub en()
         cu.version = "3.2"
         ' Serie is optional and is never added to dl.
-        If (Not IsDBNull(cs.Tables("Venta").Rows(0).Item("Serie"))) And cs.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+        If (Not IsDBNull(cs.Tables("Venta").Rows(0).Item("Serie"))) AndAlso cs.Tables("Venta").Rows(0).Item("Serie") <> "" Then
             cu.serie = CType(cs.Tables("Venta").Rows(0).Item("Serie"), String)
         End If
         If IsDBNull(cs.Tables("Venta").Rows(0).Item("NoDoc")) Or cs.Tables("Venta").Rows(0).Item("NoDoc").ToString = "" Then
@@ -31,7 +31,7 @@ Partial Public Class CFDi32
             cu.fecha = Format(cs.Tables("Venta").Rows(0).Item("Fecha"), "yyyy-MM-dd") & "T" & Format(cs.Tables("Venta").Rows(0).Item("ImpresionHora"), "HH:mm:ss")
         End If
         ' Any exception here, for example no FacturaOriginal table, gives a single payment. If the
-        ' table exists with zero rows, formaDePago is left unset by this block.
+        ' table exists with zero rows, it is also a single payment.
         Try
             If cs.Tables("FacturaOriginal").Rows.Count > 0 Then
                 If Not IsDBNull(cs.Tables("FacturaOriginal").Rows(0).Item("Parcialidad")) Then
@@ -45,6 +45,8 @@ Partial Public Class CFDi32
                 Else
                     cu.formaDePago = "Parcialidad 1 DE X"
                 End If
+            Else
+                cu.formaDePago = "Pago en una sola exhibición"
             End If
         Catch
             cu.formaDePago = "Pago en una sola exhibición"
@@ -75,7 +77,7 @@ Partial Public Class CFDi32
         If IsDBNull(cs.Tables("Venta").Rows(0).Item("SubTotal")) Then
             dl = dl & "SubTotal, "
         Else
-            cu.subTotal = Format((cs.Tables("Venta").Rows(0).Item("ImporteConIVA") + cs.Tables("Venta").Rows(0).Item("ImporteSinIVA")), "##0.00##")
+            cu.subTotal = Format((ceroSiNulo(cs.Tables("Venta").Rows(0).Item("ImporteConIVA")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("ImporteSinIVA"))), "##0.00##")
         End If
         If IsDBNull(cs.Tables("Venta").Rows(0).Item("DescImporte")) Then
             dl = dl & "DescImporte, "
@@ -346,7 +348,7 @@ Partial Public Class CFDi32
                 If Not IsDBNull(cs.Tables("Conceptos").Rows(j).Item("PrecioU")) Then
                     ' The unit value is the price less the per-line discount. A PrecioU of 120.00
                     ' with a DescImp of 20.00 gives "100.00".
-                    cu.Conceptos(j).valorUnitario = Format(cs.Tables("Conceptos").Rows(j).Item("PrecioU") - cs.Tables("Conceptos").Rows(j).Item("DescImp"), "##0.00##")
+                    cu.Conceptos(j).valorUnitario = Format(cs.Tables("Conceptos").Rows(j).Item("PrecioU") - ceroSiNulo(cs.Tables("Conceptos").Rows(j).Item("DescImp")), "##0.00##")
                 End If
                 If Not IsDBNull(cs.Tables("Conceptos").Rows(j).Item("Descripcion")) Then
                     cu.Conceptos(j).descripcion = CType(cs.Tables("Conceptos").Rows(j).Item("Descripcion"), String)
@@ -367,15 +369,15 @@ Partial Public Class CFDi32
             Next
             Dim TotalRetenciones As Double = 0
             Dim TotTras As Double = 0
-            ' The ten columns are added in one expression, so a single null among them ends in the
-            ' Catch and TotTras stays 0. Then totalImpuestosTrasladados becomes "0.00" and no
+            ' The ten columns are added in one expression, with a null column counted as 0.
+            ' When TotTras stays 0, totalImpuestosTrasladados becomes "0.00" and no
             ' Traslados are written.
             Try
-                TotTras = cs.Tables("Venta").Rows(0).Item("TIVA") + cs.Tables("Venta").Rows(0).Item("TImpuesto2") + cs.Tables("Venta").Rows(0).Item("TImpuesto3") + cs.Tables("Venta").Rows(0).Item("TImpuesto4") + cs.Tables("Venta").Rows(0).Item("TImpuesto5") + cs.Tables("Venta").Rows(0).Item("TImpuesto6") + cs.Tables("Venta").Rows(0).Item("TImpuesto7") + cs.Tables("Venta").Rows(0).Item("TImpuesto8") + cs.Tables("Venta").Rows(0).Item("TImpuesto9") + cs.Tables("Venta").Rows(0).Item("TImpuesto10")
+                TotTras = ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TIVA")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto2")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto3")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto4")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto5")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto6")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto7")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto8")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto9")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto10"))
             Catch
             End Try
             Try
-                TotalRetenciones = Val(cs.Tables("Venta").Rows(0).Item("RetencionIVAImp")) + Val(cs.Tables("Venta").Rows(0).Item("RetencionISRImp")) + Val(cs.Tables("Venta").Rows(0).Item("RetencionOtrasImp"))
+                TotalRetenciones = Val(ceroSiNulo(cs.Tables("Venta").Rows(0).Item("RetencionIVAImp"))) + Val(ceroSiNulo(cs.Tables("Venta").Rows(0).Item("RetencionISRImp"))) + Val(ceroSiNulo(cs.Tables("Venta").Rows(0).Item("RetencionOtrasImp")))
             Catch
             End Try
             Dim sT As Double = 0
@@ -386,7 +388,7 @@ Partial Public Class CFDi32
                 ' 160.00 = 1160.00 against a Total of 1053.33 gives 106.67. When the two agree, or
                 ' dp is off (sT = 1), the column sum stays and the breakdown is written.
                 If dp Then
-                    sT = Format(cs.Tables("Venta").Rows(0).Item("ImporteConIVA") + cs.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + TotTras
+                    sT = Format(Format(cs.Tables("Venta").Rows(0).Item("ImporteConIVA") + cs.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + TotTras, "##0.00##")
                     If CType(Format(cs.Tables("Venta").Rows(0).Item("Total"), "##0.00##"), Double) <> sT Then
                         TotalRetenciones = sT - CType(Format(cs.Tables("Venta").Rows(0).Item("Total"), "##0.00##"), Double)
                         sT = 0
@@ -540,6 +542,11 @@ Partial Public Class CFDi32
         End If
 
     End Sub
+
+    Private Function ceroSiNulo(ByVal v As Object) As Object
+        If IsDBNull(v) Then Return 0
+        Return v
+    End Function
 
 End Class
 End Namespace
