@@ -103,7 +103,7 @@ Partial Public Class CFDi32
 						 " Certificado,CertificadoSerie, CertificadoLlavePrivada, CertificadoPassword, RutaFE, eCalle, eNoInt, eNoExt, eReferencia, eColonia, " &
 						 "eCP, eMunicipio, ePoblacion, eEstado, ePais, Imp2Nombre, Imp3Nombre, Imp4Nombre, Imp5Nombre, Imp6Nombre, " &
 						 "Imp7Nombre,Imp8Nombre,Imp9Nombre, Imp10Nombre, Imp2Porc, Imp3Porc, Imp4Porc, Imp5Porc, Imp6Porc, Imp7Porc, " &
-						 "Imp8Porc, CodigoUsuario, Sucursal, Retardo, regimenfiscal, PACUsuario, PACPass,NombreComercial,FormatoFactura " &
+						 "Imp8Porc, Imp9Porc, Imp10Porc, CodigoUsuario, Sucursal, Retardo, regimenfiscal, PACUsuario, PACPass,NombreComercial,FormatoFactura " &
 						 "From tbaSistema"
 				cr.CommandText = c
 				cq.SelectCommand = cr
@@ -213,9 +213,8 @@ Partial Public Class CFDi32
                 Directory.CreateDirectory(dh)
             Catch
                 MessageBox.Show("No se pudo crear el directorio donde se van a almacenar el CFDI." & vbLf & dh, "Crear Directorio", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                ' Application.Exit returns to this code, so execution still reaches the generation
-                ' call below.
-                Application.Exit()
+                ' End stops the program here, before the generation call below.
+                End
             End Try
         End If
 
