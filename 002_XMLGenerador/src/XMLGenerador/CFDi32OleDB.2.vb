@@ -20,8 +20,7 @@ Partial Public Class CFDi32OleDB
 
         Try
             Try
-                If Not IsDBNull(ml.Tables("Venta").Rows(0).Item("Serie")) Then
-                    If ml.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+                    If Not IsDBNull(ml.Tables("Venta").Rows(0).Item("Serie")) AndAlso ml.Tables("Venta").Rows(0).Item("Serie") <> "" Then
                         ' The file name is mz, then the issuer RFC, "-serie-folio" and ".xml", for
                         ' example "RFC-A-15.xml". Without a serie it is "RFC-15.xml".
                         rutaXml = mz & ml.Tables("emisor").Rows(0).Item("rfc") & "-" + ml.Tables("Venta").Rows(0).Item("serie") + "-" + ml.Tables("Venta").Rows(0).Item("folio") & ".xml"
@@ -42,7 +41,6 @@ Partial Public Class CFDi32OleDB
                             IO.File.Move(rutaXml, rutaRespaldo)
                         End If
                     End If
-                End If
             Catch
                 ' End closes the whole application, so nothing is sent to be stamped.
                 MsgBox("error al acceder rutaFE")
@@ -126,9 +124,9 @@ Partial Public Class CFDi32OleDB
             mo.selloCFD = xmlDoc("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloCFD").ToString()
             mo.selloSAT = xmlDoc("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloSAT").ToString()
             mo.version = xmlDoc("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("version").ToString()
-            ' Format: ||version|FechaTimbrado|selloCFD|noCertificadoSAT||. The date text follows
-            ' the machine's current culture.
-            mx = "||" & mo.version.ToString & "|" & mo.FechaTimbrado.ToString & "|" & mo.selloCFD.ToString & "|" & mo.noCertificadoSAT.ToString & "||"
+            ' Format: ||version|UUID|FechaTimbrado|selloCFD|noCertificadoSAT||. The date text is
+            ' written as yyyy-MM-ddTHH:mm:ss regardless of the machine's culture.
+            mx = "||" & mo.version.ToString & "|" & mo.UUID.ToString & "|" & mo.FechaTimbrado.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "|" & mo.selloCFD.ToString & "|" & mo.noCertificadoSAT.ToString & "||"
         Catch ex As Exception
             MsgBox("No se pudo obtener el timbre " & ex.Message) : End
         End Try
@@ -143,7 +141,7 @@ Partial Public Class CFDi32OleDB
             qr.akd(
                 "?re=" & ml.Tables("Emisor").Rows(0).Item("RFC") &
                 "&rr=" & ml.Tables("Venta").Rows(0).Item("RFC") &
-                "&tt=" & Format(ml.Tables("Venta").Rows(0).Item("Total"), "#0.000000") &
+                "&tt=" & Format(ml.Tables("Venta").Rows(0).Item("Total"), "0000000000.000000") &
                 "&id=" & mo.UUID.ToString(), rutaXml)
         Catch
         End Try
@@ -181,6 +179,7 @@ Partial Public Class CFDi32OleDB
                     command.ExecuteNonQuery()
                 Catch ex As Exception
                     MsgBox(ex.Message.ToString)
+                    Throw
                 End Try
 
 
