@@ -26,7 +26,7 @@ Partial Public Class CFDi32OleDB
         If f32.fecha <> "" Then cadena += "|" + f32.fecha.ToString
         cadena += "|" + f32.tipoDeComprobante.ToString
         If f32.formaDePago <> "" Then cadena += "|" + f32.formaDePago
-        cadena += "|" + f32.condicionesDePago
+        If f32.condicionesDePago <> "" Then cadena += "|" + f32.condicionesDePago
         cadena += "|" + f32.subTotal.ToString
         If Not f32.descuento Is Nothing Then cadena += "|" + f32.descuento
         If Not f32.TipoCambio Is Nothing Then cadena += "|" + f32.TipoCambio
@@ -113,7 +113,9 @@ Partial Public Class CFDi32OleDB
         cadena = Replace(cadena, Chr(10), " ")
         cadena = Replace(cadena, " |", "|")
         cadena = Replace(cadena, "| ", "|")
-        cadena = Replace(cadena, "  ", " ")
+        While cadena.Contains("  ")
+            cadena = Replace(cadena, "  ", " ")
+        End While
         cadena = Replace(cadena, "'", "")
         cadena = cadena + "||"
         CadenaOriginal2 = cadena
@@ -261,6 +263,7 @@ Partial Public Class CFDi32OleDB
         Catch ex As System.Xml.XmlException
 
             Console.WriteLine(ex.Message)
+            Throw
 
         End Try
 
