@@ -33,10 +33,8 @@ Partial Public Class CFDi32OleDB
         Try
             Try
                 ' With a series the name is RFC-serie-folio.xml, and without one it is
-                ' RFC-folio.xml. When Serie is null no name is built, and rutaXML keeps the folder
-                ' two levels above the startup path.
-                If Not IsDBNull(Ds.Tables("Venta").Rows(0)("Serie")) Then
-                    If Ds.Tables("Venta").Rows(0)("Serie") <> "" Then
+                ' RFC-folio.xml. A null Serie is treated as having no series.
+                    If Not IsDBNull(Ds.Tables("Venta").Rows(0)("Serie")) AndAlso Ds.Tables("Venta").Rows(0)("Serie") <> "" Then
                         rutaXML = RutaFE & Ds.Tables("emisor").Rows(0).Item("rfc") & "-" + Ds.Tables("Venta").Rows(0)("serie") + "-" + Ds.Tables("Venta").Rows(0)("folio") & ".xml"
                         nom_arch = rutaXML
                         If System.IO.File.Exists(rutaXML) Then
@@ -59,7 +57,6 @@ Partial Public Class CFDi32OleDB
                             System.IO.File.Move(rutaXML, nom_arch)
                         End If
                     End If
-                End If
             Catch
                 MsgBox("error al acceder rutaFE")
                 End
@@ -121,9 +118,9 @@ Partial Public Class CFDi32OleDB
             timbre.selloCFD = "sellocfd"
             timbre.selloSAT = "sellosat"
             timbre.version = "1.0"
-            ' With these values this gives "||1.0|2014-03-05T17:54:11|sellocfd|nocertificado||".
-            ' The UUID and selloSAT are not part of it.
-            CadenaOriginal = "||" & timbre.version.ToString & "|" & timbre.FechaTimbrado.ToString & "|" & timbre.selloCFD.ToString & "|" & timbre.noCertificadoSAT.ToString & "||"
+            ' With these values this gives "||1.0|UUID|2014-03-05T17:54:11|sellocfd|nocertificado||".
+            ' The selloSAT is not part of it.
+            CadenaOriginal = "||" & timbre.version.ToString & "|" & timbre.UUID.ToString & "|" & timbre.FechaTimbrado.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "|" & timbre.selloCFD.ToString & "|" & timbre.noCertificadoSAT.ToString & "||"
 
         Catch tim As Exception
             MsgBox("No se pudo obtener el timbre " & tim.Message)
@@ -146,9 +143,9 @@ Partial Public Class CFDi32OleDB
         Try
 
             Dim savequiero As New QRCode
-            ' The total is written with six decimals, e.g. 1160.5 becomes "1160.500000". Any error
-            ' here is ignored.
-            savequiero.Save("?re=" & Ds.Tables("Emisor").Rows(0)("RFC") & "&rr=" & Ds.Tables("Venta").Rows(0)("RFC") & "&tt=" & Format(Ds.Tables("Venta").Rows(0)("Total"), "#0.000000") & "&id=" & timbre.UUID.ToString, rutaXML)
+            ' The total is written with ten integer digits and six decimals, e.g. 1160.5 becomes
+            ' "0000001160.500000". Any error here is ignored.
+            savequiero.Save("?re=" & Ds.Tables("Emisor").Rows(0)("RFC") & "&rr=" & Ds.Tables("Venta").Rows(0)("RFC") & "&tt=" & Format(Ds.Tables("Venta").Rows(0)("Total"), "0000000000.000000") & "&id=" & timbre.UUID.ToString, rutaXML)
         Catch
         End Try
 
@@ -175,6 +172,7 @@ Partial Public Class CFDi32OleDB
                     cc.ExecuteNonQuery()
                 Catch ex As Exception
                     MsgBox(ex.Message.ToString)
+                    Throw
                 End Try
             End Using
             ' This warning comes after the row is stored, and the sub returns before printing and
