@@ -10,7 +10,7 @@ Partial Public Class CFDi32OleDB
         mn.version = "3.2"
 
         'serie
-        If Not IsDBNull(ml.Tables("Venta").Rows(0).Item("Serie")) And ml.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+        If Not IsDBNull(ml.Tables("Venta").Rows(0).Item("Serie")) AndAlso ml.Tables("Venta").Rows(0).Item("Serie") <> "" Then
             mn.serie = ml.Tables("Venta").Rows(0).Item("Serie")
         End If
         'folio
@@ -33,8 +33,8 @@ Partial Public Class CFDi32OleDB
 
         ' If FacturaOriginal has rows, the text reads like "Parcialidad 2 DE X", with 1 when the
         ' value is null or empty. If the table is absent, the lookup returns Nothing and the
-        ' exception selects the single-payment text. A table with no rows leaves formaDePago
-        ' unassigned.
+        ' exception selects the single-payment text. A table with no rows also gives the
+        ' single-payment text.
         Try
             If ml.Tables("FacturaOriginal").Rows.Count > 0 Then
                 If Not IsDBNull(ml.Tables("FacturaOriginal").Rows(0).Item("Parcialidad")) Then
@@ -46,6 +46,8 @@ Partial Public Class CFDi32OleDB
                 Else
                     mn.formaDePago = "Parcialidad " & 1 & " DE X"
                 End If
+            Else
+                mn.formaDePago = "Pago en una sola exhibición"
             End If
         Catch
             mn.formaDePago = "Pago en una sola exhibición"
@@ -76,7 +78,7 @@ Partial Public Class CFDi32OleDB
         Else
             ' Amounts use "##0.00##", which gives at least two and at most four decimals: 12.5
             ' becomes "12.50" and 3.14159 becomes "3.1416".
-            mn.subTotal = Format(ml.Tables("Venta").Rows(0).Item("ImporteConIVA") + ml.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##")
+            mn.subTotal = Format(ceroSiNulo(ml.Tables("Venta").Rows(0).Item("ImporteConIVA")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("ImporteSinIVA")), "##0.00##")
         End If
 
         If IsDBNull(ml.Tables("Venta").Rows(0).Item("DescImporte")) Then
@@ -327,7 +329,7 @@ Partial Public Class CFDi32OleDB
                 If Not IsDBNull(ml.Tables("Conceptos").Rows(a).Item("PrecioU")) Then
                     ' The unit value is the price net of the line discount, so 100 - 15 gives
                     ' "85.00". Importe is copied as stored and is not recomputed from it.
-                    mn.Conceptos(a).valorUnitario = Format(ml.Tables("Conceptos").Rows(a).Item("PrecioU") - ml.Tables("Conceptos").Rows(a).Item("DescImp"), "##0.00##")
+                    mn.Conceptos(a).valorUnitario = Format(ml.Tables("Conceptos").Rows(a).Item("PrecioU") - ceroSiNulo(ml.Tables("Conceptos").Rows(a).Item("DescImp")), "##0.00##")
                 End If
 
                 If Not IsDBNull(ml.Tables("Conceptos").Rows(a).Item("Descripcion")) Then
@@ -353,10 +355,10 @@ Partial Public Class CFDi32OleDB
                 ' Any failure while adding the ten transferred-tax columns leaves TrasladosImporte
                 ' at 0. That skips the whole Traslados list further down, although
                 ' totalImpuestosTrasladados is still written as "0.00".
-                TrasladosImporte = ml.Tables("Venta").Rows(0).Item("TIVA") + ml.Tables("Venta").Rows(0).Item("TImpuesto2") + _
-                ml.Tables("Venta").Rows(0).Item("TImpuesto3") + ml.Tables("Venta").Rows(0).Item("TImpuesto4") + ml.Tables("Venta").Rows(0).Item("TImpuesto5") + _
-                ml.Tables("Venta").Rows(0).Item("TImpuesto6") + ml.Tables("Venta").Rows(0).Item("TImpuesto7") + ml.Tables("Venta").Rows(0).Item("TImpuesto8") + _
-                ml.Tables("Venta").Rows(0).Item("TImpuesto9") + ml.Tables("Venta").Rows(0).Item("TImpuesto10")
+                TrasladosImporte = ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TIVA")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto2")) + _
+                ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto3")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto4")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto5")) + _
+                ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto6")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto7")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto8")) + _
+                ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto9")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto10"))
             Catch
 
             End Try
@@ -364,8 +366,8 @@ Partial Public Class CFDi32OleDB
             Try
                 ' Any failure here leaves RetencionesImportes at 0, so neither the retained total
                 ' nor the Retenciones list is written unless ng recomputes it below.
-                RetencionesImportes = Val(ml.Tables("Venta").Rows(0).Item("RetencionIVAImp")) + _
-                Val(ml.Tables("Venta").Rows(0).Item("RetencionISRImp")) + Val(ml.Tables("Venta").Rows(0).Item("RetencionOtrasImp"))
+                RetencionesImportes = Val(ceroSiNulo(ml.Tables("Venta").Rows(0).Item("RetencionIVAImp"))) + _
+                Val(ceroSiNulo(ml.Tables("Venta").Rows(0).Item("RetencionISRImp"))) + Val(ceroSiNulo(ml.Tables("Venta").Rows(0).Item("RetencionOtrasImp")))
             Catch
 
             End Try
@@ -531,5 +533,11 @@ Partial Public Class CFDi32OleDB
             End If
         End If
     End Sub
+
+    ' A null tax amount counts as zero.
+    Private Function ceroSiNulo(ByVal v As Object) As Object
+        If IsDBNull(v) Then Return 0
+        Return v
+    End Function
 End Class
 End Namespace
