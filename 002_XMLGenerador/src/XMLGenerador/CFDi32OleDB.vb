@@ -70,7 +70,7 @@ Partial Public Class CFDi32OleDB
                 mj.Fill(ml, "Venta")
 
                 ' Only the first row of tbaSistema is used as issuer data.
-                strInstruccion = "Select top 1 RFC, Empresa, Calle, NoInt, NoExt, Referencia, Colonia, CP, Municipio, Poblacion, Estado, Pais, IVAxDefecto, Certificado, CertificadoLlavePrivada, CertificadoPassword, RutaFE, eCalle, eNoInt, eNoExt, eReferencia, eColonia, eCP, eMunicipio, ePoblacion, eEstado, ePais, Imp2Nombre, Imp3Nombre, Imp4Nombre, Imp5Nombre, Imp6Nombre, Imp7Nombre,Imp8Nombre,Imp9Nombre, Imp10Nombre, Imp2Porc, Imp3Porc, Imp4Porc, Imp5Porc, CodigoUsuario, Sucursal, Retardo, regimenfiscal, PACUsuario, PACPass,NombreComercial,FormatoFactura From tbaSistema"
+                strInstruccion = "Select top 1 RFC, Empresa, Calle, NoInt, NoExt, Referencia, Colonia, CP, Municipio, Poblacion, Estado, Pais, IVAxDefecto, Certificado, CertificadoLlavePrivada, CertificadoPassword, RutaFE, eCalle, eNoInt, eNoExt, eReferencia, eColonia, eCP, eMunicipio, ePoblacion, eEstado, ePais, Imp2Nombre, Imp3Nombre, Imp4Nombre, Imp5Nombre, Imp6Nombre, Imp7Nombre,Imp8Nombre,Imp9Nombre, Imp10Nombre, Imp2Porc, Imp3Porc, Imp4Porc, Imp5Porc, Imp6Porc, Imp7Porc, Imp8Porc, Imp9Porc, Imp10Porc, CodigoUsuario, Sucursal, Retardo, regimenfiscal, PACUsuario, PACPass,NombreComercial,FormatoFactura From tbaSistema"
                 mk.CommandText = strInstruccion
                 mj.SelectCommand = mk
                 mj.Fill(ml, "Emisor")
@@ -127,6 +127,7 @@ Partial Public Class CFDi32OleDB
 
             Catch e As Exception
                 MsgBox("Error al conectar a la base de datos" & vbCrLf & vbCrLf & e.Message, MsgBoxStyle.Critical)
+                End
             End Try
 
         Catch
@@ -152,7 +153,7 @@ Partial Public Class CFDi32OleDB
                 System.IO.Directory.CreateDirectory(mz)
             Catch
                 MessageBox.Show("No se pudo crear el directorio donde se van a almacenar el CFDI." & vbLf & mz, "Crear Directorio", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                Application.Exit()
+                End
             End Try
         End If
 
@@ -180,8 +181,7 @@ Partial Public Class CFDi32OleDB
         Dim ds As New DataSet
         Try
             Try
-                If Not IsDBNull(ml.Tables("Venta").Rows(0)("Serie")) Then
-                    If ml.Tables("Venta").Rows(0)("Serie") <> "" Then
+                    If Not IsDBNull(ml.Tables("Venta").Rows(0)("Serie")) AndAlso ml.Tables("Venta").Rows(0)("Serie") <> "" Then
                         ' The name is RFC-serie-folio.xml, for example "XAXX010101000-A-15.xml".
                         ' RutaFE must end in a backslash because mz is built by plain
                         ' concatenation.
@@ -206,7 +206,6 @@ Partial Public Class CFDi32OleDB
                             System.IO.File.Move(d, e)
                         End If
                     End If
-                End If
             Catch
                 MsgBox("error al acceder rutaFE")
                 End
@@ -311,10 +310,10 @@ Partial Public Class CFDi32OleDB
             mo.selloCFD = xmlDoc3("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloCFD").ToString
             mo.selloSAT = xmlDoc3("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloSAT").ToString
             mo.version = xmlDoc3("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("version").ToString
-            ' Builds "||version|FechaTimbrado|selloCFD|noCertificadoSAT||". With version "1.0",
-            ' seal "abc" and certificate "123" this gives "||1.0|<date>|abc|123||". The date part
-            ' follows the current culture's ToString format.
-            mx = "||" & mo.version.ToString & "|" & mo.FechaTimbrado.ToString & "|" & mo.selloCFD.ToString & "|" & mo.noCertificadoSAT.ToString & "||"
+            ' Builds "||version|UUID|FechaTimbrado|selloCFD|noCertificadoSAT||". With version "1.0",
+            ' seal "abc" and certificate "123" this gives "||1.0|<uuid>|<date>|abc|123||". The date
+            ' part is the FechaTimbrado attribute text exactly as stamped.
+            mx = "||" & mo.version.ToString & "|" & mo.UUID.ToString & "|" & xmlDoc3("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("FechaTimbrado").ToString & "|" & mo.selloCFD.ToString & "|" & mo.noCertificadoSAT.ToString & "||"
         Catch ex As Exception
             MsgBox("No se pudo obtener el timbre " & ex.Message)
             End
@@ -331,9 +330,9 @@ Partial Public Class CFDi32OleDB
 
         Try
             Dim qr As New QRCode
-            ' QR text is ?re=issuer&rr=receiver&tt=total&id=UUID, with the total at six decimals.
-            ' For example, 1160.5 becomes "1160.500000". Any failure here is ignored.
-            qr.GeneraQR("?re=" & ml.Tables("Emisor").Rows(0)("RFC") & "&rr=" & ml.Tables("Venta").Rows(0)("RFC") & "&tt=" & Format(ml.Tables("Venta").Rows(0)("Total"), "#0.000000") & "&id=" & mo.UUID.ToString, d)
+            ' QR text is ?re=issuer&rr=receiver&tt=total&id=UUID, with the total at ten integer
+            ' digits and six decimals: 1160.5 becomes "0000001160.500000". Any failure is ignored.
+            qr.GeneraQR("?re=" & ml.Tables("Emisor").Rows(0)("RFC") & "&rr=" & ml.Tables("Venta").Rows(0)("RFC") & "&tt=" & Format(ml.Tables("Venta").Rows(0)("Total"), "0000000000.000000") & "&id=" & mo.UUID.ToString, d)
         Catch
         End Try
 
@@ -368,6 +367,7 @@ Partial Public Class CFDi32OleDB
                     Instruccion.ExecuteNonQuery()
                 Catch ex As Exception
                     MsgBox(ex.Message.ToString)
+                    Throw
                 End Try
 
 
