@@ -71,6 +71,8 @@ Namespace XMLGenerador
             Catch ex As Exception
                 MsgBox(ex.ToString)
                 Exit Sub
+            Finally
+                If xmlReader IsNot Nothing Then xmlReader.Close()
             End Try
             Dim c As String = My.Application.Info.DirectoryPath.ToString
             Try
@@ -97,18 +99,23 @@ Namespace XMLGenerador
 
             Catch ex As Exception
                 ' On failure logoStream stays Nothing and the pages are drawn without a logo.
-                MsgBox("No se encontro el archivo 'logo.jpg'", MsgBoxStyle.Information, MsgBoxStyle.OkOnly)
+                MsgBox("No se encontro el archivo 'logo.jpg'", MsgBoxStyle.Information Or MsgBoxStyle.OkOnly)
             End Try
             Try
 
 
-                ' With 35 concepts per page, 70 concepts give 2 pages and 71 give 3. The remainder
-                ' test reads the DataSet row count, not the XML concept count.
-                pageCount = comprobante.Conceptos.Length \ 35
-
-                If data.Tables("Conceptos").Rows.Count Mod 35 > 0 Then
-                    pageCount = pageCount + 1
-                End If
+                ' The count follows the row rule of WriteConcepts: a page takes concepts until more
+                ' than 30 rows are used, and a concept with Descripcion2 uses two rows.
+                pageCount = 0
+                Dim rowTotal As Integer = 31
+                For k As Integer = 0 To comprobante.Conceptos.Length - 1
+                    If rowTotal > 30 Then
+                        pageCount = pageCount + 1
+                        rowTotal = 0
+                    End If
+                    If data.Tables("Conceptos").Rows(k).Item("Descripcion2").ToString <> "" Then rowTotal = rowTotal + 1
+                    rowTotal = rowTotal + 1
+                Next
                 ' The upper bound pageCount + 1 leaves room past the computed count, because
                 ' NewPage starts at index 1.
                 ReDim pages(0 To pageCount + 1)
@@ -177,6 +184,11 @@ Namespace XMLGenerador
                 'Aquí acaba el try del principal
             Catch ex As Exception
                 MsgBox(ex.ToString)
+            Finally
+                If logoStream IsNot Nothing Then
+                    logoStream.Close()
+                    logoStream = Nothing
+                End If
             End Try
         End Sub
 
