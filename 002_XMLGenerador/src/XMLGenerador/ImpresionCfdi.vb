@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.IO
 Imports System.Text
 Imports System.Xml.Serialization
@@ -32,6 +33,7 @@ Module ImpresionCfdi
     Private banderaAuxiliar As Boolean
     Dim timbreFiscal As TFDv11.TimbreFiscalDigital
     Dim imagen As FileStream
+    Private imagenesAbiertas As New List(Of FileStream)
 
     'fuentes
     Private fuenteBase As New FontDef(reporte, FontDef.StandardFont.Courier)
@@ -57,10 +59,21 @@ Module ImpresionCfdi
     ''' </summary>
     Public Sub imprime(ByVal rutaXml As String, ByVal cadena As String, ByVal ds As System.Data.DataSet, ByVal timbre As TFDv11.TimbreFiscalDigital, ByVal resguardo As Boolean)
         Try
+            reporte = New Report(New PdfFormatter)
+            fuenteBase = New FontDef(reporte, FontDef.StandardFont.Courier)
+            fuenteEmisor = New FontPropMM(fuenteBase, 1.5, Color.Black)
+            fuenteTexto = New FontPropMM(fuenteBase, 1.5, Color.Black)
+            fuenteTitulo = New FontPropMM(fuenteBase, 1.5, Color.DarkBlue)
+            fuenteChica = New FontPropMM(fuenteBase, 0.75, Color.Black)
+            brochaBlanca = New BrushProp(reporte, Color.White)
+            plumaGris = New PenProp(reporte, 0.2, Color.Gray)
+            totalImpreso = False
+            pieImpreso = False
             esResguardo = resguardo
             rutaArchivo = rutaXml
             ' The text is appended to the module-level builder, and pieCadenaImg prints whatever
             ' the builder holds.
+            cadenaOriginal.Length = 0
             cadenaOriginal.Append(cadena)
             lectorXml = New System.IO.StreamReader(rutaArchivo)
             timbreFiscal = timbre
@@ -80,6 +93,8 @@ Module ImpresionCfdi
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If Not lectorXml Is Nothing Then lectorXml.Close()
         End Try
         ' Starts at the first concept, prints its full description, and reads Descripcion2 from
         ' character 1.
@@ -102,12 +117,17 @@ Module ImpresionCfdi
         ' imagen holds the last stream opened, which is the QR image once the footer has been
         ' drawn.
         If Not imagen Is Nothing Then imagen.Close()
+        For Each fs As FileStream In imagenesAbiertas
+            fs.Close()
+        Next
+        imagenesAbiertas.Clear()
     End Sub
 
     ''' <summary>
     ''' Draws one page. ArraystringBuilder is the first concept to print, and -1 means no concepts
     ''' are printed. ReiniciaS set to True skips that concept's main description. IDPago is the
-    ''' character position at which its Descripcion2 resumes. Any exception ends the page quietly.
+    ''' character position at which its Descripcion2 resumes. Any exception ends the page with a
+    ''' message.
     ''' </summary>
     Private Sub impri(ByVal ArraystringBuilder As Integer, ByVal ReiniciaS As Boolean, ByVal IDPago As Integer)
         Dim li_salto1 As Integer = 0
@@ -151,7 +171,7 @@ Module ImpresionCfdi
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
     ''' <summary>
@@ -164,7 +184,7 @@ Module ImpresionCfdi
 
         Try
             If System.IO.File.Exists(My.Application.Info.DirectoryPath.ToString & "\logo.jpg") Then
-                imagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString & "\logo.jpg", System.IO.FileMode.Open)
+                imagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString & "\logo.jpg", System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
             Else
                 ' Cuts the path back to its last backslash, keeping the backslash. Example:
                 ' "C:\App\bin" becomes "C:\App\".
@@ -177,7 +197,7 @@ Module ImpresionCfdi
                     While System.IO.File.Exists(My.Application.Info.DirectoryPath.ToString & "\logo.jpg") = False
                     End While
 
-                    imagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString & "\logo.jpg", System.IO.FileMode.Open)
+                    imagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString & "\logo.jpg", System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
                 Else
                     ' A bitmap is copied under the .jpg name, so the later open always uses one
                     ' path.
@@ -186,9 +206,10 @@ Module ImpresionCfdi
                     While System.IO.File.Exists(My.Application.Info.DirectoryPath.ToString & "\logo.jpg") = False
                     End While
 
-                    imagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString & "\logo.jpg", System.IO.FileMode.Open)
+                    imagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString & "\logo.jpg", System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
                 End If
             End If
+            imagenesAbiertas.Add(imagen)
             Return True
         Catch ex As Exception
             Return False
@@ -366,7 +387,7 @@ Module ImpresionCfdi
         ' The receiver name prints characters 1–105 on the first line, and the second line starts
         ' at 106.
         pagina.AddMM(10, 66, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 1, 105)))
-        pagina.AddMM(10, 69, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 106, comprobanteCfdi.Emisor.Nombre.ToString.Length)))
+        pagina.AddMM(10, 69, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 106)))
         pagina.AddMM(10, 72, New Root.Reports.RepString(fuenteTexto, comprobanteCfdi.Receptor.Rfc.ToString))
         sb2 = New StringBuilder("")
         Try
@@ -426,6 +447,7 @@ Module ImpresionCfdi
         Dim lb_pasa As Boolean = False
         Dim li_posicionDesc As Integer
         Dim li_sgteRen As Integer
+        Dim lb_parcial As Boolean = False
         pagina.AddMM(10, 90, New Root.Reports.RepString(fuenteTitulo, "Conceptos"))
         pagina.AddMM(9, 91, New Root.Reports.RepLineMM(plumaGris, 191, 0))
         pagina.AddRightMM(20, 95, New Root.Reports.RepString(fuenteTexto, "Cod."))
@@ -436,12 +458,16 @@ Module ImpresionCfdi
         pagina.AddRightMM(180, 95, New Root.Reports.RepString(fuenteTexto, "P.U."))
         If indice > -1 Then
             While indice <= comprobanteCfdi.Conceptos.Length - 1
-                ' Stops before a concept once more than 75 mm of rows are used.
-                If li_renglonesc > maxRenglones Then Exit While
+                ' Stops before a concept once more than 75 mm of rows are used; that concept starts
+                ' the next page.
+                If li_renglonesc > maxRenglones Then
+                    lb_pasa = True
+                    Exit While
+                End If
                 li_posicionA = descripcionCalculo(indice)
                 ' Zero comes from an empty description or from a read error in descripcionCalculo.
-                ' Either case ends the concept list.
-                If li_posicionA = 0 Then Exit While
+                ' The concept then counts as one line.
+                If li_posicionA = 0 Then li_posicionA = 1
                 ' descripcionCalculo counts lines, while li_renglonesc counts millimetres at 3 per
                 ' line, so both sides are compared in lines. Example: 60 mm used (20 lines) plus 6
                 ' lines needed gives 26, which is over 25 and marks the page for continuation.
@@ -463,7 +489,7 @@ Module ImpresionCfdi
                 ' On a continuation page the main description was already printed on the previous
                 ' page.
                 If continuacion = False Then
-                    ls_descripcion = datosVenta.Tables("Conceptos").Rows(indice).Item("Descripcion")
+                    ls_descripcion = datosVenta.Tables("Conceptos").Rows(indice).Item("Descripcion").ToString
                     While ls_descripcion <> ""
                         ls_descripcion1 = Left(ls_descripcion, anchoDescripcion)
                         pagina.AddMM(50, 98 + li_renglonesc, New Root.Reports.RepString(fuenteTexto, ls_descripcion1))
@@ -534,22 +560,27 @@ Module ImpresionCfdi
 
                         ' Records where Descripcion2 resumes if the page runs out. impri passes
                         ' this value back in as posicionInicial.
-                        li_sgteRen = li_Pos
+                        li_sgteRen = li_Pos + 1
                         If li_renglonesc > maxRenglones Then
                             lb_pasa = True
+                            lb_parcial = True
                             Exit For
                         End If
                         lb_pasa = False
                     Next
                 End If
-                ' indice is left on the current concept, so the next page starts with that concept
-                ' again.
+                ' indice is left on the current concept only when its Descripcion2 was cut, so the
+                ' next page resumes that concept. A concept printed in full moves indice on.
                 If li_renglonesc > maxRenglones Then
                     indice = indice
+                    If Not lb_parcial Then indice = indice + 1
+                    lb_pasa = lb_parcial OrElse indice <= comprobanteCfdi.Conceptos.Length - 1
                     li_renglonesc = li_renglonesc + 3
                     Exit While
                 End If
                 indice = indice + 1
+                continuacion = False
+                posicionInicial = 1
                 ' Moves one line down past the last description line of this concept.
                 li_renglonesc = li_renglonesc + 3
             End While
@@ -563,11 +594,11 @@ Module ImpresionCfdi
         pagina.AddMM(9, 93 + li_renglonesc, New Root.Reports.RepLineMM(plumaGris, 191, 0))
         If lb_pasa = True Then
 
-            ' When the concepts overflow, a nested impri draws the rest on a new page. It resumes
-            ' at the same concept, skips that concept's main description and restarts Descripcion2
-            ' at li_sgteRen. That nested call also prints the totals and footer, so this page ends
-            ' at its frame.
-            Call impri(indice, True, li_sgteRen)
+            ' When the concepts overflow, a nested impri draws the rest on a new page. If a concept
+            ' was cut, it resumes at that concept, skips its main description and restarts
+            ' Descripcion2 at li_sgteRen; otherwise it starts the next concept in full. That nested
+            ' call also prints the totals and footer, so this page ends at its frame.
+            Call impri(indice, lb_parcial, If(lb_parcial, li_sgteRen, 1))
             ' With the offset at zero this page returns 93. The flags set by the nested call then
             ' keep impri from printing the totals or footer here a second time.
             li_renglonesc = 0
@@ -579,8 +610,8 @@ Module ImpresionCfdi
     ''' <summary>
     ''' Draws the invoice totals block under the concepts. On the left is the total in words and the
     ''' payment text. On the right, 4 mm apart, are the subtotal, discount, transferred taxes,
-    ''' withholdings and total. It returns a fixed 27 mm below renglon, however many lines were
-    ''' printed.
+    ''' withholdings and total. It returns 27 mm below renglon, or 5 mm below the total line when
+    ''' the lines run further down.
     ''' </summary>
     Private Function total(ByVal renglon As Integer) As Integer
         pagina.AddMM(9, 9 + renglon, New Root.Reports.RepString(fuenteTitulo, "Total en letra:"))
@@ -596,11 +627,11 @@ Module ImpresionCfdi
         'agregar tipo de comprobante y forma de pago 
 
         Dim ls_tipo_pago As String = ""
-        ' Any CondPago other than "C" prints "Pago en una sola exhibición". "C" prints "Pago
-        ' inicial y parcialidades". A null value prints the first text.
+        ' CondPago "C" prints "Pago en una sola exhibición"; any other value prints "Pago inicial
+        ' y parcialidades". A null value prints the first text.
         If datosVenta.Tables("Venta").Rows.Count > 0 Then
             If Not IsDBNull(datosVenta.Tables("Venta").Rows(0).Item("CondPago")) Then
-                If datosVenta.Tables("Venta").Rows(0).Item("CondPago").ToString <> "C" Then
+                If datosVenta.Tables("Venta").Rows(0).Item("CondPago").ToString = "C" Then
                     ls_tipo_pago = "Pago en una sola exhibición"
                 Else
                     ls_tipo_pago = "Pago inicial y parcialidades"
@@ -658,39 +689,39 @@ Module ImpresionCfdi
                             ' the label is built from its TasaOCuota.
                             Select Case (li_i)
                                 Case 2
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp2Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp2Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp2Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp2Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp2Nombre")
                                     End If
                                 Case 3
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp3Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp3Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp3Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp3Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp3Nombre")
                                     End If
                                 Case 4
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp4Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp4Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp4Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp4Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp4Nombre")
                                     End If
                                 Case 5
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp5Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp5Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp5Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp5Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp5Nombre")
                                     End If
                                 Case 6
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp6Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp6Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp6Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp6Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp6Nombre")
                                     End If
                                 Case 7
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp7Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp7Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp7Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp7Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp7Nombre")
                                     End If
                                 Case 8
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp8Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp8Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp8Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp8Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp8Nombre")
                                     End If
                                 Case 9
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp9Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp9Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp9Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp9Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp9Nombre")
                                     End If
                                 Case 10
-                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp10Nombre")) And datosVenta.Tables("Emisor").Rows(0).Item("Imp10Nombre") <> "" Then
+                                    If Not IsDBNull(datosVenta.Tables("Emisor").Rows(0).Item("Imp10Nombre")) AndAlso datosVenta.Tables("Emisor").Rows(0).Item("Imp10Nombre") <> "" Then
                                         ls_desImp = datosVenta.Tables("Emisor").Rows(0).Item("Imp10Nombre")
                                     End If
                                 Case Else
@@ -753,12 +784,12 @@ Module ImpresionCfdi
         End Try
 
         totalImpreso = True
-        total = renglon + 27
+        total = Math.Max(renglon + 27, li_ren2 + 5)
     End Function
     ''' <summary>
     ''' Draws the totals for a withholding receipt. Each row of the Retenciones table gets a 4 mm
     ''' line showing its description, cut to 50 characters, and its Estatal plus Federal amount.
-    ''' Below those come the discount, the first withholding, the summed IVA-coded transfers, the
+    ''' Below those come the discount, the withholding total, the summed IVA-coded transfers, the
     ''' total, and the total in words placed above them.
     ''' </summary>
     Private Function TotResguardos(ByVal renglon As Integer) As Integer
@@ -820,9 +851,7 @@ Module ImpresionCfdi
             If comprobanteCfdi.Impuestos.TotalImpuestosRetenidos <> 0 Then
                 If Not comprobanteCfdi.Impuestos.Retenciones Is Nothing Then
                     pagina.AddRightMM(178, ld_totinguri, New Root.Reports.RepString(fuenteTexto, "Retenciones:"))
-                    ' Only the first withholding's amount is printed, under one "Retenciones:"
-                    ' label.
-                    pagina.AddRightMM(199, ld_totinguri, New Root.Reports.RepString(fuenteTexto, Format(CDec(comprobanteCfdi.Impuestos.Retenciones(0).Importe), "standard")))
+                    pagina.AddRightMM(199, ld_totinguri, New Root.Reports.RepString(fuenteTexto, Format(CDec(comprobanteCfdi.Impuestos.TotalImpuestosRetenidos), "standard")))
                     ld_totinguri = ld_totinguri + 4
                 End If
 
@@ -830,9 +859,9 @@ Module ImpresionCfdi
         Catch ex As Exception
         End Try
         Try
-            ' The sum of the IVA-coded transfers is printed here under the "IEPS:" label.
+            ' The sum of the IVA-coded transfers is printed here under the "IVA:" label.
             If ld_iva > 0 Then
-                pagina.AddRightMM(178, ld_totinguri, New Root.Reports.RepString(fuenteTexto, "IEPS:"))
+                pagina.AddRightMM(178, ld_totinguri, New Root.Reports.RepString(fuenteTexto, "IVA:"))
                 pagina.AddRightMM(199, ld_totinguri, New Root.Reports.RepString(fuenteTexto, Format(CDec(ld_iva), "standard")))
                 ld_totinguri = ld_totinguri + 4
             End If
@@ -856,7 +885,7 @@ Module ImpresionCfdi
             Dim ls_tipo_pago As String = ""
             If datosVenta.Tables("Venta").Rows.Count > 0 Then
                 If Not IsDBNull(datosVenta.Tables("Venta").Rows(0).Item("CondPago")) Then
-                    If datosVenta.Tables("Venta").Rows(0).Item("CondPago").ToString <> "C" Then
+                    If datosVenta.Tables("Venta").Rows(0).Item("CondPago").ToString = "C" Then
                         ls_tipo_pago = "Pago en una sola exhibición"
                     Else
                         ls_tipo_pago = "Pago inicial y parcialidades"
@@ -936,6 +965,7 @@ Module ImpresionCfdi
         ' rutaArchivo still holds the full XML path here, because imprime cuts it only after impri
         ' returns.
         imagen = New FileStream(imangen + "jpg", FileMode.Open)
+        imagenesAbiertas.Add(imagen)
 
         pagina.AddRightMM(196, 29 + renglon, New Root.Reports.RepImageMM(imagen, 32, 32))
 
@@ -1019,7 +1049,7 @@ Module ImpresionCfdi
         Dim ls_descripcion1 As String
         Dim li_ren As Integer = 0
         Try
-            ls_descripcion = datosVenta.Tables("Conceptos").Rows(indice).Item("Descripcion")
+            ls_descripcion = datosVenta.Tables("Conceptos").Rows(indice).Item("Descripcion").ToString
             While ls_descripcion <> ""
                 ls_descripcion1 = Left(ls_descripcion, anchoDescripcion)
                 li_ren = li_ren + 1
@@ -1272,7 +1302,7 @@ Module ImpresionCfdi
         pagina.AddMM(10, 60, New Root.Reports.RepString(fuenteTitulo, "RECEPTOR"))
         pagina.AddMM(9, 85, New Root.Reports.RepRectMM(plumaGris, brochaBlanca, 191, 23))
         pagina.AddMM(10, 66, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 1, 105)))
-        pagina.AddMM(10, 69, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 106, comprobanteCfdi.Emisor.Nombre.ToString.Length)))
+        pagina.AddMM(10, 69, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 106)))
         pagina.AddMM(10, 72, New Root.Reports.RepString(fuenteTexto, comprobanteCfdi.Receptor.Rfc.ToString))
         sb2 = New StringBuilder("")
         Try
