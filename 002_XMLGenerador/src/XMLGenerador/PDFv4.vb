@@ -37,6 +37,7 @@ Module PDFv4
     Public cfdi As New cfdv40.Comprobante
     Private timbre As TFDv11.TimbreFiscalDigital
     Private imagen As System.IO.FileStream
+    Private logo As System.IO.FileStream
     ''' <summary>
     ''' Selects ImprimirTotalesRetencion instead of ImprimirTotales.
     ''' </summary>
@@ -74,8 +75,21 @@ Module PDFv4
         ' A failure here is only shown in a message box; the next Try still runs.
         Try
 
+            reporte = New Root.Reports.Report(New Root.Reports.PdfFormatter)
+            fuenteBase = New Root.Reports.FontDef(reporte, FontDef.StandardFont.Courier)
+            fuenteEmisor = New Root.Reports.FontPropMM(fuenteBase, 1.5, Color.Black)
+            fuenteNormal = New Root.Reports.FontPropMM(fuenteBase, 1.5, Color.Black)
+            fuenteTitulo = New Root.Reports.FontPropMM(fuenteBase, 1.5, Color.DarkBlue)
+            fuenteRoja = New Root.Reports.FontPropMM(fuenteBase, 1.5, Color.Red)
+            fuenteChica = New Root.Reports.FontPropMM(fuenteBase, 0.75, Color.Black)
+            fuenteMediana = New Root.Reports.FontPropMM(fuenteBase, 1, Color.Black)
+            brochaBlanca = New Root.Reports.BrushProp(reporte, Color.White)
+            plumaGris = New Root.Reports.PenProp(reporte, 0.2, Color.Gray)
+            pieImpreso = False
+            totalesImpresos = False
             conRetenciones = usarRetenciones
             rutaArchivo = rutaXml
+            cadenaOriginal.Clear()
             cadenaOriginal.Append(cadena)
             lectorXml = New StreamReader(rutaArchivo)
             timbre = timbreFiscal
@@ -93,6 +107,8 @@ Module PDFv4
         Catch ex As Exception
             MsgBox(ex.ToString)
             Return
+        Finally
+            If Not lectorXml Is Nothing Then lectorXml.Close()
         End Try
 
         ' Starts at concept 0, as a first page, with Descripcion2 read from its first character;
@@ -115,8 +131,10 @@ Module PDFv4
             MsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
 
-        ' Closes the stream held in imagen, which after a printed footer is the QR image.
+        ' Closes the stream held in imagen, which after a printed footer is the QR image, and the
+        ' logo stream kept in logo.
         If Not imagen Is Nothing Then imagen.Close()
+        If Not logo Is Nothing Then logo.Close()
 
     End Sub
 #Region "PROCEDIMIENTOS A UTILIZAR"
@@ -124,8 +142,8 @@ Module PDFv4
              ByVal continuacion As Boolean, _
              ByVal inicio As Integer)
         Dim posicion As Integer = 0
-        ' Any exception in the page is swallowed by the Catch below without a message. Whatever
-        ' was added before the failure stays on the page, and the rest of it is skipped.
+        ' Any exception in the page is shown by the Catch below. Whatever was added before the
+        ' failure stays on the page, and the rest of it is skipped.
         Try
             pagina = New Root.Reports.Page(reporte)
             CargarLogo()
@@ -166,6 +184,7 @@ Module PDFv4
             End If
 
         Catch ex As Exception
+            MsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -436,6 +455,7 @@ Module PDFv4
         Dim linea As String = ""
         Dim otraPagina As Boolean = False
         Dim ultimaPosicion As Integer
+        Dim partido As Boolean = False
 
         pagina.AddMM(10, 90, New Root.Reports.RepString(fuenteTitulo, "Conceptos"))
         pagina.AddMM(9, 91, New Root.Reports.RepLineMM(plumaGris, 191, 0))
@@ -452,8 +472,8 @@ Module PDFv4
             Do Until indice > cfdi.Conceptos.Length - 1 Or renglon > limiteRenglones
                 lineas = ContarRenglones(indice)
                 ' ContarRenglones returns 0 when both descriptions are empty or reading them
-                ' failed; the remaining concepts are then not printed.
-                If lineas = 0 Then Exit Do
+                ' failed; the concept then counts as one line.
+                If lineas = 0 Then lineas = 1
                 ' lineas counts text lines, while renglon is in millimetres at 3 mm per line,
                 ' hence the division by 3. With limiteRenglones 75 a page holds 25 lines, so at
                 ' renglon 60 (20 lines used) a 6-line concept gives 26 > 25 and asks for another
@@ -473,7 +493,7 @@ Module PDFv4
                 ' On a continuation page the concept's Descripcion was already printed on the
                 ' previous page.
                 If Not continuacion Then
-                    texto = datos.Tables("Conceptos").Rows(indice).Item("Descripcion")
+                    texto = datos.Tables("Conceptos").Rows(indice).Item("Descripcion").ToString
                     Do While texto <> ""
                         ' Descripcion wraps at anchoDescripcion (75) characters from x = 50 mm;
                         ' each extra line adds 3 mm.
@@ -540,25 +560,32 @@ Module PDFv4
                             Exit For
                         End If
                         ' ultimaPosicion is where Descripcion2 resumes if this page runs out.
-                        ultimaPosicion = posicion
+                        ultimaPosicion = posicion + 1
                         If renglon > limiteRenglones Then
                             otraPagina = True
+                            partido = True
                             Exit For
                         Else
                             otraPagina = False
                         End If
                     Next
                 End If
-                ' indice is not advanced on overflow, so the same concept is picked up again on
-                ' the next page. There continuacion skips its Descripcion and Descripcion2 resumes
-                ' at ultimaPosicion.
-                If renglon > limiteRenglones Then
+                ' indice is not advanced when Descripcion2 is cut by the page end, so the same
+                ' concept is picked up again on the next page. There continuacion skips its
+                ' Descripcion and Descripcion2 resumes at ultimaPosicion. The next concept starts
+                ' with its Descripcion and Descripcion2 from the first character.
+                If partido Then
                     renglon = renglon + 3
+                    continuacion = True
+                    inicio = ultimaPosicion
                     Exit Do
                 End If
                 indice = indice + 1
+                continuacion = False
+                inicio = 1
                 renglon = renglon + 3
             Loop
+            If indice <= cfdi.Conceptos.Length - 1 Then otraPagina = True
             ' Adds 3 mm below the last row before the frame is closed. With indice = -1 only this
             ' padding sits under the column titles.
             renglon = renglon + 3
@@ -575,7 +602,7 @@ Module PDFv4
         ' finds totalesImpresos and pieImpreso already set, so neither is drawn twice. renglon is
         ' reset so the value returned is still positive.
         If otraPagina Then
-            GenerarPagina(indice, True, ultimaPosicion)
+            GenerarPagina(indice, continuacion, inicio)
             renglon = 0
         End If
         ' Returns the y in mm where the items frame ends; the totals and footer are placed from
@@ -596,9 +623,9 @@ Module PDFv4
         Dim formaPago As String = ""
         If datos.Tables("Venta").Rows.Count > 0 Then
             If Not IsDBNull(datos.Tables("Venta").Rows(0).Item("CondPago")) Then
-                ' CondPago "C" prints "Pago inicial y parcialidades"; a null or any other value
-                ' prints "Pago en una sola exhibición".
-                If datos.Tables("Venta").Rows(0).Item("CondPago").ToString <> "C" Then
+                ' CondPago "C" or a null prints "Pago en una sola exhibición"; any other value
+                ' prints "Pago inicial y parcialidades".
+                If datos.Tables("Venta").Rows(0).Item("CondPago").ToString = "C" Then
                     formaPago = "Pago en una sola exhibición"
                 Else
                     formaPago = "Pago inicial y parcialidades"
@@ -650,23 +677,23 @@ Module PDFv4
                             ' empty, the label from the previous row is kept.
                             Select Case numeroImpuesto
                                 Case 2
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp2Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp2Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp2Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp2Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp2Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp2Nombre")
                                 Case 3
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp3Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp3Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp3Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp3Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp3Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp3Nombre")
                                 Case 4
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp4Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp4Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp4Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp4Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp4Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp4Nombre")
                                 Case 5
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp5Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp5Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp5Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp5Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp5Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp5Nombre")
                                 Case 6
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp6Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp6Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp6Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp6Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp6Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp6Nombre")
                                 Case 7
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp7Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp7Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp7Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp7Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp7Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp7Nombre")
                                 Case 8
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp8Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp8Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp8Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp8Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp8Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp8Nombre")
                                 Case 9
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp9Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp9Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp9Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp9Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp9Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp9Nombre")
                                 Case 10
-                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp10Nombre")) And datos.Tables("Emisor").Rows(0).Item("Imp10Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp10Nombre")
+                                    If Not IsDBNull(datos.Tables("Emisor").Rows(0).Item("Imp10Nombre")) AndAlso datos.Tables("Emisor").Rows(0).Item("Imp10Nombre") <> "" Then nombreImpuesto = datos.Tables("Emisor").Rows(0).Item("Imp10Nombre")
                                 Case Else
                                     nombreImpuesto = "IEPS " & CStr(Format(traslado.TasaOCuota, "standard")) & "%"
                             End Select
@@ -728,14 +755,14 @@ Module PDFv4
 
         ' Keeps the totals from being printed again by the pages that called into the recursion.
         totalesImpresos = True
-        ' The value returned is a fixed 27 mm below posicionInicial; the number of tax and
-        ' retention rows printed above does not change it.
-        Return posicionInicial + 27
+        ' The value returned is 27 mm below posicionInicial, or 5 mm below the Total row when the
+        ' tax and retention rows push it further down.
+        Return Math.Max(posicionInicial + 27, posicion + 5)
 
     End Function
     ''' <summary>
     ''' Totals layout used when conRetenciones is set. It prints one row per Retenciones table row,
-    ''' then the discount, the summed IEPS, the first retention and the total. The amount in words
+    ''' then the discount, the summed IEPS, the retained total and the total. The amount in words
     ''' goes to the left, aligned to the bottom of that column.
     ''' </summary>
     Private Function ImprimirTotalesRetencion(ByVal posicionInicial As Integer) As Integer
@@ -793,12 +820,12 @@ Module PDFv4
         End Try
 
         Try
-            ' Only the first retention's Importe is shown. Without Impuestos the access throws and
-            ' is caught, so this row is not drawn.
+            ' The retained total is shown. Without Impuestos the access throws and is caught, so
+            ' this row is not drawn.
             If cfdi.Impuestos.TotalImpuestosRetenidos <> 0 Then
                 If Not cfdi.Impuestos.Retenciones Is Nothing Then
                     pagina.AddRightMM(178, posicion, New Root.Reports.RepString(fuenteNormal, CStr("Retenciones:")))
-                    pagina.AddRightMM(199, posicion, New Root.Reports.RepString(fuenteNormal, Format(cfdi.Impuestos.Retenciones(0).Importe, "standard")))
+                    pagina.AddRightMM(199, posicion, New Root.Reports.RepString(fuenteNormal, Format(cfdi.Impuestos.TotalImpuestosRetenidos, "standard")))
                     posicion = posicion + 4
                 End If
             End If
@@ -836,7 +863,7 @@ Module PDFv4
             Dim formaPago As String = ""
             If datos.Tables("Venta").Rows.Count > 0 Then
                 If Not IsDBNull(datos.Tables("Venta").Rows(0).Item("CondPago")) Then
-                    If datos.Tables("Venta").Rows(0).Item("CondPago").ToString <> "C" Then
+                    If datos.Tables("Venta").Rows(0).Item("CondPago").ToString = "C" Then
                         formaPago = "Pago en una sola exhibición"
                     Else
                         formaPago = "Pago inicial y parcialidades"
@@ -849,7 +876,7 @@ Module PDFv4
         Catch
         End Try
         totalesImpresos = True
-        ' Unlike ImprimirTotales, the height returned follows the number of rows printed.
+        ' As in ImprimirTotales, the height returned follows the number of rows printed.
         Return posicion + 5
     End Function
 
@@ -925,8 +952,9 @@ Module PDFv4
         rutaBase = Left(rutaArchivo, CInt(punto))
         ' Opening the QR image is not inside a Try. If the file is missing, the exception reaches
         ' GenerarPagina's handler and the rest of the footer, including pieImpreso, is skipped.
-        ' This stream replaces the logo stream in imagen and is the one closed at the end of
-        ' GenerarPDF.
+        ' This stream replaces the logo stream in imagen; the logo stream is kept in logo, and
+        ' both are closed at the end of GenerarPDF.
+        logo = imagen
         imagen = New System.IO.FileStream(rutaBase & "jpg", IO.FileMode.Open)
         pagina.AddRightMM(196, 29 + posicion, New Root.Reports.RepImageMM(imagen, 32, 32))
         pagina.AddMM(10, 25 + posicion, New Root.Reports.RepString(fuenteNormal, CStr("Folio Fiscal:")))
@@ -995,7 +1023,7 @@ Module PDFv4
     ''' ImprimirConceptos: 75 for Descripcion and 100 for each CRLF-separated part of Descripcion2,
     ''' so the page-break test can tell whether the concept fits. A wrap width changed in one place
     ''' needs the same change in the other. Returns 0 after showing the message if reading the row
-    ''' fails, for example on a null Descripcion.
+    ''' fails.
     ''' </summary>
     Private Function ContarRenglones(ByVal indice As Integer) As Integer
         Dim texto As String = ""
@@ -1003,7 +1031,7 @@ Module PDFv4
 
         Try
 
-            texto = datos.Tables("Conceptos").Rows(indice).Item("Descripcion")
+            texto = datos.Tables("Conceptos").Rows(indice).Item("Descripcion").ToString
             Do While texto <> ""
                 renglones = renglones + 1
                 If texto.Length >= anchoDescripcion Then
