@@ -24,6 +24,7 @@ Module PdfCartaPorte
     ''' </summary>
     Friend cadenaOriginal As New StringBuilder("")
     Private imagenLogo As System.IO.FileStream
+    Private imagenFactura As System.IO.FileStream
     Private desplazamiento, totalPaginas As Integer
     Friend datoAuxiliar2 As String
     Private convertidorLetras As New Letras
@@ -96,6 +97,8 @@ Module PdfCartaPorte
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If lectorXml IsNot Nothing Then lectorXml.Close()
         End Try
 
         rutaApp = My.Application.Info.DirectoryPath.ToString
@@ -180,6 +183,11 @@ Module PdfCartaPorte
             End Try
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
+        Finally
+            If imagenLogo IsNot Nothing Then imagenLogo.Close()
+            imagenLogo = Nothing
+            If imagenFactura IsNot Nothing Then imagenFactura.Close()
+            imagenFactura = Nothing
         End Try
 
     End Sub
@@ -193,7 +201,7 @@ Module PdfCartaPorte
         Dim cont_conceptos As Integer = 0
         Dim MarcaLinea As Integer = 0
         Dim i As Integer = conceptoActual
-        Dim ultimo_concepto As Integer = 0
+        Dim ultimo_concepto As Integer = conceptoActual
         Dim conce_desc As Integer = 0
         Dim cont_lineas2 As Integer
         Dim conceptos_impresos As Integer = 0
@@ -252,9 +260,9 @@ Module PdfCartaPorte
             i += 1
             cont_conceptos += 1
         Loop
-        ' ultimo_concepto is an absolute row index, now plus one. The print loop below compares it
-        ' with a count that starts at 0 on each page.
-        ultimo_concepto += 1
+        ' ultimo_concepto becomes an index relative to this page, plus one. The print loop below
+        ' compares it with a count that starts at 0 on each page.
+        ultimo_concepto = ultimo_concepto - conceptoActual + 1
         ' Totals start 8 mm below the measured rows at 3 mm per line. Example: 10 lines give 96 +
         ' 30 + 8 = 134.
         posicionTotales = 96 + (MarcaLinea * 3) + 8
@@ -402,8 +410,8 @@ Module PdfCartaPorte
 
     ''' <summary>
     ''' Returns 0 when the text has no CR LF, otherwise one more than the breaks found. Example: "a"
-    ''' CR LF "b" CR LF "c" gives 3. The step after a match lands 3 characters past the CR, so
-    ''' directly adjacent CR LF pairs count once.
+    ''' CR LF "b" CR LF "c" gives 3. The step after a match lands right after the LF, so
+    ''' directly adjacent CR LF pairs each count.
     ''' </summary>
     Private Function Contador_lineas_desc2(ByVal descripcion As String) As Integer
         Dim busca As String
@@ -416,7 +424,7 @@ Module PdfCartaPorte
             posicion = InStr(caracter, descripcion, busca)
             If posicion > 0 Then
                 lineas += 1
-                caracter = posicion + 2
+                caracter = posicion + 1
                 encontro = 1
             End If
         Next
@@ -506,7 +514,7 @@ Module PdfCartaPorte
 
             Loop
         Catch ex As Exception
-
+            Throw
         End Try
 
         If salta_pagina = 0 Then
@@ -551,11 +559,11 @@ Module PdfCartaPorte
             ' ends the run in the outer Catch before saving.
             Dim pos_punto As Long = InStrRev(rutaXml, ".", -1, vbBinaryCompare)
             Dim nombre_imagen As String = Left(rutaXml, pos_punto)
-            imagenLogo = New FileStream(nombre_imagen & "jpg", FileMode.Open)
+            imagenFactura = New FileStream(nombre_imagen & "jpg", FileMode.Open)
             If salta_pagina = 0 Then
-                paginas(paginaActual).AddRightMM(196, 60 + 2 + posicionTotales, New RepImageMM(imagenLogo, 32, 32))
+                paginas(paginaActual).AddRightMM(196, 60 + 2 + posicionTotales, New RepImageMM(imagenFactura, 32, 32))
             Else
-                paginas(paginaActual).AddRightMM(196, 60 + 2 + posicionTotales, New RepImageMM(imagenLogo, 32, 32))
+                paginas(paginaActual).AddRightMM(196, 60 + 2 + posicionTotales, New RepImageMM(imagenFactura, 32, 32))
             End If
 
         End If
@@ -689,11 +697,10 @@ Module PdfCartaPorte
         End Try
 
         Try
-            ' The line is shown when the total withheld is nonzero, but only the first retention
-            ' amount is printed.
+            ' The line shows the total withheld when it is nonzero.
             If comprobante.Impuestos.totalImpuestosRetenidos <> 0 Then
                 paginas(paginaActual).AddRightMM(178, types, New RepString(fuenteTexto, "Retenciones:"))
-                paginas(paginaActual).AddRightMM(199, types, New RepString(fuenteTexto, Format(CDec(comprobante.Impuestos.Retenciones(0).importe), "standard")))
+                paginas(paginaActual).AddRightMM(199, types, New RepString(fuenteTexto, Format(CDec(comprobante.Impuestos.totalImpuestosRetenidos), "standard")))
                 types += 4
             End If
         Catch ex As Exception
@@ -738,7 +745,7 @@ Module PdfCartaPorte
         paginas(paginaActual).AddMM(9, 184 - salta_pagina + desplazamiento, New RepRectMM(plumaGris, brochaBlanca, 149, 14))
         Dim st As String = Left(datos.Tables("Venta").Rows(0).Item("Total").ToString, datos.Tables("Venta").Rows(0).Item("Total").ToString.Length - 5)
         paginas(paginaActual).AddMM(10, 174 - salta_pagina + desplazamiento, New RepString(fuenteTexto, convertidorLetras.ack(Format(CDec(st), "############0")) & "PESOS " & Right(Format(datos.Tables("Venta").Rows(0).Item("Total"), "standard"), 2) & "/100 M.N."))
-        paginas(paginaActual).AddMM(10, 182 - salta_pagina + desplazamiento, New RepString(fuenteTexto, "EFECTOS FISCALES AL PAGO " & comprobante.formaDePago.ToString))
+        paginas(paginaActual).AddMM(10, 182 - salta_pagina + desplazamiento, New RepString(fuenteTexto, "EFECTOS FISCALES AL PAGO "))
         If comprobante.formaDePago IsNot Nothing Then
             paginas(paginaActual).AddMM(56, 182 - salta_pagina + desplazamiento, New RepString(fuenteTexto, comprobante.formaDePago.ToString + "."))
         Else
@@ -787,7 +794,7 @@ Module PdfCartaPorte
         'RETENIDOS
         If comprobante.Impuestos.totalImpuestosRetenidos <> 0 Then
             paginas(paginaActual).AddRightMM(178, types, New RepString(fuenteTexto, "Retenciones:"))
-            paginas(paginaActual).AddRightMM(199, types, New RepString(fuenteTexto, Format(CDec(comprobante.Impuestos.Retenciones(0).importe), "standard")))
+            paginas(paginaActual).AddRightMM(199, types, New RepString(fuenteTexto, Format(CDec(comprobante.Impuestos.totalImpuestosRetenidos), "standard")))
             types += 4
         End If
 
@@ -1135,7 +1142,7 @@ Module PdfCartaPorte
             paginas(paginaActual).AddMM(109, 85, New RepRectMM(plumaGris, brochaBlanca, 91, 23))
 
             paginas(paginaActual).AddMM(10, 85 - 16, New RepString(fuenteTexto, "REMITENTE  " & Mid(comprobante.Receptor.nombre.ToString, 1, 105)))
-            paginas(paginaActual).AddMM(10, 85 - 13, New RepString(fuenteTexto, Mid(comprobante.Receptor.nombre.ToString, 106, comprobante.Emisor.nombre.ToString.Length)))
+            paginas(paginaActual).AddMM(10, 85 - 13, New RepString(fuenteTexto, Mid(comprobante.Receptor.nombre.ToString, 106, comprobante.Receptor.nombre.ToString.Length)))
             paginas(paginaActual).AddMM(10, 85 - 10, New RepString(fuenteTexto, "RFC  " & comprobante.Receptor.rfc.ToString))
 
 
