@@ -36,6 +36,7 @@ Module PdfFactura
     Public factura As Comprobante = New Comprobante()
 
     Private archivoImagen As System.IO.FileStream
+    Private imagenesAbiertas As New System.Collections.Generic.List(Of System.IO.FileStream)
     Private conRetenciones As Boolean
 
     ''' <summary>
@@ -63,10 +64,23 @@ Module PdfFactura
     ''' retencionesLocales selects the totals layout.
     ''' </summary>
     Public Sub GenerarPdf(ByVal archivo As String, ByVal cadena As String, ByVal datosVenta As DataSet, ByVal timbreFiscal As XMLGenerador.TimbreFiscalDigital, ByVal retencionesLocales As Boolean)
+        ' Each run starts a new Report, so the fonts, pen and brush tied to it are created again.
+        reporte = New Root.Reports.Report(New Root.Reports.PdfFormatter)
+        fuenteBase = New Root.Reports.FontDef(reporte, Root.Reports.FontDef.StandardFont.Courier)
+        fuenteEmisor = New Root.Reports.FontPropMM(fuenteBase, 1.5, Color.Black)
+        fuenteNormal = New Root.Reports.FontPropMM(fuenteBase, 1.5, Color.Black)
+        fuenteTitulo = New Root.Reports.FontPropMM(fuenteBase, 1.5, Color.DarkBlue)
+        fuenteRoja = New Root.Reports.FontPropMM(fuenteBase, 1.5, Color.Red)
+        fuenteChica = New Root.Reports.FontPropMM(fuenteBase, 0.75, Color.Black)
+        fuenteMediana = New Root.Reports.FontPropMM(fuenteBase, 1, Color.Black)
+        brochaBlanca = New Root.Reports.BrushProp(reporte, Color.White)
+        plumaGris = New Root.Reports.PenProp(reporte, 0.2, Color.Gray)
+        pieAgregado = False
+        totalesAgregados = False
         Try
             conRetenciones = retencionesLocales
             rutaArchivo = archivo 'nombre del archivo para guardarlo
-            cadenaOriginal.Append(cadena)
+            cadenaOriginal = New StringBuilder(cadena)
             ' This reader feeds the deserializer below. If opening fails, the message shows here,
             ' and the deserializer then fails on the empty reader and ends the run.
             lectorXml = New System.IO.StreamReader(rutaArchivo) 'Copiamos la info para serializarla
@@ -86,6 +100,8 @@ Module PdfFactura
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If lectorXml IsNot Nothing Then lectorXml.Close()
         End Try
 
         ' The first page starts at concept 0, not as a continuation, scanning Descripcion2 from
@@ -107,6 +123,10 @@ Module PdfFactura
 
         ' Runs after Save and ViewPDF. archivoImagen then holds the stream opened last.
         If Not archivoImagen Is Nothing Then archivoImagen.Close()
+        For Each flujo As System.IO.FileStream In imagenesAbiertas
+            flujo.Close()
+        Next
+        imagenesAbiertas.Clear()
     End Sub
 
     ''' <summary>
@@ -157,6 +177,7 @@ Module PdfFactura
             End If
 
         Catch ex As Exception
+            MsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -170,7 +191,7 @@ Module PdfFactura
         Dim carpeta As String = My.Application.Info.DirectoryPath.ToString
         Try
             If System.IO.File.Exists(My.Application.Info.DirectoryPath.ToString + "\logo.jpg") Then
-                archivoImagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString + "\logo.jpg", IO.FileMode.Open)
+                archivoImagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString + "\logo.jpg", IO.FileMode.Open, IO.FileAccess.Read)
             Else
                 ' Keeps the path up to and including the last "\", which is the parent folder.
                 carpeta = Mid(carpeta, 1, InStrRev(carpeta, "\"))
@@ -187,6 +208,7 @@ Module PdfFactura
                     archivoImagen = New System.IO.FileStream(My.Application.Info.DirectoryPath.ToString + "\logo.jpg", IO.FileMode.Open)
                 End If
             End If
+            imagenesAbiertas.Add(archivoImagen)
             Return True
         Catch ex As Exception
             Return False
@@ -387,7 +409,7 @@ Module PdfFactura
         pagina.AddMM(9, 85, New RepRectMM(plumaGris, brochaBlanca, 191, 23))
         ' The customer name splits after 105 characters.
         pagina.AddMM(10, 66, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 1, 105)))
-        pagina.AddMM(10, 69, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 106, factura.Emisor.nombre.ToString.Length)))
+        pagina.AddMM(10, 69, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 106, factura.Receptor.nombre.ToString.Length)))
         pagina.AddMM(10, 72, New RepString(fuenteNormal, factura.Receptor.rfc.ToString))
 
         c = New StringBuilder("")
@@ -468,10 +490,6 @@ Module PdfFactura
                 ' there.
                 lineas = ContarLineas(indice)
                 If lineas = 0 Then Exit Do
-                ' Compares in 3 mm lines against 75 / 3 = 25 lines. With 60 mm used (20 lines), a
-                ' concept of 6 lines gives 26 > 25 and raises otraPagina. The row is still drawn
-                ' on this page.
-                If ((lineas + (desplazamiento / 3)) > (limiteConceptos / 3)) Then otraPagina = True
 
                 fuenteNormal.rSizeMM = 1
                 pagina.AddRightMM(18, 98 + desplazamiento, New RepString(fuenteNormal, CStr(If(IsDBNull(datos.Tables("Conceptos").Rows(indice).Item("Codigo")), "", datos.Tables("Conceptos").Rows(indice).Item("Codigo")))))
@@ -506,6 +524,9 @@ Module PdfFactura
                     Loop
                 End If
 
+                ' Only a Descripcion2 cut at a line break below carries this concept to the next
+                ' page.
+                otraPagina = False
                 If datos.Tables("Conceptos").Rows(indice).Item("Descripcion2").ToString <> "" Then
                     desplazamiento = desplazamiento + 3
                     Dim saltoLinea As String = Chr(13) & Chr(10)
@@ -558,26 +579,28 @@ Module PdfFactura
                             Loop
                             Exit For
                         End If
-                        ' Records where Descripcion2 scanning stands so the next page can start
-                        ' from there through posicion.
-                        siguiente = actual
+                        ' Records where the next Descripcion2 segment starts, past the LF, so the
+                        ' next page can start from there through posicion.
+                        siguiente = actual + 1
                         If desplazamiento > limiteConceptos Then
                             otraPagina = True
                             Exit For
                         End If
-                        ' The flag raised by the line estimate above is dropped while the segments
-                        ' still fit. Only the limit check just before this sets it again.
-                        otraPagina = False
                     Next
                 End If
 
-                ' The loop stops without advancing indice, so the next page starts at this same
-                ' concept. It is flagged as a continuation and resumes Descripcion2 at siguiente.
+                ' When the concept was cut, the loop stops without advancing indice, so the next
+                ' page starts at this same concept. It is flagged as a continuation and resumes
+                ' Descripcion2 at siguiente. A concept printed whole moves indice on.
                 If desplazamiento > limiteConceptos Then
                     desplazamiento = desplazamiento + 3
+                    If Not otraPagina Then indice = indice + 1
                     Exit Do
                 End If
                 indice = indice + 1
+                ' Later concepts on this page are not continuations.
+                continuacion = False
+                posicion = 1
                 desplazamiento = desplazamiento + 3
             Loop
             ' Leaves 3 mm below the last row before the box is closed.
@@ -598,6 +621,9 @@ Module PdfFactura
         ' function return 93.
         If otraPagina = True Then
             GenerarPagina(indice, True, siguiente)
+            desplazamiento = 0
+        ElseIf lineas > 0 And indice <= factura.Conceptos.Length - 1 Then
+            GenerarPagina(indice, False, 1)
             desplazamiento = 0
         End If
 
@@ -739,8 +765,8 @@ Module PdfFactura
 
         totalesAgregados = True
 
-        ' Always reports 27 mm below y, however many tax and retention rows were added.
-        Return y + 27
+        ' Reports 27 mm below y, or 5 mm below the Total row when the rows end lower.
+        Return Math.Max(y + 27, fila + 5)
     End Function
 
     ''' <summary>
@@ -799,9 +825,9 @@ Module PdfFactura
             If factura.Impuestos.totalImpuestosRetenidos <> 0 Then
                 If factura.Impuestos.Retenciones IsNot Nothing Then
                     pagina.AddRightMM(178, fila, New RepString(fuenteNormal, "Retenciones:"))
-                    ' Only the first retention in the XML is printed, under a single "Retenciones"
+                    ' The withheld total from the XML is printed under a single "Retenciones"
                     ' label.
-                    pagina.AddRightMM(199, fila, New RepString(fuenteNormal, Format(CDec(factura.Impuestos.Retenciones(0).importe), "standard")))
+                    pagina.AddRightMM(199, fila, New RepString(fuenteNormal, Format(CDec(factura.Impuestos.totalImpuestosRetenidos), "standard")))
                     fila = fila + 4
                 End If
             End If
@@ -873,10 +899,10 @@ Module PdfFactura
 
         Try
             ' If the seal cannot be split, both lines print an error text instead.
-            selloInicio = Left(timbre.selloSAT, 90)
-            ' 90 + 82 = 172 characters, the Base64 length of a 128-byte value. A seal of exactly
-            ' that length prints whole on two lines.
-            selloFin = Right(timbre.selloSAT, 82)
+            selloInicio = Left(timbre.selloSAT, Math.Max(90, (Len(timbre.selloSAT) + 1) \ 2))
+            ' The first line takes 90 characters, or half of a longer seal, and the second line
+            ' the rest. A 172-character seal prints 90 and 82.
+            selloFin = Mid(timbre.selloSAT, Len(selloInicio) + 1)
 
         Catch ex As Exception
             MsgBox("Error: " & ex.Message.ToString)
@@ -891,8 +917,8 @@ Module PdfFactura
 
         'Sello Digital del CFD
         Try
-            selloInicio = Left(timbre.selloCFD, 90)
-            selloFin = Right(timbre.selloCFD, 82)
+            selloInicio = Left(timbre.selloCFD, Math.Max(90, (Len(timbre.selloCFD) + 1) \ 2))
+            selloFin = Mid(timbre.selloCFD, Len(selloInicio) + 1)
         Catch ex As Exception
             MsgBox("Error: " & ex.Message.ToString)
             selloInicio = "#ERROR AL GENERAR EL SELLO DIGITAL"
@@ -971,6 +997,8 @@ Module PdfFactura
                     renglon += 3
                     linea = Left(resto, ancho)
                     pagina.AddMM(10, 42 + renglon + y, New RepString(fuenteNormal, linea))
+                ElseIf resto <> "" Then
+                    pagina.AddMM(10, 42 + y, New RepString(fuenteNormal, resto))
                 End If
             End If
         Catch ex As Exception
@@ -1267,7 +1295,7 @@ Module PdfFactura
         pagina.AddMM(10, 60, New RepString(fuenteTitulo, "RECEPTOR"))
         pagina.AddMM(9, 85, New RepRectMM(plumaGris, brochaBlanca, 191, 23))
         pagina.AddMM(10, 66, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 1, 105)))
-        pagina.AddMM(10, 69, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 106, factura.Emisor.nombre.ToString.Length)))
+        pagina.AddMM(10, 69, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 106, factura.Receptor.nombre.ToString.Length)))
         pagina.AddMM(10, 72, New RepString(fuenteNormal, factura.Receptor.rfc.ToString))
 
         c = New StringBuilder("")
