@@ -92,6 +92,8 @@ Module PdfOutputCFD
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If ar IsNot Nothing Then ar.Close()
         End Try
 
         Dim ruta = My.Application.Info.DirectoryPath.ToString
@@ -145,7 +147,7 @@ Module PdfOutputCFD
             ' has concepts.
             Dim TotConceptos As Integer = Comprobante.Conceptos.Length - 1
             For z As Integer = 0 To TotConceptos
-                Do While lineas <= 20
+                Do
                     Letras = ds_Cfd.Tables("Conceptos").Rows(z).Item("Descripcion")
                     Do While Letras <> ""
                         Dim lea As String = Left(Letras, noCaracteresxRenglon - Letrasdesc)
@@ -184,7 +186,7 @@ Module PdfOutputCFD
                     End If
 
                     lineas = lineas + 1
-                Loop
+                Loop While False
 
                 If lineas > 20 Or Letrasrec > 32 Then
                     lineas = 0
@@ -192,6 +194,13 @@ Module PdfOutputCFD
                     NoPaginas = NoPaginas + 1
                 End If
             Next
+            If lineas > 0 Or Letrasrec > 0 Then
+                NoPaginas = NoPaginas + 1
+            End If
+            ' DatosTextFoot starts a page at chain line 15 and at every multiple of 38 after it,
+            ' at 100 characters per line.
+            Dim lineasCadena As Integer = (cadenaoriginal.Length + 99) \ 100
+            If lineasCadena > 15 Then NoPaginas = NoPaginas + 1 + (lineasCadena - 1) \ 38
 
 
             ' ReDim without Preserve discards earlier pages. Slots run from 0 to NoPaginas + 1,
@@ -235,6 +244,11 @@ Module PdfOutputCFD
         Catch ex As Exception
             MsgBox(ex.ToString())
         End Try
+
+        If ImgFile IsNot Nothing Then
+            ImgFile.Close()
+            ImgFile = Nothing
+        End If
 
     End Sub
 
@@ -299,11 +313,10 @@ Module PdfOutputCFD
                 End If
 
                 If Letrasrec < 32 Then
-                    LineasxCadena = reng
+                    LineasxCadena = NoConceptosPrevios - NoConceptos
                 Else
-                    ' When no concept has a Descripcion2, reng equals the concept's position on
-                    ' the page. The concept that reached 32 lines is then left for the next page.
-                    LineasxCadena = reng - 1
+                    ' The concept that reached 32 lines is left for the next page.
+                    LineasxCadena = NoConceptosPrevios - NoConceptos - 1
                     Exit Do
                 End If
                 NoConceptosPrevios = NoConceptosPrevios + 1
@@ -409,6 +422,7 @@ Module PdfOutputCFD
             Loop
         Catch ex As Exception
             MsgBox(ex.Message & "  " & reng2 & "    " & LineasxCadena)
+            NoConceptos = NoConceptos + 1
         End Try
 
 
@@ -727,11 +741,10 @@ Module PdfOutputCFD
             End If
         End If
 
-        ' Only the first retention's amount is printed, and only when the total withheld is
-        ' non-zero.
+        ' The total withheld is printed only when it is non-zero.
         If CDbl(Comprobante.Impuestos.totalImpuestosRetenidos) <> 0 Then
             PageArray(NoPage).AddRightMM(178, acumula, New RepString(textpr10bd, "Retenciones:"))
-            PageArray(NoPage).AddRightMM(199, acumula, New RepString(textpr10bd, Format(CDec(Comprobante.Impuestos.Retenciones(0).importe), "standard")))
+            PageArray(NoPage).AddRightMM(199, acumula, New RepString(textpr10bd, Format(CDec(Comprobante.Impuestos.totalImpuestosRetenidos), "standard")))
             acumula = acumula + 4
         End If
 
@@ -859,7 +872,7 @@ Module PdfOutputCFD
 
         If CDbl(Comprobante.Impuestos.totalImpuestosRetenidos) <> 0 Then
             PageArray(NoPage).AddRightMM(178, acumula, New RepString(textpr10bd, "Retenciones:"))
-            PageArray(NoPage).AddRightMM(199, acumula, New RepString(textpr10bd, Format(CDec(Comprobante.Impuestos.Retenciones(0).importe), "standard")))
+            PageArray(NoPage).AddRightMM(199, acumula, New RepString(textpr10bd, Format(CDec(Comprobante.Impuestos.totalImpuestosRetenidos), "standard")))
             acumula = acumula + 4
         End If
 
@@ -896,9 +909,9 @@ Module PdfOutputCFD
         PageArray(NoPage).AddMM(59, 57, New RepRectMM(penp0, brushp0, 105, 35))
         PageArray(NoPage).AddMM(165, 30, New RepRectMM(penp0, brushp0, 35, 8))
         PageArray(NoPage).AddMM(166, 21, New RepString(textpr10bg, "FOLIO"))
-        ' The total shown is NoPaginas - 1. For NoPaginas = 3, the first page reads "Pág. 1 de
-        ' 2.".
-        PageArray(NoPage).AddRightMM(164, 21, New RepString(textpr6, "Pág. " & NoPage.ToString & " de " & (NoPaginas - 1).ToString & "."))
+        ' The total shown is NoPaginas. For NoPaginas = 3, the first page reads "Pág. 1 de
+        ' 3.".
+        PageArray(NoPage).AddRightMM(164, 21, New RepString(textpr6, "Pág. " & NoPage.ToString & " de " & NoPaginas.ToString & "."))
 
         If ImgFile IsNot Nothing Then
             Try
@@ -1080,7 +1093,7 @@ Module PdfOutputCFD
 
         ' Receiver names take up to 105 characters on the first line.
         PageArray(NoPage).AddMM(1, 66, New RepString(textpr10bd, Mid(Comprobante.Receptor.nombre.ToString, 1, 105)))
-        PageArray(NoPage).AddMM(1, 69, New RepString(textpr10bd, Mid(Comprobante.Receptor.nombre.ToString, 106, Comprobante.Emisor.nombre.ToString.Length)))
+        PageArray(NoPage).AddMM(1, 69, New RepString(textpr10bd, Mid(Comprobante.Receptor.nombre.ToString, 106, Comprobante.Receptor.nombre.ToString.Length)))
         PageArray(NoPage).AddMM(1, 72, New RepString(textpr10bd, Comprobante.Receptor.rfc.ToString))
 
         '<DOMICILIO FISCAL>
