@@ -50,6 +50,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.signedInfoField = value
+                Me.RaisePropertyChanged("SignedInfo")
             End Set
         End Property
         
@@ -63,6 +64,7 @@ Namespace XMLGenerador.WSCancelacionService
                 ' The caller's array is stored as is, so changing its bytes afterwards also
                 ' changes this signature value.
                 Me.signatureValueField = value
+                Me.RaisePropertyChanged("SignatureValue")
             End Set
         End Property
         
@@ -74,6 +76,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.keyInfoField = value
+                Me.RaisePropertyChanged("KeyInfo")
             End Set
         End Property
         
@@ -85,6 +88,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.objectField = value
+                Me.RaisePropertyChanged("Object")
             End Set
         End Property
         
@@ -98,6 +102,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.idField = value
+                Me.RaisePropertyChanged("Id")
             End Set
         End Property
         
@@ -144,6 +149,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.canonicalizationMethodField = value
+                Me.RaisePropertyChanged("CanonicalizationMethod")
             End Set
         End Property
         
@@ -155,6 +161,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.signatureMethodField = value
+                Me.RaisePropertyChanged("SignatureMethod")
             End Set
         End Property
         
@@ -166,6 +173,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.referenceField = value
+                Me.RaisePropertyChanged("Reference")
             End Set
         End Property
         
@@ -177,6 +185,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.idField = value
+                Me.RaisePropertyChanged("Id")
             End Set
         End Property
         
@@ -219,6 +228,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.anyField = value
+                Me.RaisePropertyChanged("Any")
             End Set
         End Property
         
@@ -230,6 +240,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.algorithmField = value
+                Me.RaisePropertyChanged("Algorithm")
             End Set
         End Property
         
@@ -294,6 +305,7 @@ Namespace XMLGenerador.WSCancelacionService
                 ' Setting Folios replaces the whole array reference; Nothing is accepted, and then
                 ' no Folios element is written.
                 Me.foliosField = value
+                Me.RaisePropertyChanged("Folios")
             End Set
         End Property
         
@@ -305,6 +317,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.signatureField = value
+                Me.RaisePropertyChanged("Signature")
             End Set
         End Property
         
@@ -316,6 +329,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.rfcReceptorField = value
+                Me.RaisePropertyChanged("RfcReceptor")
             End Set
         End Property
         
@@ -327,6 +341,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.rfcPacField = value
+                Me.RaisePropertyChanged("RfcPac")
             End Set
         End Property
         
@@ -338,6 +353,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.codEstatusField = value
+                Me.RaisePropertyChanged("CodEstatus")
             End Set
         End Property
         
@@ -349,6 +365,7 @@ Namespace XMLGenerador.WSCancelacionService
             End Get
             Set
                 Me.fechaField = value
+                Me.RaisePropertyChanged("Fecha")
             End Set
         End Property
         
