@@ -90,6 +90,8 @@ Module m
         Catch ex As Exception
             MsgBox("Error al obtener datos de xml " & ex.ToString)
             Exit Sub
+        Finally
+            If xe IsNot Nothing Then xe.Close()
         End Try
 
         Dim xPathDelEXE2 As String = My.Application.Info.DirectoryPath.ToString
@@ -117,7 +119,7 @@ Module m
                 End If
             End If
         Catch ex As Exception
-            MsgBox("No se encontro el archivo 'logo.jpg'", MsgBoxStyle.Information, MsgBoxStyle.OkOnly)
+            MsgBox("No se encontro el archivo 'logo.jpg'", MsgBoxStyle.Information Or MsgBoxStyle.OkOnly)
         End Try
 
 
@@ -128,11 +130,11 @@ Module m
             Dim auxContLineas As Integer = 0
             Dim cont2 As Integer = 0
             auxTextoEnCadena = xh.ToString
-            ' Estimated total pages, shown as "Pág. n de N": one per 35 concepts, plus one per 38
+            ' Estimated total pages, shown as "Pág. n de N": one per 2 concepts, plus one per 38
             ' lines of 90 characters of the original string, each rounded up. For example, 40
-            ' concepts and 500 characters give 2 + 1 = 3.
-            xNumAdicional = xn.Conceptos.Length \ 35     'Buscar cada cuantos conceptos entra en una pagina
-            If xdsds.Tables("Conceptos").Rows.Count Mod 35 > 0 Then
+            ' concepts and 500 characters give 20 + 1 = 21.
+            xNumAdicional = xn.Conceptos.Length \ 2     'Buscar cada cuantos conceptos entra en una pagina
+            If xdsds.Tables("Conceptos").Rows.Count Mod 2 > 0 Then
                 xNumAdicional = xNumAdicional + 1
             End If
 
@@ -144,7 +146,7 @@ Module m
 
             ' Pages are stored from index 1, because yAnadirPagina increments xset2 before use.
             ' Index 0 stays empty.
-            ReDim xo(xNumAdicional + 1)     'Tamaño de arreglo de paginas
+            ReDim xo(xNumAdicional + xdsds.Tables("Conceptos").Rows.Count + 1)     'Tamaño de arreglo de paginas
             ' xset indexes both the Conceptos table and xn.Conceptos, and yAnadirDetalle advances
             ' it. The table needs at least one row, or no page exists and xo(xset2) below is
             ' Nothing.
@@ -257,17 +259,18 @@ Module m
             xo(xset2).AddMM(10, 205 + xl + auxADD + ya, New RepString(xs, extLineas))
             xo(xset2).AddMM(10, 208 + xl + auxADD + ya, New RepString(xs, extLineas2))
 
+            Dim xzFacturaOriginal As FileStream = Nothing
             If LlevaFacturaOriginal = True Then
                 Dim xxo As Long
                 ' The image path is the XML path up to and including the last dot, plus "jpg". For
-                ' example, C:\f\A1.xml becomes C:\f\A1.jpg. xz is reused for it.
+                ' example, C:\f\A1.xml becomes C:\f\A1.jpg. It has its own stream, apart from xz.
                 xxo = InStrRev(xf, ".", , CompareMethod.Binary)
                 Dim xXMLFacturaOriginal As String = Left(xf, xxo)
-                xz = New FileStream(xXMLFacturaOriginal + "jpg", FileMode.Open)
+                xzFacturaOriginal = New FileStream(xXMLFacturaOriginal + "jpg", FileMode.Open)
                 If cont2 = 0 Then
-                    xo(xset2).AddRightMM(196, 265 + xl, New RepImageMM(xz, 32, 32))
+                    xo(xset2).AddRightMM(196, 265 + xl, New RepImageMM(xzFacturaOriginal, 32, 32))
                 Else
-                    xo(xset2).AddRightMM(196, 163 + xl, New RepImageMM(xz, 32, 32))
+                    xo(xset2).AddRightMM(196, 163 + xl, New RepImageMM(xzFacturaOriginal, 32, 32))
                 End If
             End If
             xo(xset2).AddMM(10, 220 + xl + auxADD + ya, New RepString(xs, "Folio Fiscal:"))
@@ -302,6 +305,9 @@ Module m
                 RT.ViewPDF(xf & "pdf")
             Catch ex As Exception
                 MsgBox(ex.ToString, MsgBoxStyle.Critical)
+            Finally
+                If xz IsNot Nothing Then xz.Close()
+                If xzFacturaOriginal IsNot Nothing Then xzFacturaOriginal.Close()
             End Try
 
         Catch ex As Exception
@@ -412,9 +418,9 @@ Module m
         xo(xset2).AddMM(10, 178 + xl + ya, New RepString(xs, xd2))
         xo(xset2).AddMM(10, 182 + xl + ya, New RepString(xs, "EFECTOS FISCALES AL PAGO"))
         If xn.formaDePago IsNot Nothing Then
-            xo(xset2).AddMM(56, 174 + xl + ya, New RepString(xs, xn.formaDePago.ToString + "."))
+            xo(xset2).AddMM(56, 182 + xl + ya, New RepString(xs, xn.formaDePago.ToString + "."))
         Else
-            xo(xset2).AddMM(56, 174 + xl + ya, New RepString(xs, "Contado."))
+            xo(xset2).AddMM(56, 182 + xl + ya, New RepString(xs, "Contado."))
         End If
 
         xo(xset2).AddRightMM(198, 166 + ya, New RepString(xs, "Total"))
@@ -477,8 +483,7 @@ Module m
         If xn.Impuestos.totalImpuestosRetenidos <> 0 Then
             If xn.Impuestos.Retenciones IsNot Nothing Then
                 xo(xset2).AddRightMM(178, auXY2_desc + 0, New RepString(xs, "Retenciones:"))
-                ' Only the first withholding's amount is printed.
-                xo(xset2).AddRightMM(199, auXY2_desc + 0, New RepString(xs, Strings.Format(CDec(xn.Impuestos.Retenciones(0).importe), "standard")))
+                xo(xset2).AddRightMM(199, auXY2_desc + 0, New RepString(xs, Strings.Format(CDec(xn.Impuestos.totalImpuestosRetenidos), "standard")))
                 auXY2_desc = auXY2_desc + 4
             End If
         End If
@@ -575,7 +580,7 @@ Module m
         If xn.Impuestos.totalImpuestosRetenidos <> 0 Then
             If xn.Impuestos.Retenciones IsNot Nothing Then
                 xo(xset2).AddRightMM(178, auXY2_desc + 0, New RepString(xs, "Retenciones:"))
-                xo(xset2).AddRightMM(199, auXY2_desc + 0, New RepString(xs, Strings.Format(CDec(xn.Impuestos.Retenciones(0).importe), "standard")))
+                xo(xset2).AddRightMM(199, auXY2_desc + 0, New RepString(xs, Strings.Format(CDec(xn.Impuestos.totalImpuestosRetenidos), "standard")))
                 auXY2_desc = auXY2_desc + 4
             End If
         End If
