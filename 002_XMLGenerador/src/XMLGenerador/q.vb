@@ -165,23 +165,23 @@ Module q
             Dim i As Integer
             ' Datos del documento y del cliente
             Try
-                ' A DBNull in any of these fields, such as a customer with no email through the
-                ' left join, throws. The application then ends.
+                ' A DBNull in any of these fields but Serie, such as a customer with no email
+                ' through the left join, throws. The application then ends.
                 nombre = dtDoc.Rows(0).Item("Nombre")
                 email = dtDoc.Rows(0).Item("Email")
                 noDoc = dtDoc.Rows(0).Item("NoDoc")
                 tipoDoc = dtDoc.Rows(0).Item("TipoDoc")
                 mes = Format(dtDoc.Rows(0).Item("Fecha"), "yyyy-MM")
-                serie = dtDoc.Rows(0).Item("Serie")
-                ' Each row adds "serie-NoDoc, " using the first row's Serie. Rows without a Serie
-                ' add the first row's NoDoc. For example Serie "A" with NoDoc 10 and 11 gives
+                serie = dtDoc.Rows(0).Item("Serie").ToString
+                ' Each row adds "serie-NoDoc, " using its own Serie. Rows without a Serie
+                ' add only their own NoDoc. For example Serie "A" with NoDoc 10 and 11 gives
                 ' "A-10, A-11, ", and the trailing ", " remains.
                 For i = 0 To dtDoc.Rows.Count - 1
                     If Not IsDBNull(dtDoc.Rows(i).Item("Serie")) And dtDoc.Rows(i).Item("Serie").ToString <> "" Then
                         noDocFila = dtDoc.Rows(i).Item("NoDoc")
-                        documentos = documentos & serie & "-" & noDocFila & ", "
+                        documentos = documentos & dtDoc.Rows(i).Item("Serie").ToString & "-" & noDocFila & ", "
                     Else
-                        documentos = documentos & noDoc & ", "
+                        documentos = documentos & dtDoc.Rows(i).Item("NoDoc").ToString & ", "
                     End If
                 Next
             Catch ex As Exception
@@ -331,6 +331,9 @@ Module q
                 MsgBox("Mensaje enviado satisfactoriamente!!", MsgBoxStyle.Information, "VISUAL CAJA 3D x2")
             Catch ex As Exception
                 MsgBox("Error al enviar correo: " & vbCrLf & ex.Message & vbCrLf, MsgBoxStyle.Critical, "Cancelado...")
+            Finally
+                smtp.Dispose()
+                mensaje.Dispose()
             End Try
         End If
     End Function
@@ -370,14 +373,14 @@ Module q
     Private Function PuertoAbierto(ByVal sHostname As String, ByVal iPort As Integer) As Boolean
         Dim bRetorno As Boolean = False
         Dim hostadd As System.Net.IPAddress
-        Dim socket As System.Net.Sockets.Socket
+        Dim socket As System.Net.Sockets.Socket = Nothing
         Dim excepcion As System.Net.Sockets.SocketException
 
-        ' Only the first resolved address is tried. The socket is IPv4, so that address must be
-        ' IPv4. DNS errors are outside the Try and reach the caller.
+        ' Only the first resolved address is tried. The socket uses that address's family.
+        ' DNS errors are outside the Try and reach the caller.
         hostadd = System.Net.Dns.GetHostAddresses(sHostname)(0)
         Try
-            socket = New System.Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
+            socket = New System.Net.Sockets.Socket(hostadd.AddressFamily, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
             socket.Connect(hostadd, iPort)
             If socket.Connected = True Then bRetorno = True
             socket.Close()
@@ -389,6 +392,8 @@ Module q
             Else
                 MessageBox.Show(excepcion.Message)
             End If
+        Finally
+            If socket IsNot Nothing Then socket.Close()
         End Try
         Return bRetorno
     End Function
@@ -434,7 +439,7 @@ Module q
         Dim Ruta As String = New System.IO.DirectoryInfo(Application.StartupPath & "\").FullName
         Try
             ' Shell returns without waiting for addpath.exe to finish.
-            Shell(Ruta & "addpath.exe /Path " & Ruta & " /LangEN /s", AppWinStyle.MinimizedFocus)
+            Shell("""" & Ruta & "addpath.exe"" /Path """ & Ruta & "\"" /LangEN /s", AppWinStyle.MinimizedFocus)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
