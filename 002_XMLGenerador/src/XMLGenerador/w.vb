@@ -67,6 +67,8 @@ Module w
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If ahe IsNot Nothing Then ahe.Close()
         End Try
         Dim LogoJpG As String
         LogoJpG = My.Application.Info.DirectoryPath.ToString
@@ -96,7 +98,7 @@ Module w
         Catch ex As Exception
             ' If no logo file exists, File.Copy throws and logo stays Nothing. ain then skips the
             ' image.
-            MsgBox("No se encontro el archivo 'logo.jpg'", MsgBoxStyle.Information, MsgBoxStyle.OkOnly)
+            MsgBox("No se encontro el archivo 'logo.jpg'", MsgBoxStyle.Information Or MsgBoxStyle.OkOnly)
         End Try
         Try
             ahh.ToString()
@@ -113,7 +115,8 @@ Module w
             ' and 32 description lines per page. A concept with Descripcion2 counts as two
             ' entries.
             For i = 0 To ahn.Conceptos.Length - 1
-                While conceptos <= 20
+                Dim renglonesPrevios As Integer = renglones
+                Dim conceptosPrevios As Integer = conceptos
                     texto = datos.Tables("Conceptos").Rows(i).Item("Descripcion")
                     While texto <> ""
                         Dim trozo As String = Left(texto, ancho - largoCodigo)
@@ -148,17 +151,19 @@ Module w
                         End If
                     End If
 
-                    If renglones >= 32 Then
-                        Exit While
-                    End If
                     conceptos = conceptos + 1
-                End While
-                If conceptos > 20 Or renglones > 32 Then
-                    conceptos = 0
-                    renglones = 0
+                If conceptosPrevios > 20 Or (renglones >= 32 And conceptosPrevios > 0) Then
+                    conceptos = conceptos - conceptosPrevios
+                    renglones = renglones - renglonesPrevios
                     numPaginas = numPaginas + 1
                 End If
             Next
+            ' aij puts 15 chain lines of 100 characters under the concepts, then starts a page at
+            ' its 15th line and at every 38th line after that.
+            Dim lineasCadena As Integer = (ahh.Length + 99) \ 100
+            If lineasCadena > 15 Then
+                numPaginas = numPaginas + 1 + (lineasCadena - 1) \ 38
+            End If
             ' Index 0 is never used, because ain increments paginaActual before creating a page.
             ' So numPaginas + 2 slots cover pages 1 to numPaginas + 1.
             ReDim hojas(numPaginas + 1)
@@ -192,6 +197,10 @@ Module w
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
+        If logo IsNot Nothing Then
+            logo.Close()
+            logo = Nothing
+        End If
 
     End Sub
 
@@ -256,11 +265,11 @@ Module w
 
                 End If
                 'verificar si los renglones de las descripciones llegan a 32
-                If renglones < 32 Then
-                    ' If the 32-line limit is reached, the entry that crossed it is left for the
-                    ' next page.
-                    ultimoConcepto = numConcepto
-                Else : ultimoConcepto = numConcepto - 1
+                If renglones < 32 Or fila = conceptoActual Then
+                    ' If the 32-line limit is reached, the row that crossed it is left for the
+                    ' next page, unless it is the first row on the page.
+                    ultimoConcepto = fila - conceptoActual
+                Else : ultimoConcepto = fila - conceptoActual - 1
                     Exit While
                 End If
 
@@ -338,6 +347,7 @@ Module w
                                 hojas(paginaActual).AddMM(26, 100.5 + despDesc + despDesc2, New Root.Reports.RepString(fuenteTexto, Mid$(Mid$(datos.Tables("Conceptos").Rows(conceptoActual).Item("Descripcion2"), pos, Len(datos.Tables("Conceptos").Rows(conceptoActual).Item("Descripcion2")) - pos + 1), 1, ancho)))
                                 despDesc2 = despDesc2 + 3
                             End If
+                            Exit For
                         End If
                     Next pos
                     ' A Descripcion2 without line breaks wraps like Descripcion, shifted by the
@@ -501,11 +511,9 @@ Module w
             End If
         End If
 
-        ' Only the first retention's amount is printed, though the test uses the overall retained
-        ' total.
         If ahn.Impuestos.totalImpuestosRetenidos <> 0 Then
             hojas(paginaActual).AddRightMM(178.0, renglonY, New Root.Reports.RepString(fuenteTexto, "Retenciones:"))
-            hojas(paginaActual).AddRightMM(199.0, renglonY, New Root.Reports.RepString(fuenteTexto, Format(CDec(ahn.Impuestos.Retenciones(0).importe), "standard")))
+            hojas(paginaActual).AddRightMM(199.0, renglonY, New Root.Reports.RepString(fuenteTexto, Format(CDec(ahn.Impuestos.totalImpuestosRetenidos), "standard")))
             renglonY = renglonY + 4
         End If
 
@@ -770,7 +778,7 @@ Module w
         End If
         If ahn.Impuestos.totalImpuestosRetenidos <> 0 Then
             hojas(paginaActual).AddRightMM(178.0, renglonY, New Root.Reports.RepString(fuenteTexto, "Retenciones:"))
-            hojas(paginaActual).AddRightMM(199.0, renglonY, New Root.Reports.RepString(fuenteTexto, Format(CDec(ahn.Impuestos.Retenciones(0).importe), "standard")))
+            hojas(paginaActual).AddRightMM(199.0, renglonY, New Root.Reports.RepString(fuenteTexto, Format(CDec(ahn.Impuestos.totalImpuestosRetenidos), "standard")))
             renglonY = renglonY + 4
         End If
 
@@ -800,8 +808,8 @@ Module w
         hojas(paginaActual).AddMM(60.0 - 1, 21 + 36, New Root.Reports.RepRectMM(plumaBorde, brochaFondo, 105, 35))
         hojas(paginaActual).AddMM(165, 21 + 9, New Root.Reports.RepRectMM(plumaBorde, brochaFondo, 35.0, 8.0))
         hojas(paginaActual).AddMM(165, 0.0 + 21, New Root.Reports.RepString(fuenteTitulo, "FOLIO"))
-        ' The page label uses numPaginas - 1 as the total.
-        hojas(paginaActual).AddRightMM(164, 0.0 + 21, New Root.Reports.RepString(fuenteChica, "Pág. " & paginaActual.ToString & " de " & CStr(numPaginas - 1) & "."))
+        ' The page label uses totalHojas as the total.
+        hojas(paginaActual).AddRightMM(164, 0.0 + 21, New Root.Reports.RepString(fuenteChica, "Pág. " & paginaActual.ToString & " de " & CStr(totalHojas) & "."))
         If logo IsNot Nothing Then
             Try
 
@@ -967,7 +975,7 @@ Module w
         hojas(paginaActual).AddMM(1.0, 60 + 5 + 20, New Root.Reports.RepRectMM(plumaBorde, brochaFondo, 199.0, 23.0))
         ' The receptor name is split at 105 characters over two lines.
         hojas(paginaActual).AddMM(1.0, 60 + 6, New Root.Reports.RepString(fuenteTexto, Mid$(ahn.Receptor.nombre.ToString, 1, 105)))
-        hojas(paginaActual).AddMM(1.0, 60 + 6 + 3, New Root.Reports.RepString(fuenteTexto, Mid$(ahn.Receptor.nombre.ToString, 106, ahn.Emisor.nombre.ToString.Length)))
+        hojas(paginaActual).AddMM(1.0, 60 + 6 + 3, New Root.Reports.RepString(fuenteTexto, Mid$(ahn.Receptor.nombre.ToString, 106, ahn.Receptor.nombre.ToString.Length)))
         hojas(paginaActual).AddMM(1.0, 60 + 11 + 1, New Root.Reports.RepString(fuenteTexto, ahn.Receptor.rfc.ToString))
         domicilio = New System.Text.StringBuilder("")
         Try
