@@ -46,16 +46,19 @@ Module XMLGeneradorDLL
     Sub cargarXML(ByVal RutaArchivoXML As String, ByVal RutaArchivoSTAR As String, ByVal dataset As DataSet, _
                   ByVal timbre As XMLGenerador.TimbreFiscalDigital, Optional ByVal booPDF As Boolean = False)
         Try
-            ' The flag is never reset here. When set, CadenaSellos also draws a 32 x 32 mm image
+            ' The flag is set from booPDF on each call. When set, CadenaSellos also draws a 32 x 32 mm image
             ' read from the file with the XML's name and a .jpg extension.
             If booPDF = True Then
                 bexento = True
+            Else
+                bexento = False
             End If
 
             ArchivoXML = RutaArchivoXML
             ' The second argument is stored as text, not opened as a file. Its content is printed
             ' line by line as the certification chain in CadenaSellos. The builder is module-level
-            ' and is appended to, not replaced.
+            ' and is emptied before each append.
+            texto1cfd.Length = 0
             texto1cfd.Append(RutaArchivoSTAR)
             XMLData = New StreamReader(ArchivoXML)
             TimbreFiscal = timbre
@@ -67,6 +70,18 @@ Module XMLGeneradorDLL
     End Sub
 
     Sub cargarcomprobante()
+        f = 0
+        cuentaPaginas = 0
+        Rep = New Report(New PdfFormatter)
+        Font = New FontDef(Rep, FontDef.StandardFont.Helvetica)
+        Fp = New FontPropMM(Font, 2, System.Drawing.Color.Black)
+        Fp2 = New FontPropMM(Font, 2, System.Drawing.Color.Black)
+        Fp3 = New FontPropMM(Font, 2, System.Drawing.Color.DarkBlue)
+        Fp4 = New FontPropMM(Font, 2, System.Drawing.Color.Red)
+        Fp5 = New FontPropMM(Font, 1.2, System.Drawing.Color.Black)
+        Fp6 = New FontPropMM(Font, 1.5, System.Drawing.Color.Black)
+        BrushGris = New BrushProp(Rep, System.Drawing.Color.White)
+        PenGris = New PenProp(Rep, 0.2, System.Drawing.Color.Gray)
         Try
 
             Dim sr As New System.Xml.Serialization.XmlSerializer(comprobante.GetType)
@@ -76,6 +91,8 @@ Module XMLGeneradorDLL
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If Not XMLData Is Nothing Then XMLData.Close()
         End Try
 
         Dim TempPath As String = My.Application.Info.DirectoryPath.ToString()
@@ -116,7 +133,8 @@ Module XMLGeneradorDLL
 
             Dim texto = texto1cfd.ToString
             ' Page estimate: 35 concept rows per page, plus the chain text split into 90-character
-            ' lines at 38 lines per page. Example: 70 rows and a 4,000-character chain give 2 + 1
+            ' lines at 38 lines per page; a chain of up to 15 lines fits under the concepts and
+            ' adds no page. Example: 70 rows and a 4,000-character chain give 2 + 1
             ' + 1 = 4 pages, since 4,000 \ 90 = 44 lines and 44 \ 38 = 1 with a remainder of 6.
             ' Every page header prints this total as "de N".
             totalHojas = comprobante.Conceptos.Length \ 35
@@ -126,7 +144,7 @@ Module XMLGeneradorDLL
             End If
             NumPaginasSTAR = texto.Length \ 90
             totalHojas = totalHojas + (NumPaginasSTAR \ 38)
-            If NumPaginasSTAR Mod 38 > 0 Then
+            If NumPaginasSTAR > 15 AndAlso NumPaginasSTAR Mod 38 > 0 Then
                 totalHojas = totalHojas + 1
             End If
 
@@ -169,6 +187,11 @@ Module XMLGeneradorDLL
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
             Exit Sub
+        Finally
+            If Not ImgStream Is Nothing Then
+                ImgStream.Close()
+                ImgStream = Nothing
+            End If
         End Try
 
     End Sub
@@ -242,7 +265,7 @@ Module XMLGeneradorDLL
             If lin >= 40 Then
                 Exit Do
             End If
-            flag1 = cont
+            flag1 = auxf - f
         Loop
 
         ' Each printed line takes 3 mm: with 10 lines, columnas = 126 and the box is 35 mm tall.
@@ -348,7 +371,7 @@ Module XMLGeneradorDLL
             stl = Strings.InStr(d, dato, salto)
             If stl > 0 Then
                 numerosaltos = numerosaltos + 1
-                d = stl + 2
+                d = stl + 1
                 flag = 1
             End If
         Next
@@ -477,11 +500,11 @@ Module XMLGeneradorDLL
             Dim PosPunt As Long = InStrRev(ArchivoXML, ".")
             Dim Temp As String = Left(ArchivoXML, PosPunt)
             ' The image's y ignores posy, unlike the seal and folio lines.
-            ImgStream = New FileStream(Temp & "jpg", FileMode.Open)
+            Dim ImgSello As New MemoryStream(File.ReadAllBytes(Temp & "jpg"))
             If altoCuadro = 0 Then
-                Pages(cuentaPaginas).AddRightMM(196, 62 + columnas, New RepImageMM(ImgStream, 32, 32))
+                Pages(cuentaPaginas).AddRightMM(196, 62 + columnas, New RepImageMM(ImgSello, 32, 32))
             Else
-                Pages(cuentaPaginas).AddRightMM(196, 62 + columnas, New RepImageMM(ImgStream, 32, 32))
+                Pages(cuentaPaginas).AddRightMM(196, 62 + columnas, New RepImageMM(ImgSello, 32, 32))
 
 
             End If
@@ -597,11 +620,10 @@ Module XMLGeneradorDLL
                 Next
             End If
         End If
-        ' Retained taxes show only the first retention's amount, and only when the retained total
-        ' is non-zero.
+        ' Retained taxes show the retained total, only when it is non-zero.
         If Not (comprobante.Impuestos.totalImpuestosRetenidos = 0) Then
             Pages(cuentaPaginas).AddRightMM(178, dex, New RepString(Fp2, "Retenciones:"))
-            Pages(cuentaPaginas).AddRightMM(199, dex, New RepString(Fp2, Format(CDec(comprobante.Impuestos.Retenciones(0).importe), "standard")))
+            Pages(cuentaPaginas).AddRightMM(199, dex, New RepString(Fp2, Format(CDec(comprobante.Impuestos.totalImpuestosRetenidos), "standard")))
             dex = dex + 4
         End If
         If impSTAR > 0 Then
@@ -670,7 +692,7 @@ Module XMLGeneradorDLL
         End If
         If Not (comprobante.Impuestos.totalImpuestosRetenidos = 0) Then
             Pages(cuentaPaginas).AddRightMM(178, dex, New RepString(Fp2, "Retenciones:"))
-            Pages(cuentaPaginas).AddRightMM(199, dex, New RepString(Fp2, Format(CDec(comprobante.Impuestos.Retenciones(0).importe), "standard")))
+            Pages(cuentaPaginas).AddRightMM(199, dex, New RepString(Fp2, Format(CDec(comprobante.Impuestos.totalImpuestosRetenidos), "standard")))
             dex = dex + 4
         End If
         If impSTAR > 0 Then
@@ -697,6 +719,7 @@ Module XMLGeneradorDLL
     ''' </summary>
     Sub nuevapage()
         cuentaPaginas = cuentaPaginas + 1
+        If cuentaPaginas > Pages.GetUpperBound(0) Then ReDim Preserve Pages(cuentaPaginas)
         Pages(cuentaPaginas) = New Page(Rep)
         Dim x4 As System.Text.StringBuilder = New System.Text.StringBuilder("")
 
@@ -814,7 +837,11 @@ Module XMLGeneradorDLL
         Pages(cuentaPaginas).AddMM(39, 31, New RepString(Fp, Mid(comprobante.Emisor.nombre.ToString, 35, comprobante.Emisor.nombre.ToString.Length)))
         Pages(cuentaPaginas).AddMM(39, 35, New RepString(Fp, comprobante.Emisor.rfc.ToString))
         x4 = New System.Text.StringBuilder("")
-        x4.Append(comprobante.Emisor.DomicilioFiscal.calle.ToString)
+        Try
+            x4.Append(comprobante.Emisor.DomicilioFiscal.calle.ToString)
+        Catch ex As Exception
+            x4.Append("")
+        End Try
 
         Try
             x4.Append(" No. " & comprobante.Emisor.DomicilioFiscal.noExterior.ToString & ".")
@@ -896,7 +923,7 @@ Module XMLGeneradorDLL
 
         ' Receiver name split across two lines at 105 characters.
         Pages(cuentaPaginas).AddMM(10, 66, New RepString(Fp2, Mid(comprobante.Receptor.nombre.ToString, 1, 105)))
-        Pages(cuentaPaginas).AddMM(10, 69, New RepString(Fp2, Mid(comprobante.Receptor.nombre.ToString, 106, comprobante.Emisor.nombre.ToString.Length)))
+        Pages(cuentaPaginas).AddMM(10, 69, New RepString(Fp2, Mid(comprobante.Receptor.nombre.ToString, 106, comprobante.Receptor.nombre.ToString.Length)))
         Pages(cuentaPaginas).AddMM(10, 72, New RepString(Fp2, comprobante.Receptor.rfc.ToString))
         x4 = New System.Text.StringBuilder("")
         Try
