@@ -17,8 +17,7 @@ Module g
     Private ke As String                        'Nombre del archivo XML
     Friend kf As String                         'Objeto cmdArchivo: Para seleccionar el archivo XML de entrada
     ''' <summary>
-    ''' Original chain of the digital tax stamp; lg appends to it, so each call adds to whatever
-    ''' text is already here.
+    ''' Original chain of the digital tax stamp; lg empties it and appends the call's chain.
     ''' </summary>
     Friend kg As New System.Text.StringBuilder("")  'Cadena original del timbre fiscal 
     Friend kh As String                         'Para salids de datos
@@ -31,6 +30,7 @@ Module g
     Private kk As Integer = 0                               'Variable para la impresion del pdf (linea superior del string)
     Private kl As Integer = 0
     Private ky As System.IO.FileStream                      'Logotipo
+    Private kyImagen As System.IO.FileStream                'Imagen con el nombre del XML
     Public km As New XMLGenerador.cfdv32.Comprobante        'Objeto principal del documento XML
     ''' <summary>
     ''' Index 0 is never drawn on, because lo raises lb before it creates each page.
@@ -76,10 +76,9 @@ Module g
     ''' </summary>
     Public Sub lg(ByVal c As String, ByVal e As String, ByVal o As System.Data.DataSet, ByVal s As XMLGenerador.TimbreFiscalDigital, Optional ByVal [as] As Boolean = False)
         Try
-            If [as] Then
-                le = True
-            End If
+            le = [as]
             ke = c
+            kg.Length = 0
             kg.Append(e)
             kd = New System.IO.StreamReader(ke)
             lf = s
@@ -106,6 +105,10 @@ Module g
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If kd IsNot Nothing Then
+                kd.Close()
+            End If
         End Try
 
         Dim t As String = My.Application.Info.DirectoryPath.ToString
@@ -147,12 +150,15 @@ Module g
             If ld.Tables("Conceptos").Rows.Count Mod 35 > 0 Then
                 lc += 1
             End If
-            ' The chain prints 90 characters per line and 38 lines per page; e.g. 4000 characters
-            ' give 44 lines, which adds 1 + 1 pages, so 40 rows and this chain make lc = 4.
+            ' The chain prints 90 characters per line and 38 lines per page; up to 15 lines fit
+            ' under the concepts and add no page. E.g. 4000 characters give 44 lines, which adds
+            ' 1 + 1 pages, so 40 rows and this chain make lc = 4.
             s = [if].Length \ 90
-            lc += s \ 38
-            If s Mod 38 > 0 Then
-                lc += 1
+            If [if].Length > 15 * 90 Then
+                lc += s \ 38
+                If s Mod 38 > 0 Then
+                    lc += 1
+                End If
             End If
 
             ' Pages are stored at indexes 1 to lc + 1, one more than the estimate.
@@ -188,6 +194,12 @@ Module g
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
         End Try
+        If ky IsNot Nothing Then
+            ky.Close()
+        End If
+        If kyImagen IsNot Nothing Then
+            kyImagen.Close()
+        End If
     End Sub
 
     ''' <summary>
@@ -254,7 +266,7 @@ Module g
                 Exit While
             End If
 
-            x = n
+            x = n - la
             n += 1
             zz += 1
         End While
@@ -388,7 +400,7 @@ Module g
             If o > 0 Then
                 s += 1
                 ' With Next this resumes the search after the found pair.
-                [by] = o + 2
+                [by] = o + 1
                 [as] = 1
             End If
         Next
@@ -425,7 +437,7 @@ Module g
         kn(lb).AddMM(10, 30 + kk, New Root.Reports.RepString(kr, "Cadena original del complemento de certificación digital del SAT:"))
         o = 0
         [by] = 0
-        ' Any exception inside this loop ends chain printing, and the empty Catch hides it.
+        ' Any exception inside this loop ends chain printing and is passed on to the caller.
         Try
             While Not c = ""
 
@@ -471,7 +483,7 @@ Module g
                 End If
             End While
         Catch
-
+            Throw
         End Try
 
 
@@ -521,11 +533,11 @@ Module g
             ' becomes "a.jpg", and is drawn 32 x 32 mm.
             Dim lo As Long = InStrRev(ke, ".", -1)
             Dim [on] As String = Left(ke, lo)
-            ky = New System.IO.FileStream([on] & "jpg", FileMode.Open)
+            kyImagen = New System.IO.FileStream([on] & "jpg", FileMode.Open)
             If s = 0 Then
-                kn(lb).AddRightMM(196, 62 + kk, New Root.Reports.RepImageMM(ky, 32, 32))
+                kn(lb).AddRightMM(196, 62 + kk, New Root.Reports.RepImageMM(kyImagen, 32, 32))
             Else
-                kn(lb).AddRightMM(196, 62 + kk, New Root.Reports.RepImageMM(ky, 32, 32))
+                kn(lb).AddRightMM(196, 62 + kk, New Root.Reports.RepImageMM(kyImagen, 32, 32))
             End If
 
         End If
@@ -645,10 +657,10 @@ Module g
 
         End Try
         Try
-            ' Shows only the first retention's amount, gated by the retention total being nonzero.
+            ' Shows the retention total when it is nonzero.
             If (km.Impuestos.totalImpuestosRetenidos <> 0) Then
                 kn(lb).AddRightMM(178, son, New Root.Reports.RepString(kr, "Retenciones:"))
-                kn(lb).AddRightMM(199, son, New Root.Reports.RepString(kr, Format(CDec(km.Impuestos.Retenciones(0).importe), "standard")))
+                kn(lb).AddRightMM(199, son, New Root.Reports.RepString(kr, Format(CDec(km.Impuestos.totalImpuestosRetenidos), "standard")))
                 son += 4
             End If
         Catch
@@ -735,7 +747,7 @@ Module g
 
         If (km.Impuestos.totalImpuestosRetenidos <> 0) Then
             kn(lb).AddRightMM(178, son, New Root.Reports.RepString(kr, "Retenciones:"))
-            kn(lb).AddRightMM(199, son, New Root.Reports.RepString(kr, Format(CDec(km.Impuestos.Retenciones(0).importe), "standard")))
+            kn(lb).AddRightMM(199, son, New Root.Reports.RepString(kr, Format(CDec(km.Impuestos.totalImpuestosRetenidos), "standard")))
             son += 4
         End If
 
@@ -763,9 +775,10 @@ Module g
     ''' payment condition and the sender and recipient block.
     ''' </summary>
     Public Sub lo()
-        ' Raises lb before use, so page numbers start at 1 and must stay within the bound set in
-        ' lh.
+        ' Raises lb before use, so page numbers start at 1; kn grows when lb passes the bound set
+        ' in lh.
         lb += 1
+        If lb > kn.GetUpperBound(0) Then ReDim Preserve kn(lb)
         kn(lb) = New Root.Reports.Page(ko)
         Dim c As New System.Text.StringBuilder("")
 
@@ -866,7 +879,11 @@ Module g
         kn(lb).AddMM(39, 35, New Root.Reports.RepString(kq, km.Emisor.rfc.ToString))
 
         c = New System.Text.StringBuilder("")
-        c.Append(km.Emisor.DomicilioFiscal.calle.ToString)
+        Try
+            c.Append(km.Emisor.DomicilioFiscal.calle.ToString)
+        Catch ex As Exception
+            c.Append("")
+        End Try
         Try
             c.Append(" No. " & km.Emisor.DomicilioFiscal.noExterior.ToString & ".")
         Catch ex As Exception
@@ -1077,7 +1094,7 @@ Module g
             kn(lb).AddMM(9, 85, New Root.Reports.RepRectMM(kx, kw, 191, 23))
             kn(lb).AddMM(109, 85, New Root.Reports.RepRectMM(kx, kw, 91, 23))
             kn(lb).AddMM(10, 69, New Root.Reports.RepString(kr, "REMITENTE  " & Mid(km.Receptor.nombre.ToString, 1, 105)))
-            kn(lb).AddMM(10, 72, New Root.Reports.RepString(kr, Mid(km.Receptor.nombre.ToString, 106, km.Emisor.nombre.ToString.Length)))
+            kn(lb).AddMM(10, 72, New Root.Reports.RepString(kr, Mid(km.Receptor.nombre.ToString, 106, km.Receptor.nombre.ToString.Length)))
 
             kn(lb).AddMM(10, 75, New Root.Reports.RepString(kr, "RFC  " & km.Receptor.rfc.ToString))
 
