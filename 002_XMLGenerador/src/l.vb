@@ -27,10 +27,11 @@ Module l
     Dim grayPen As New Root.Reports.PenProp(report, 0.2, System.Drawing.Color.Gray)
 
     Dim logoStream As System.IO.FileStream
+    Dim qrStream As System.IO.FileStream
     Friend vw As Integer
     Dim headerOffset As Integer
     ''' <summary>
-    ''' conceptIndex and pageIndex only ever grow. Nothing here resets them between calls to wu.
+    ''' conceptIndex and pageIndex grow during a run. wu resets them at the start of each call.
     ''' </summary>
     Dim conceptIndex As Integer = 0
     Dim pageIndex As Integer = 0
@@ -46,14 +47,27 @@ Module l
     ''' </summary>
     Public Sub wu(ByVal xmlFile As String, ByVal originalString As String, ByVal dataSet As System.Data.DataSet, ByVal timbreFiscal As XMLGenerador.TimbreFiscalDigital, Optional ByVal withQr As Boolean = False)
         Try
-            ' includeQr is only ever set to True, so once one call asks for the QR, later calls in
-            ' the same process keep it.
+            conceptIndex = 0
+            pageIndex = 0
+            report = New Root.Reports.Report(New Root.Reports.PdfFormatter)
+            fontDef = New Root.Reports.FontDef(report, Root.Reports.FontDef.StandardFont.Helvetica)
+            fontNormal = New Root.Reports.FontPropMM(fontDef, 2, System.Drawing.Color.Black)
+            fontText = New Root.Reports.FontPropMM(fontDef, 2, System.Drawing.Color.Black)
+            fontTitle = New Root.Reports.FontPropMM(fontDef, 2, System.Drawing.Color.DarkBlue)
+            fontRed = New Root.Reports.FontPropMM(fontDef, 2, System.Drawing.Color.Red)
+            fontSmall = New Root.Reports.FontPropMM(fontDef, 1, System.Drawing.Color.Black)
+            fontMedium = New Root.Reports.FontPropMM(fontDef, 1.5, System.Drawing.Color.Black)
+            whiteBrush = New Root.Reports.BrushProp(report, System.Drawing.Color.White)
+            grayPen = New Root.Reports.PenProp(report, 0.2, System.Drawing.Color.Gray)
+            ' includeQr follows withQr on every call.
             If withQr Then
                 includeQr = True
+            Else
+                includeQr = False
             End If
             xmlPath = xmlFile
-            ' This appends rather than replaces, and nothing in this module clears vu, so strings
-            ' from earlier calls in the same process stay ahead of this one.
+            ' vu is cleared first, so only this call's string is kept.
+            vu.Length = 0
             vu.Append(originalString)
             vr = New System.IO.StreamReader(xmlPath)
             timbre = timbreFiscal
@@ -71,6 +85,10 @@ Module l
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If vr IsNot Nothing Then
+                vr.Close()
+            End If
         End Try
 
         appDir = My.Application.Info.DirectoryPath.ToString
@@ -108,8 +126,9 @@ Module l
         Try
             Dim stringLines As Integer = 0
             Dim original As String = vu.ToString
-            ' Rough page count. It allows 35 concepts per page plus one page per 38 lines of 90
-            ' characters of the seal string. Example: 50 concepts and a 3000-character string give
+            ' Rough page count. It allows 35 concepts per page plus, when the seal string has more
+            ' than the 15 lines that fit on the last concept page, one page per 38 lines of 90
+            ' characters of it. Example: 50 concepts and a 3000-character string give
             ' 50\35 = 1, plus 1 for the remainder 15, plus 1 for the 33 string lines, so 3.
             estimatedPages = (wa.Conceptos.Length \ 35)
             If data.Tables("Conceptos").Rows.Count Mod 35 > 0 Then
@@ -117,12 +136,11 @@ Module l
             End If
             stringLines = (original.Length \ 90)
             estimatedPages += stringLines \ 38
-            If stringLines Mod 38 > 0 Then
+            If stringLines Mod 38 > 0 AndAlso stringLines > 15 Then
                 estimatedPages += 1
             End If
             ' This makes room for indices 0 to estimatedPages + 1. xc increments pageIndex before
-            ' each use, so slot 0 stays empty. If the concepts need more pages than that, the
-            ' index fails and the outer Catch ends the run without saving.
+            ' each use, so slot 0 stays empty. If more pages are needed, xc grows the array.
             ReDim pages(estimatedPages + 1)
 
             totalPages = estimatedPages + 1
@@ -153,6 +171,15 @@ Module l
             End Try
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
+        Finally
+            If logoStream IsNot Nothing Then
+                logoStream.Close()
+                logoStream = Nothing
+            End If
+            If qrStream IsNot Nothing Then
+                qrStream.Close()
+                qrStream = Nothing
+            End If
         End Try
     End Sub
     Sub ww()
@@ -212,7 +239,7 @@ Module l
             If lineCount >= 40 Then
                 Exit While
             End If
-            rowsOnPage = countedRows
+            rowsOnPage = rowIndex - conceptIndex
         End While
 
         ' Each line takes 3 mm below the 96 mm header. For example, 10 lines give bodyTop = 126.
@@ -328,8 +355,8 @@ Module l
             found = InStr(pos, text, newLine)
             If found > 0 Then
                 lines += 1
-                ' Next adds 1 more, so the scan resumes three characters after the break starts.
-                pos = found + 2
+                ' Next adds 1 more, so the scan resumes just past the two-character break.
+                pos = found + 1
                 hasBreak = 1
             End If
         Next
@@ -387,8 +414,7 @@ Module l
                         lastPage = lastPage + 1
                         ' ReDim without Preserve empties the array. Afterwards only
                         ' pages(pageIndex), which xc fills right after, is used. If pageIndex + 1
-                        ' passes lastPage, the index fails inside this Try and the rest of the
-                        ' string is silently left off.
+                        ' passes lastPage, xc grows the array.
                         ReDim pages(lastPage)
                         xc()
                         wz()
@@ -465,13 +491,13 @@ Module l
 
             Dim temp As String = Left(xmlPath, position)
 
-            logoStream = New System.IO.FileStream(temp + "jpg", FileMode.Open)
+            qrStream = New System.IO.FileStream(temp + "jpg", FileMode.Open)
             If pageShift = 0 Then
                 ' The QR is placed from bodyTop only, not from offset, so it stays at the same
                 ' spot whatever the string length.
-                pages(pageIndex).AddRightMM(196, 62 + bodyTop, New Root.Reports.RepImageMM(logoStream, 32, 32))
+                pages(pageIndex).AddRightMM(196, 62 + bodyTop, New Root.Reports.RepImageMM(qrStream, 32, 32))
             Else
-                pages(pageIndex).AddRightMM(196, 62 + bodyTop, New Root.Reports.RepImageMM(logoStream, 32, 32))
+                pages(pageIndex).AddRightMM(196, 62 + bodyTop, New Root.Reports.RepImageMM(qrStream, 32, 32))
             End If
 
         End If
@@ -608,10 +634,9 @@ Module l
         End Try
 
         Try
-            ' Only the amount of the first withholding is shown, although the test uses the total.
             If CDbl(wa.Impuestos.totalImpuestosRetenidos) <> 0 Then
                 pages(pageIndex).AddRightMM(178, m, New Root.Reports.RepString(fontText, "Retenciones:"))
-                pages(pageIndex).AddRightMM(199, m, New Root.Reports.RepString(fontText, Format(CDec(wa.Impuestos.Retenciones(0).importe), "standard")))
+                pages(pageIndex).AddRightMM(199, m, New Root.Reports.RepString(fontText, Format(CDec(wa.Impuestos.totalImpuestosRetenidos), "standard")))
 
                 m += 4
             End If
@@ -699,7 +724,7 @@ Module l
 
         If CDbl(wa.Impuestos.totalImpuestosRetenidos) <> 0 Then
             pages(pageIndex).AddRightMM(178, m, New Root.Reports.RepString(fontText, "Retenciones:"))
-            pages(pageIndex).AddRightMM(199, m, New Root.Reports.RepString(fontText, Format(CDec(wa.Impuestos.Retenciones(0).importe), "standard")))
+            pages(pageIndex).AddRightMM(199, m, New Root.Reports.RepString(fontText, Format(CDec(wa.Impuestos.totalImpuestosRetenidos), "standard")))
 
             m += 4
         End If
@@ -724,6 +749,9 @@ Module l
 
         ' This must come before the page is created, which is why slot 0 of pages stays empty.
         pageIndex += 1
+        If pageIndex > pages.GetUpperBound(0) Then
+            ReDim Preserve pages(pageIndex)
+        End If
         pages(pageIndex) = New Root.Reports.Page(report)
 
         Dim lugexp As New System.Text.StringBuilder("")
@@ -824,9 +852,11 @@ Module l
 
         '' ADDED ON 15.1
         lugexp = New System.Text.StringBuilder("")
-        ' calle has no Try, unlike the other parts. A missing DomicilioFiscal or calle ends page
-        ' building in the outer Catch.
-        lugexp.Append(wa.Emisor.DomicilioFiscal.calle.ToString)
+        Try
+            lugexp.Append(wa.Emisor.DomicilioFiscal.calle.ToString)
+        Catch ex As Exception
+            lugexp.Append("")
+        End Try
 
         Try
             lugexp.Append(" No. " + wa.Emisor.DomicilioFiscal.noExterior.ToString + ".")
