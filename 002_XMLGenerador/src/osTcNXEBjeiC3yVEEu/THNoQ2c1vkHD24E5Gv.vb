@@ -29,8 +29,8 @@ Module THNoQ2c1vkHD24E5Gv
     Dim iColumna As Integer = 0
 
     ''' <summary>
-    ''' The type test in tub8bZbnig reads this field before the XML is parsed into it, so it checks
-    ''' the value already held when the call begins.
+    ''' The type test in tub8bZbnig reads this field after the XML is parsed into it, so it checks
+    ''' the document just loaded.
     ''' </summary>
     Public mJk8zcSX9m As New XMLGenerador.cfdv22.Comprobante
 
@@ -58,15 +58,14 @@ Module THNoQ2c1vkHD24E5Gv
 #End Region
     ''' <summary>
     ''' Keeps the dataset for the type test, derives the PDF path, and reads the whole file into
-    ''' puX8gx3SeV; File.Open with only a mode asks for read-write access, so a missing or read-only
-    ''' file throws.
+    ''' puX8gx3SeV; the file is opened for reading only, so a missing file throws.
     ''' </summary>
     Public Sub ess8BPdgfn(ByVal e As String, ByVal o As String, ByVal v As System.Data.DataSet)
         Try
 
             dsDatos = v
             SYf8WE6RDw = Replace(e, ".xml", ".pdf")
-            ECX8OruEql = New StreamReader(IO.File.Open(e, FileMode.Open))
+            ECX8OruEql = New StreamReader(IO.File.Open(e, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
 
             If Not ECX8OruEql Is Nothing Then
                 puX8gx3SeV = ECX8OruEql.ReadToEnd
@@ -77,15 +76,14 @@ Module THNoQ2c1vkHD24E5Gv
     End Sub
 
     Public Sub tub8bZbnig()
-        ' Runs for types I, E and T, or for P when the first row's ID is not "103". Because the
-        ' inner test uses And, dsDatos.Tables(0).Rows(0) is read for any type not I, E or T, so an
-        ' empty table throws even for type N.
-        If mJk8zcSX9m.TipoDeComprobante = "I" OrElse mJk8zcSX9m.TipoDeComprobante = "E" OrElse mJk8zcSX9m.TipoDeComprobante = "T" OrElse (mJk8zcSX9m.TipoDeComprobante = "P" And dsDatos.Tables(0).Rows(0).Item("ID").ToString <> "103") Then
+        ' Runs for types I, E and T, or for P when the first row's ID is not "103". The first row
+        ' of dsDatos.Tables(0) is read only for type P.
+        mJk8zcSX9m = XMLGenerador.cfdv22.Comprobante.LoadXml(puX8gx3SeV)
+        If mJk8zcSX9m.TipoDeComprobante = "I" OrElse mJk8zcSX9m.TipoDeComprobante = "E" OrElse mJk8zcSX9m.TipoDeComprobante = "T" OrElse (mJk8zcSX9m.TipoDeComprobante = "P" AndAlso dsDatos.Tables(0).Rows(0).Item("ID").ToString <> "103") Then
             Try
 
 
 
-                mJk8zcSX9m = XMLGenerador.cfdv22.Comprobante.LoadXml(puX8gx3SeV)
 
                 oReporte = New Report(New PdfFormatter)
 
