@@ -57,6 +57,7 @@ Module t
     Public Sub xmltools(ByVal oDataBase As String, ByVal xPath As String, ByVal xDS As DataSet)
         Try
             _pathXML = oDataBase
+            GeneradorDeXML.Length = 0
             GeneradorDeXML.Append(xPath)
             lector = New StreamReader(_pathXML)
             DS = xDS
@@ -78,6 +79,8 @@ Module t
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If lector IsNot Nothing Then lector.Close()
         End Try
 
         'leer datos y cargar estructuras de linea
@@ -121,16 +124,16 @@ Module t
             Dim texto As String = GeneradorDeXML.ToString
             ' Page-count estimate used for the "Pág. n de N" label. It allows 35 concepts per page
             ' plus one page for a remainder, then adds pages for the chain at 90 characters per
-            ' line and 38 lines per page. For example, 80 concepts and a 1000-character chain give
-            ' 2 + 1 pages for the concepts, then 1000 \ 90 = 11 lines, which adds 1 more page, for
-            ' 4 in all.
+            ' line and 38 lines per page; a chain of up to 1500 characters (15 lines of 100) fits
+            ' under the concepts and adds none. For example, 80 concepts and a 1000-character chain
+            ' give 2 + 1 pages for the concepts and no more, for 3 in all.
             rowcloss = oComprobante.Conceptos.Length \ 35
             If DS.Tables("Conceptos").Rows.Count Mod 35 > 0 Then
                 rowcloss = rowcloss + 1
             End If
             cantiD = texto.Length \ 90
             rowcloss += cantiD \ 38
-            If (cantiD Mod 38) > 0 Then rowcloss += 1
+            If (cantiD Mod 38) > 0 AndAlso texto.Length > 15 * 100 Then rowcloss += 1
 
             ' Slots run from 0 to rowcloss + 1. InitPage increments pageactive before it stores a
             ' page, so index 0 never holds a page and the first page goes in index 1.
@@ -146,6 +149,10 @@ Module t
             ' printing loop stops on the XML count. With zero concept rows the body never runs and
             ' pageactive stays 0.
             Do While PrintRowPosition0 <> DS.Tables("Conceptos").Rows.Count
+                If t.pageactive >= UBound(t.Paginas) Then
+                    ReDim Preserve t.Paginas(t.pageactive + 1)
+                    PrintRowPosition1 = t.pageactive + 1
+                End If
                 InitPage()
                 ConfigurePrintPage()
             Loop
@@ -170,6 +177,7 @@ Module t
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
+        If LogoEmisor IsNot Nothing Then LogoEmisor.Close() : LogoEmisor = Nothing
     End Sub
 
     Public Sub ConfigurePrintPage()
@@ -207,7 +215,6 @@ Module t
                 End If
             Loop
             If Not DS.Tables("Conceptos").Rows(i)("Descripcion2").ToString = "" Then
-                acc += 1
                 ' 0 means no CRLF, so the text is wrapped by width. Otherwise each CRLF-separated
                 ' piece counts as one line.
                 lineas = Obtener_Lineas_Descripcion(DS.Tables("Conceptos").Rows(i)("Descripcion2").ToString)
@@ -335,7 +342,7 @@ Module t
             lf = InStr(j, TextoDescripcion, sepkey)
             If lf > 0 Then
                 acc = acc + 1
-                j = lf + 2
+                j = lf + 1
                 flag = 1
             End If
 
@@ -685,11 +692,10 @@ Module t
             '------------------------------------------------------------------
 
             Try
-                ' Prints only the first retention's amount, and only when the retained total is
-                ' not zero.
+                ' Prints the retained total, only when it is not zero.
                 If Not t.oComprobante.Impuestos.totalImpuestosRetenidos = 0.0 Then
                     t.Paginas(t.pageactive).AddRightMM(178, totalPrintPosition, New RepString(t.FuenteTexto, "Retenciones:"))
-                    t.Paginas(t.pageactive).AddRightMM(199, totalPrintPosition, New RepString(t.FuenteTexto, Format(CDec(t.oComprobante.Impuestos.Retenciones(0).importe), "standard")))
+                    t.Paginas(t.pageactive).AddRightMM(199, totalPrintPosition, New RepString(t.FuenteTexto, Format(CDec(t.oComprobante.Impuestos.totalImpuestosRetenidos), "standard")))
                     totalPrintPosition = totalPrintPosition + 4
                 End If
 
@@ -839,7 +845,7 @@ Module t
 
         If Not t.oComprobante.Impuestos.totalImpuestosRetenidos = 0.0 Then
             t.Paginas(t.pageactive).AddRightMM(178, totalPrintPosition, New RepString(t.FuenteTexto, "Retenciones:"))
-            t.Paginas(t.pageactive).AddRightMM(199, totalPrintPosition, New RepString(t.FuenteTexto, Format(CDec(t.oComprobante.Impuestos.Retenciones(0).importe), "standard")))
+            t.Paginas(t.pageactive).AddRightMM(199, totalPrintPosition, New RepString(t.FuenteTexto, Format(CDec(t.oComprobante.Impuestos.totalImpuestosRetenidos), "standard")))
             totalPrintPosition = totalPrintPosition + 4
         End If
 
@@ -952,8 +958,11 @@ Module t
         'Se cambió la forma de muestra del domicilio fiscal del emisor en la impresión
         'en un solo renglón para que se ajuste al ancho de la página
         CadenaCompletaSoloSelloDigitalEmisor = New StringBuilder("")
-        ' This street is read outside a Try, so DomicilioFiscal and its calle must be present.
-        CadenaCompletaSoloSelloDigitalEmisor.Append(t.oComprobante.Emisor.DomicilioFiscal.calle.ToString())
+        Try
+            CadenaCompletaSoloSelloDigitalEmisor.Append(t.oComprobante.Emisor.DomicilioFiscal.calle.ToString())
+        Catch es As Exception
+            CadenaCompletaSoloSelloDigitalEmisor.Append("")
+        End Try
         Try
             CadenaCompletaSoloSelloDigitalEmisor.Append(" No. " + t.oComprobante.Emisor.DomicilioFiscal.noExterior.ToString() + ".")
         Catch es As Exception
