@@ -51,7 +51,7 @@ Module v
     Public Sub agu(ByVal ruta As String, ByVal cadenaOriginal As String, ByVal ds As DataSet)
         Try
             rutaArchivo = ruta
-            ' Append, not replace: text from an earlier call stays in afw.
+            afw.Length = 0
             afw.Append(cadenaOriginal)
             aft = New StreamReader(rutaArchivo)
             datos = ds
@@ -70,6 +70,8 @@ Module v
         Catch ex As Exception
             MsgBox(ex.ToString)
             Exit Sub
+        Finally
+            If aft IsNot Nothing Then aft.Close()
         End Try
         Dim carpeta As String = My.Application.Info.DirectoryPath.ToString
         Try
@@ -106,15 +108,16 @@ Module v
             Dim tmp As String = afw.ToString
             ' This estimate only feeds the "Pág. x de n" header. The concept and chain loops below
             ' break pages by their own line limits. Example: 80 concepts give 80 \ 35 = 2 pages,
-            ' plus 1 for the remainder. A 4000-character chain gives 44 lines of 90, so 0 + 1 more
-            ' page. The total is 3.
+            ' plus 1 for the remainder. A 4000-character chain gives 44 lines of 90, so 1 + 1 more
+            ' pages; a chain of up to 1500 characters (15 lines of 100) fits under the concepts and
+            ' adds none. The total is 5.
             numPaginas = agc.Conceptos.Length \ 35
             If datos.Tables("Conceptos").Rows.Count Mod 35 > 0 Then
                 numPaginas = numPaginas + 1
             End If
             s = tmp.Length \ 90
             numPaginas = numPaginas + (s \ 38)
-            If (s) Mod 38 > 0 Then
+            If (s) Mod 38 > 0 AndAlso tmp.Length > 15 * 100 Then
                 numPaginas = numPaginas + 1
             End If
             ReDim paginas(numPaginas + 1)
@@ -143,6 +146,7 @@ Module v
         Catch Ex As Exception
             MsgBox(Ex.ToString)
         End Try
+        If logo IsNot Nothing Then logo.Close()
     End Sub
 
     Public Sub agw()
@@ -207,7 +211,7 @@ Module v
             If i >= 40 Then
                 Exit While
             End If
-            cuenta = p
+            cuenta = ii - indiceConcepto
         End While
         ' Lines are 3 mm apart, so the frame's bottom edge is at 96 + 3·i mm. Its height is 3·i +
         ' 5, so its top always falls at 91 mm, just under the "Conceptos" title at 90. Example: 10
@@ -312,9 +316,9 @@ Module v
             posicion = InStr(i, texto, separador)
             If posicion > 0 Then
                 lineas = lineas + 1
-                ' The jump to posicion + 2, plus the loop's own step, resumes the search after the
+                ' The jump to posicion + 1, plus the loop's own step, resumes the search after the
                 ' break.
-                i = posicion + 2
+                i = posicion + 1
                 encontrado = 1
             End If
         Next
@@ -633,7 +637,7 @@ Module v
                 ' prints no row. A non-numeric value throws and the row is skipped.
                 If CDbl(agc.Impuestos.totalImpuestosRetenidos) Then
                     paginas(paginaActual).AddRightMM(178, desc, New RepString(fuenteTexto, "Retenciones:"))
-                    paginas(paginaActual).AddRightMM(199, desc, New RepString(fuenteTexto, Format(CDec(agc.Impuestos.Retenciones(0).importe), "standard")))
+                    paginas(paginaActual).AddRightMM(199, desc, New RepString(fuenteTexto, Format(CDec(agc.Impuestos.totalImpuestosRetenidos), "standard")))
                     desc = desc + 4
                 End If
             Catch
@@ -777,7 +781,7 @@ Module v
         'Retenciones
         If CDbl(agc.Impuestos.totalImpuestosRetenidos) Then
             paginas(paginaActual).AddRightMM(178, desc, New RepString(fuenteTexto, "Retenciones:"))
-            paginas(paginaActual).AddRightMM(199, desc, New RepString(fuenteTexto, Format(CDec(agc.Impuestos.Retenciones(0).importe), "standard")))
+            paginas(paginaActual).AddRightMM(199, desc, New RepString(fuenteTexto, Format(CDec(agc.Impuestos.totalImpuestosRetenidos), "standard")))
             desc = desc + 4
         End If
         paginas(paginaActual).AddRightMM(178, desc, New RepString(fuenteTexto, "Total:"))
@@ -797,6 +801,7 @@ Module v
 
         ' Raised before the page is created, so page numbers start at 1 and match the header text.
         paginaActual = paginaActual + 1
+        If paginaActual > paginas.GetUpperBound(0) Then ReDim Preserve paginas(paginaActual)
         paginas(paginaActual) = New Page(reporte)
         Dim gj As StringBuilder
         gj = New System.Text.StringBuilder("")
@@ -879,8 +884,11 @@ Module v
         paginas(paginaActual).AddMM(39, 31, New RepString(fuenteNormal, Mid(agc.Emisor.nombre.ToString, 31, agc.Emisor.nombre.ToString.Length)))
         paginas(paginaActual).AddMM(39, 35, New RepString(fuenteNormal, agc.Emisor.rfc.ToString))
         gj = New System.Text.StringBuilder("")
-        ' The street is read without a guard, so the XML must carry it for the header to finish.
-        gj.Append(agc.Emisor.DomicilioFiscal.calle.ToString)
+        Try
+            gj.Append(agc.Emisor.DomicilioFiscal.calle.ToString)
+        Catch ex As Exception
+            gj.Append("")
+        End Try
         Try
             gj.Append(" No. " & agc.Emisor.DomicilioFiscal.noExterior.ToString & ".")
         Catch ex As Exception
