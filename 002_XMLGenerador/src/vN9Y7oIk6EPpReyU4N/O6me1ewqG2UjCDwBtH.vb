@@ -312,7 +312,7 @@ Module O6me1ewqG2UjCDwBtH
     End Function
 
     Friend Function hpl7NyCeI2ume1t1WUq(ByVal texto As Object, ByVal buscado As Object, ByVal inicio As Integer, ByVal comparacion As CompareMethod) As Integer
-        Return InStr(texto, buscado, comparacion)
+        Return InStr(inicio, texto, buscado, comparacion)
     End Function
     Friend Sub HHfjr9CyhiIhY4epI90(ByVal objeto As Object)
     End Sub
