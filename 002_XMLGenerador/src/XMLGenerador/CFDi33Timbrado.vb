@@ -64,8 +64,7 @@ Partial Public Class CFDi33
     ''' <summary>XML command: writes the sale's stamped 3.3 XML again from its last TbaVentaFE row,
     ''' without a new stamp. The comprobante is rebuilt with the date of the stored cadena original
     ''' (plain, third parties or carta porte, whichever gives that cadena) and takes the stored seal
-    ''' and stamp; a sale changed since it was stamped is refused. No PDF: ImpresionCfdi keeps its
-    ''' pages from one document to the next, and the XML command regenerates many in one run.</summary>
+    ''' and stamp; a sale changed since it was stamped is refused. No PDF.</summary>
     Public Overloads Sub generarXML()
         If ds Is Nothing Then Exit Sub
         Dim fe = Llenar("FE", "SELECT TOP 1 CadenaOriginal, SelloDigital, UUID, FechaTimbrado, RfcProvCertif, noCertificadoSAT, selloSAT FROM TbaVentaFE " &
