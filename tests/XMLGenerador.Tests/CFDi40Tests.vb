@@ -90,8 +90,7 @@ Public Class CFDi40Tests
 
     <Fact>
     Public Sub PagoLlevaPagos20ConElDocumentoPagado()
-        ' IDCobranza40= from XMLGen's start, after the invoice paid (its own process: the PDF printer
-        ' keeps the pages of the jobs before it in a process).
+        ' IDCobranza40= from XMLGen's start, after the invoice paid.
         Facturar(2, "1", False)
         Dim uuidFactura = Consultar("SELECT UUID FROM TbaVentaFE WHERE IDVenta=2").Rows(0)(0)
         Assert.Empty(CorrerXMLGen("IDCobranza40=1"))
