@@ -21,9 +21,7 @@ Partial Public Class CFDi32
 
             Try
 
-                If Not IsDBNull(cs.Tables("Venta").Rows(0)("Serie")) Then
-
-                    If cs.Tables("Venta").Rows(0)("Serie") <> "" Then
+                    If cs.Tables("Venta").Rows(0)("Serie").ToString <> "" Then
                         rutaXml = dh & cs.Tables("emisor").Rows(0)("rfc") & "-" + cs.Tables("Venta").Rows(0)("serie") + "-" + cs.Tables("Venta").Rows(0)("Nodoc") & ".xml"
                         rutaRespaldo = rutaXml
 
@@ -47,7 +45,6 @@ Partial Public Class CFDi32
                             System.IO.File.Move(rutaXml, rutaRespaldo)
                         End If
                     End If
-                End If
 
             Catch
                 MsgBox("error al acceder rutaFE")
