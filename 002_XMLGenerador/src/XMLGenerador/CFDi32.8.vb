@@ -33,8 +33,7 @@ Partial Public Class CFDi32
         Dim temptext As String
         Try
             Try
-                If Not IsDBNull(cs.Tables("Venta").Rows(0).Item("Serie")) Then
-                    If cs.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+                    If cs.Tables("Venta").Rows(0).Item("Serie").ToString <> "" Then
                         z = dh & cs.Tables("emisor").Rows(0).Item("rfc") & "-" + cs.Tables("Venta").Rows(0).Item("serie") + "-" + cs.Tables("Venta").Rows(0).Item("NoDoc") & ".xml"
                         mFacturaExistente = z
                         If System.IO.File.Exists(z) Then
@@ -57,7 +56,6 @@ Partial Public Class CFDi32
                             System.IO.File.Move(z, mFacturaExistente)
                         End If
                     End If
-                End If
             Catch
                 MsgBox("error al acceder rutaFE")
                 End
