@@ -165,7 +165,8 @@ Partial Public Class CFDi32
 
             df = "||" _
                 & cv.version.ToString & "|" _
-                & cv.FechaTimbrado.ToString & "|" _
+                & cv.UUID.ToString & "|" _
+                & cv.FechaTimbrado.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "|" _
                 & cv.selloCFD.ToString & "|" _
                 & cv.noCertificadoSAT.ToString & "||"
 
@@ -187,7 +188,7 @@ Partial Public Class CFDi32
             Dim codigoQR As QRCode = New QRCode()
             codigoQR.akd("?re=" & eo(cs.Tables("Emisor").Rows(0)("RFC")) _
                     & "&rr=" & eo(cs.Tables("Venta").Rows(0)("RFC")) _
-                    & "&tt=" & Format(cs.Tables("Venta").Rows(0)("Total"), "#0.000000") _
+                    & "&tt=" & Format(cs.Tables("Venta").Rows(0)("Total"), "0000000000.000000") _
                     & "&id=" & cv.UUID.ToString, rutaXml)
         Catch
 

@@ -16,7 +16,7 @@ Partial Public Class CFDi32OleDB
         mn.version = "3.2"
         ' The series is optional. Null or empty leaves mn.serie unset and is not reported as
         ' missing.
-        If Not IsDBNull(ml.Tables("Venta").Rows(0).Item("Serie")) And ml.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+        If Not IsDBNull(ml.Tables("Venta").Rows(0).Item("Serie")) AndAlso ml.Tables("Venta").Rows(0).Item("Serie") <> "" Then
             mn.serie = ml.Tables("Venta").Rows(0).Item("Serie")
         End If
         ' An empty NoDoc counts as missing, the same as null.
@@ -45,7 +45,7 @@ Partial Public Class CFDi32OleDB
         'FORMA DE PAGO
         Try
             ' If the FacturaOriginal table is absent, the lookup fails and the Catch writes the
-            ' single-payment text. If the table exists with no rows, formaDePago is left unset.
+            ' single-payment text. A table with no rows also gives the single-payment text.
             If ml.Tables("FacturaOriginal").Rows.Count > 0 Then
                 If Not IsDBNull(ml.Tables("FacturaOriginal").Rows(0).Item("Parcialidad")) Then
                     If ml.Tables("FacturaOriginal").Rows(0).Item("Parcialidad").ToString <> "" Then
@@ -58,6 +58,8 @@ Partial Public Class CFDi32OleDB
                 Else
                     mn.formaDePago = "Parcialidad 1 DE X"
                 End If
+            Else
+                mn.formaDePago = "Pago en una sola exhibición"
             End If
         Catch
             mn.formaDePago = "Pago en una sola exhibición"
@@ -90,7 +92,7 @@ Partial Public Class CFDi32OleDB
             ' The null check is on SubTotal, but the value written is ImporteConIVA +
             ' ImporteSinIVA. "##0.00##" keeps two to four decimals: 150.5 gives "150.50" and
             ' 1.23456 gives "1.2346".
-            mn.subTotal = Format(ml.Tables("Venta").Rows(0).Item("ImporteConIVA") + ml.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##")
+            mn.subTotal = Format(ceroSiNulo(ml.Tables("Venta").Rows(0).Item("ImporteConIVA")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("ImporteSinIVA")), "##0.00##")
         End If
 
         If IsDBNull(ml.Tables("Venta").Rows(0).Item("DescImporte")) Then
@@ -361,8 +363,8 @@ Partial Public Class CFDi32OleDB
                 End If
                 If Not IsDBNull(ml.Tables("Conceptos").Rows(id).Item("PrecioU")) Then
                     ' The unit value is net of the per-row discount. PrecioU 10 and DescImp 1.5
-                    ' give "8.50". Only PrecioU is checked for null.
-                    mn.Conceptos(id).valorUnitario = Format(ml.Tables("Conceptos").Rows(id).Item("PrecioU") - ml.Tables("Conceptos").Rows(id).Item("DescImp"), "##0.00##")
+                    ' give "8.50". A null DescImp counts as 0.
+                    mn.Conceptos(id).valorUnitario = Format(ml.Tables("Conceptos").Rows(id).Item("PrecioU") - ceroSiNulo(ml.Tables("Conceptos").Rows(id).Item("DescImp")), "##0.00##")
                 End If
                 If Not IsDBNull(ml.Tables("Conceptos").Rows(id).Item("Descripcion")) Then
                     mn.Conceptos(id).descripcion = ml.Tables("Conceptos").Rows(id).Item("Descripcion")
@@ -387,13 +389,13 @@ Partial Public Class CFDi32OleDB
             Try
                 ' If any term throws, iB stays 0. Then no Traslado entries are written and
                 ' totalImpuestosTrasladados becomes "0.00".
-                iB = ml.Tables("Venta").Rows(0).Item("TIVA") + ml.Tables("Venta").Rows(0).Item("TImpuesto2") + ml.Tables("Venta").Rows(0).Item("TImpuesto3") + ml.Tables("Venta").Rows(0).Item("TImpuesto4") + ml.Tables("Venta").Rows(0).Item("TImpuesto5") + ml.Tables("Venta").Rows(0).Item("TImpuesto6") + ml.Tables("Venta").Rows(0).Item("TImpuesto7") + ml.Tables("Venta").Rows(0).Item("TImpuesto8") + ml.Tables("Venta").Rows(0).Item("TImpuesto9") + ml.Tables("Venta").Rows(0).Item("TImpuesto10")
+                iB = ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TIVA")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto2")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto3")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto4")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto5")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto6")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto7")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto8")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto9")) + ceroSiNulo(ml.Tables("Venta").Rows(0).Item("TImpuesto10"))
             Catch
             End Try
             Try
                 ' If any term throws, ISaldo stays 0 and no withholding is reported, unless the ng
                 ' branch below sets it.
-                ISaldo = Val(ml.Tables("Venta").Rows(0).Item("RetencionIVAImp")) + Val(ml.Tables("Venta").Rows(0).Item("RetencionISRImp")) + Val(ml.Tables("Venta").Rows(0).Item("RetencionOtrasImp"))
+                ISaldo = Val(ceroSiNulo(ml.Tables("Venta").Rows(0).Item("RetencionIVAImp"))) + Val(ceroSiNulo(ml.Tables("Venta").Rows(0).Item("RetencionISRImp"))) + Val(ceroSiNulo(ml.Tables("Venta").Rows(0).Item("RetencionOtrasImp")))
             Catch
             End Try
 
