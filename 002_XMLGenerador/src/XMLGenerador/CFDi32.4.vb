@@ -146,9 +146,9 @@ Partial Public Class CFDi32
             TimbreFiscal.selloCFD = docxml("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloCFD").ToString
             TimbreFiscal.selloSAT = docxml("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloSAT").ToString
             TimbreFiscal.version = docxml("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("version").ToString
-            ' Stamp chain in the form "||version|FechaTimbrado|selloCFD|noCertificadoSAT||". The
-            ' date part comes from Date.ToString, not from the attribute text.
-            cadenaorigina = "||" & TimbreFiscal.version.ToString & "|" & TimbreFiscal.FechaTimbrado.ToString & "|" & TimbreFiscal.selloCFD.ToString & "|" & TimbreFiscal.noCertificadoSAT.ToString & "||"
+            ' Stamp chain in the form "||version|UUID|FechaTimbrado|selloCFD|noCertificadoSAT||",
+            ' with the date as "yyyy-MM-ddTHH:mm:ss".
+            cadenaorigina = "||" & TimbreFiscal.version.ToString & "|" & TimbreFiscal.UUID.ToString & "|" & TimbreFiscal.FechaTimbrado.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "|" & TimbreFiscal.selloCFD.ToString & "|" & TimbreFiscal.noCertificadoSAT.ToString & "||"
 
         Catch ex As Exception
             MsgBox("No se pudo obtener el timbre " & ex.Message)
@@ -169,9 +169,9 @@ Partial Public Class CFDi32
         '-------Genero QR para validar la fact electronica----
         Try
             Dim fe As New QRCode
-            ' Query string with re, rr, tt and id. tt uses six decimals, so a total of 1160
-            ' becomes "1160.000000".
-            fe.GeneraQR("?re=" & eo(CStr(Datos.Tables("Emisor").Rows(0)("RFC"))) & "&rr=" & eo(CStr(Datos.Tables("Venta").Rows(0)("RFC"))) & "&tt=" & Format(Datos.Tables("Venta").Rows(0)("Total"), "#0.000000") & "&id=" & TimbreFiscal.UUID.ToString, NombreXML)
+            ' Query string with re, rr, tt and id. tt has ten integer digits and six decimals, so
+            ' a total of 1160 becomes "0000001160.000000".
+            fe.GeneraQR("?re=" & eo(CStr(Datos.Tables("Emisor").Rows(0)("RFC"))) & "&rr=" & eo(CStr(Datos.Tables("Venta").Rows(0)("RFC"))) & "&tt=" & Format(Datos.Tables("Venta").Rows(0)("Total"), "0000000000.000000") & "&id=" & TimbreFiscal.UUID.ToString, NombreXML)
         Catch
         End Try
         '--------
@@ -405,7 +405,7 @@ Partial Public Class CFDi32
     Public Sub VerificarTimbrado()
         Try
             ' Same query string as the QR, but the UUID comes from the stored FE row.
-            Dim reemplazos As String = "?re=" & eo(CStr(Datos.Tables("Emisor").Rows(0)("RFC"))) & "&rr=" & eo(CStr(Datos.Tables("Venta").Rows(0)("RFC"))) & "&tt=" & Format(Datos.Tables("Venta").Rows(0)("Total"), "#0.000000") & "&id=" & datosFE.Tables("fe").Rows(0)("UUID")
+            Dim reemplazos As String = "?re=" & eo(CStr(Datos.Tables("Emisor").Rows(0)("RFC"))) & "&rr=" & eo(CStr(Datos.Tables("Venta").Rows(0)("RFC"))) & "&tt=" & Format(Datos.Tables("Venta").Rows(0)("Total"), "0000000000.000000") & "&id=" & datosFE.Tables("fe").Rows(0)("UUID")
             Dim validacion As New XMLGenerador.ConsultaCFDI.ConsultaCFDIServiceClient
             Dim aa As New SAT.Services.ConsultaCFDIService.Acuse
             aa = validacion.Consulta(reemplazos)
