@@ -161,9 +161,9 @@ Partial Public Class CFDi32OleDB
             tfd1.selloSAT = xmlDoc("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("selloSAT").ToString
             tfd1.version = xmlDoc("cfdi:Comprobante").LastChild("tfd:TimbreFiscalDigital").GetAttribute("version").ToString
 
-            ' Builds "||version|FechaTimbrado|selloCFD|noCertificadoSAT||" from the stamp, for
-            ' example "||v|f|s|n||" with the four stamp values in that order.
-            cadenatimbre = "||" & tfd1.version.ToString & "|" & tfd1.FechaTimbrado.ToString & "|" & tfd1.selloCFD.ToString & "|" & tfd1.noCertificadoSAT.ToString & "||"
+            ' Builds "||version|UUID|FechaTimbrado|selloCFD|noCertificadoSAT||" from the stamp, for
+            ' example "||v|u|f|s|n||" with the five stamp values in that order.
+            cadenatimbre = "||" & tfd1.version.ToString & "|" & tfd1.UUID.ToString & "|" & tfd1.FechaTimbrado.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "|" & tfd1.selloCFD.ToString & "|" & tfd1.noCertificadoSAT.ToString & "||"
         Catch ex As Exception
             MsgBox("No se pudo obtener el timbre " & ex.Message)
             End
@@ -179,9 +179,9 @@ Partial Public Class CFDi32OleDB
         '''CREAR CODIGO QR PARA IMPRIMIR PDF'''
         Try
             Dim qrc As QRCode = New QRCode
-            ' The total goes into the QR text with six decimals, e.g. 1160.5 becomes
-            ' "1160.500000".
-            qrc.ImprimirPDF("?re=" & ds.Tables("Emisor").Rows(0).Item("RFC") & "&rr=" & ds.Tables("Venta").Rows(0).Item("RFC") & "&tt=" & Format(ds.Tables("Venta").Rows(0).Item("Total"), "#0.000000") & "&id=" & tfd1.UUID.ToString, ruta)
+            ' The total goes into the QR text with ten integer digits and six decimals, e.g.
+            ' 1160.5 becomes "0000001160.500000".
+            qrc.ImprimirPDF("?re=" & ds.Tables("Emisor").Rows(0).Item("RFC") & "&rr=" & ds.Tables("Venta").Rows(0).Item("RFC") & "&tt=" & Format(ds.Tables("Venta").Rows(0).Item("Total"), "0000000000.000000") & "&id=" & tfd1.UUID.ToString, ruta)
 
         Catch
         End Try
