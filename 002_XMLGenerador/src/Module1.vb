@@ -104,7 +104,7 @@ Module Module1
             Case "XML"
 
                 Try
-                    If My.Application.CommandLineArgs.Count > 2 Then
+                    If My.Application.CommandLineArgs.Count > 3 Then
                         Dim FechaInicio As String = My.Application.CommandLineArgs.Item(1)
                         Dim FechaFin As String = My.Application.CommandLineArgs.Item(2)
                         Dim tipoDoc As String = My.Application.CommandLineArgs.Item(3)
@@ -161,6 +161,7 @@ Module Module1
                                 MsgBox("No se especificó IDVenta a generar XML", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Cancelado...")
                             End If
                         Catch ex As Exception
+                            Throw
                         End Try
                     End If
                 Catch ex As Exception
@@ -1002,8 +1003,8 @@ Module Module1
                     End Using
 
                     MsgBox(strRes(1), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "XMLGen")
-                Catch
-
+                Catch ex As Exception
+                    MsgBox("Error " & ex.Message)
                 End Try
             Case "Taecel.Ejecutar"
                 Dim idVenta As Integer
@@ -1077,7 +1078,7 @@ Module Module1
                         Dim infoT As String = clientT.Execute(requestT).Content
                         Dim objRespuesta As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(infoT)
                         If CBool(objRespuesta("success")) = True Then
-                            For Each item In objRespuesta("data")
+                            For Each item In {objRespuesta("data")}
                                 Dim transID As String
                                 transID = objRespuesta("data")("transID").ToString
 
