@@ -32,6 +32,9 @@ Public Class CFDi32Tests
         Assert.Equal({"3.2", "A", "15", "sello", "Contado", "201.00", "233.16", "ingreso"},
                      {"version", "serie", "folio", "sello", "condicionesDePago", "subTotal", "total", "tipoDeComprobante"}.Select(Function(a) raiz.GetAttribute(a)))
         Assert.Equal(2, doc.GetElementsByTagName("Concepto", raiz.NamespaceURI).Count)
+        ' The IVA is transferred though the sale's other tax columns are null.
+        Dim traslado = CType(doc.GetElementsByTagName("Traslado", raiz.NamespaceURI)(0), XmlElement)
+        Assert.Equal({"IVA", "16.00", "32.16"}, {"impuesto", "tasa", "importe"}.Select(Function(a) traslado.GetAttribute(a)))
         ' The printer (PdfFactura) writes the total in words with Letras.ack.
         Dim pdf = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Archivo("EKU9003173C9-A-15.pdf")))
         Assert.StartsWith("%PDF", pdf)
@@ -40,6 +43,28 @@ Public Class CFDi32Tests
         Dim fe = Consultar("SELECT UUID, Cancelado FROM TbaVentaFE WHERE IDVenta=1")
         Assert.Equal("UUID", fe.Rows(0)("UUID"))
         Assert.Equal(0, CInt(fe.Rows(0)("Cancelado")))
+    End Sub
+
+    <Fact>
+    Public Sub CartaPorteSinSerieYConVariasPaginas()
+        ' A sale with no serie is written as RFC-folio; the PDF (PdfFactura) prints every concept
+        ' once across its pages, and the rest of a long Observaciones.
+        Ejecutar("UPDATE TbaVenta SET Serie=NULL, Observaciones=@p0 WHERE IDVenta=1", New String("O"c, 120) & "FINDELANOTA")
+        LineasDeVenta(Enumerable.Range(1, 30).Select(Function(k) "P" & k & "-a" & vbCrLf & "P" & k & "-b" & vbCrLf & "P" & k & "-c").ToArray)
+        Assert.Empty(CorrerXMLGen("IDVenta3CP=1"))
+        Assert.True(File.Exists(Archivo("EKU9003173C9-15.xml")))
+        CadaConceptoUnaVez(Archivo("EKU9003173C9-15.pdf"), 30, Enumerable.Range(1, 30).Select(Function(k) "P" & k & "-c").Concat({"FINDELANOTA"}).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub CartaPorteLlevaElImpuesto9ConSuTasa()
+        ' The rate of taxes 6 to 10 is read from tbaSistema (Imp9Porc).
+        Ejecutar("UPDATE TbaVenta SET TImpuesto9=1 WHERE IDVenta=1")
+        Ejecutar("UPDATE tbaSistema SET Imp9Porc=0.08")
+        Assert.Empty(CorrerXMLGen("IDVenta3CP=1 NoPDF"))
+        Dim doc As New XmlDocument
+        doc.Load(Archivo("EKU9003173C9-A-15.xml"))
+        Assert.Contains(doc.GetElementsByTagName("Traslado", "http://www.sat.gob.mx/cfd/3").Cast(Of XmlElement), Function(e) e.GetAttribute("tasa") = "8.00" AndAlso e.GetAttribute("importe") = "1.00")
     End Sub
 
     <Fact>

@@ -49,6 +49,21 @@ Public Class CFDi33Tests
                      Concat({CType(raiz("Receptor", raiz.NamespaceURI), XmlElement).GetAttribute("UsoCFDI")}))
         Assert.Equal("32.16", CType(raiz("Impuestos", raiz.NamespaceURI), XmlElement).GetAttribute("TotalImpuestosTrasladados"))
         Assert.False(File.Exists(Archivo("2024-03", "EKU9003173C9-A-15.jpg")))
+        ' The PDF shows the IVA between SubTotal and Total, and the cash sale as paid at once.
+        Dim pdf = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Archivo("2024-03", "EKU9003173C9-A-15.pdf")))
+        Assert.Matches("\(SubTotal:\)[^(]*\(201\.00\)[\s\S]*?\(32\.16\)[\s\S]*?\(Total:\)", pdf)
+        Assert.Contains("Pago en una sola exhibici", pdf)
+    End Sub
+
+    <Fact>
+    Public Sub PdfLlevaCadaConceptoUnaVezAlCambiarDePagina()
+        ' Two PDFs in one process: a page filled to its limit, then a Descripcion2 cut across pages.
+        LineasDeVenta(PaginaLlena)
+        Facturar(1, "0", False)
+        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), PaginaLlena.Length)
+        LineasDeVenta(String.Join(vbCrLf, Segmentos), "", "OTRA")
+        Facturar(1, "0", False)
+        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), 3, Segmentos.Concat({"OTRA"}).ToArray)
     End Sub
 
     <Fact>

@@ -63,6 +63,19 @@ Public Class CFDi40Tests
                      {"Version", "Serie", "Folio", "TipoDeComprobante", "MetodoPago", "FormaPago", "SubTotal", "Total"}.Select(Function(a) raiz.GetAttribute(a)))
         Assert.Equal("32.16", CType(raiz("Impuestos", raiz.NamespaceURI), XmlElement).GetAttribute("TotalImpuestosTrasladados"))
         Assert.False(File.Exists(Archivo("2024-03", "EKU9003173C9-A-15.jpg")))
+        ' The cash sale (PUE) is printed as paid at once.
+        Assert.Contains("Pago en una sola exhibici", Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Archivo("2024-03", "EKU9003173C9-A-15.pdf"))))
+    End Sub
+
+    <Fact>
+    Public Sub PdfLlevaCadaConceptoUnaVezAlCambiarDePagina()
+        ' Two PDFs in one process: a page filled to its limit, then a Descripcion2 cut across pages.
+        LineasDeVenta(PaginaLlena)
+        Facturar(1, "0", False)
+        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), PaginaLlena.Length)
+        LineasDeVenta(String.Join(vbCrLf, Segmentos), "", "OTRA")
+        Facturar(1, "0", False)
+        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), 3, Segmentos.Concat({"OTRA"}).ToArray)
     End Sub
 
     <Fact>

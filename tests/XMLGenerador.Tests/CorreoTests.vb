@@ -112,6 +112,16 @@ Public Class CorreoTests
     End Sub
 
     <Fact>
+    Public Sub PagoDeVariasVentasNombraCadaDocumento()
+        ' One payment folio over B-20, sale 1 (A-15) and a sale with no serie (7): each by its own serie.
+        Ejecutar("INSERT INTO TbaVenta (IDCliente, Serie, NoDoc, TipoDoc, Fecha, CondPago, SubTotal, DescImporte, Total, TIVA, Observaciones, Cancelado, Afecto) VALUES (1, '', 7, 'F', '2024-04-03 09:00:00', 'P', 10, 0, 11.6, 1.6, '', 0, -1)")
+        Ejecutar("INSERT INTO TbaCobranza (Folio, IDVenta, FechaCobro, Importe, IDFormaPago) VALUES (1, 1, '2024-05-10 12:00:00', 100, 3), (1, 3, '2024-05-10 12:00:00', 5, 3)")
+        Colocar("2024-05", "EKU9003173C9-B-20-P-1")
+        Assert.Equal({"Mensaje enviado satisfactoriamente!!"}, Enviar(1, 2, 2))
+        Assert.Contains("Subject: Complemento de Pago  B-20, A-15, 7,  emitida por EKU9003173C9", Correo())
+    End Sub
+
+    <Fact>
     Public Sub BarcodeConsignacionEnviaElCodigoSinAdjuntos()
         ' BarcodeConsignacion=1 IDSis=2: the warehouse's code (Observaciones) to the customer with its Codigo.
         Ejecutar("INSERT INTO TbaAlmacen (Codigo, Descripcion, Observaciones) VALUES (@p0, @p1, @p2)", "C1", "Consignación", "CONS-0042")

@@ -54,6 +54,31 @@ Public MustInherit Class PruebasCFDi
         Return Path.Combine(rutaFE, mes, nombre)
     End Function
 
+    ''' <summary>Sale 1's lines replaced by one line a Descripcion2, each of its own product
+    ''' PRODUCTO-01, PRODUCTO-02, ...</summary>
+    Protected Sub LineasDeVenta(ParamArray descripciones2() As String)
+        Ejecutar("DELETE FROM TbaVentaDet WHERE IDVenta=1")
+        For i = 1 To descripciones2.Length
+            Dim codigo = "X" & i.ToString("00")
+            Ejecutar("INSERT INTO TbaProducto (Codigo, Descripcion, IDUMed, Precio1, IVA, CodigoSAT) VALUES (@p0, @p1, 1, 10, 0.16, '31161500')", codigo, "PRODUCTO-" & i.ToString("00"))
+            Ejecutar("INSERT INTO TbaVentaDet (IDVenta, IDProducto, Descripcion2, Cantidad, PrecioU, DescImp, Importe, IVAImporte) VALUES (1, @p0, @p1, 1, 10, 0, 10, 1.6)",
+                     Consultar("SELECT IDProducto FROM TbaProducto WHERE Codigo=@p0", codigo).Rows(0)(0), descripciones2(i - 1))
+        Next
+    End Sub
+
+    ''' <summary>Lines that break the PDF's pages: a page filled to its limit by lines with a short
+    ''' note, then one Descripcion2 of 30 segments cut across pages.</summary>
+    Protected Shared ReadOnly PaginaLlena As String() = {"", ""}.Concat(Enumerable.Repeat("NOTA-CORTA", 8)).Concat({"", "", "", ""}).ToArray
+    Protected Shared ReadOnly Segmentos As String() = Enumerable.Range(1, 30).Select(Function(k) "SEGMENTO-" & k.ToString("00")).ToArray
+
+    ''' <summary>Each line's product and each segment stands once in the PDF's text.</summary>
+    Protected Shared Sub CadaConceptoUnaVez(rutaPdf As String, lineas As Integer, ParamArray textos() As String)
+        Dim pdf = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(rutaPdf))
+        For Each texto In Enumerable.Range(1, lineas).Select(Function(i) "PRODUCTO-" & i.ToString("00")).Concat(textos)
+            Assert.True(Text.RegularExpressions.Regex.Matches(pdf, Text.RegularExpressions.Regex.Escape(texto) & "(?![0-9])").Count = 1, texto)
+        Next
+    End Sub
+
     ''' <summary>The stamped XML at rutaXml: its seal verifies with the cadena original of XMLGen's
     ''' XSLT/&lt;xsltCadena&gt; (returned in cadena), and its stamp (tfd) is one the PAC stand-in issued.</summary>
     Protected Function VerificarSello(rutaXml As String, xsltCadena As String, ByRef cadena As String, ByRef tfd As XmlElement) As XmlDocument
