@@ -8,9 +8,9 @@ Imports System.Xml.Serialization
 Imports ThoughtWorks.QRCode.Codec
 Imports System.Web.Script.Serialization
 
-Namespace EQiyKeZss3yHDdKb67
+Namespace ReportePdfCfdi32
 
-Module RcfEioPCbD9VI5sk4Z
+Module ReporteCfdi32
 
     ''' <summary>
     ''' Read once, when the module is first used, from Environment.CommandLine, which holds the
@@ -19,14 +19,14 @@ Module RcfEioPCbD9VI5sk4Z
     ''' </summary>
     Private lineaComandos As String = Environment.CommandLine
 
-    Friend eVVs77Df99 As System.IO.StreamReader
+    Friend lector As System.IO.StreamReader
     Private cadena As String
     Friend dY3sXLvL1j As String
     ''' <summary>
     ''' Starts with zero length, and because it is a module field it keeps its text between calls,
     ''' so anything appended stays until the builder is cleared.
     ''' </summary>
-    Friend SVvs8eZfg9 As New System.Text.StringBuilder("")
+    Friend textoAcumulado As New System.Text.StringBuilder("")
     Friend QR4sHKYwye As String
     Friend S8asLLPHT6 As Integer
     Private convertidorLetras As New XMLGenerador.Letras            'Para convertir numeros a letras
@@ -37,7 +37,7 @@ Module RcfEioPCbD9VI5sk4Z
     ''' same invoice object; filling it twice without assigning a new instance mixes the data of
     ''' both runs.
     ''' </summary>
-    Public QAss2k0lOp As New XMLGenerador.cfdv32.Comprobante
+    Public comprobante As New XMLGenerador.cfdv32.Comprobante
     ''' <summary>
     ''' Visual Basic declares arrays by upper bound, so this is an array of one slot at index 0,
     ''' which starts as Nothing; holding a second page needs ReDim Preserve.
@@ -56,33 +56,33 @@ Module RcfEioPCbD9VI5sk4Z
     Private fuente As Root.Reports.FontDef = New Root.Reports.FontDef(reporte, Root.Reports.FontDef.StandardFont.Helvetica)
     ''' <summary>
     ''' FontPropMM takes its size in millimetres, so 2 gives text 2 mm high. The colour is whatever
-    ''' w6a8d70cj0tCSNDo8I4 returns during module initialization and stays fixed from then on;
+    ''' ColorContenido returns during module initialization and stays fixed from then on;
     ''' changing that function later does not recolour this font.
     ''' </summary>
-    Private fuenteBase As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 2, w6a8d70cj0tCSNDo8I4())
+    Private fuenteBase As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 2, ColorContenido())
     ''' <summary>
     ''' Same size and colour as fuenteBase but a separate object, so setting bold or another
     ''' property on one leaves the other unchanged.
     ''' </summary>
-    Private fuenteContenido As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 2, w6a8d70cj0tCSNDo8I4()) 'contenido
-    Private fuenteTitulos As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 2, jvySIC044gkiUakeOSF()) 'titulos
-    Private fuenteDatos As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 2, H7F6n40oKQ4ML9kmkOt()) 'datos
+    Private fuenteContenido As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 2, ColorContenido()) 'contenido
+    Private fuenteTitulos As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 2, ColorTitulos()) 'titulos
+    Private fuenteDatos As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 2, ColorDatos()) 'datos
     ''' <summary>
     ''' The only font with a literal colour, so it does not depend on the colour functions below; at
     ''' 1.2 mm it is the smallest here, under fuenteMediana at 1.5 mm and the 2 mm of the rest.
     ''' </summary>
     Private fuenteMinima As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 1.2, Color.Black)
-    Private fuenteMediana As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 1.5, w6a8d70cj0tCSNDo8I4())
+    Private fuenteMediana As Root.Reports.FontProp = New Root.Reports.FontPropMM(fuente, 1.5, ColorContenido())
     ''' <summary>
     ''' White fill tied to reporte; filling a shape with it covers whatever was drawn beneath it on
     ''' the page.
     ''' </summary>
     Private brochaBlanca As Root.Reports.BrushProp = New Root.Reports.BrushProp(reporte, Color.White)
     ''' <summary>
-    ''' Line width 0.2, with its colour taken once from kxUSjR0UDyeR6hAWY85 while the module
+    ''' Line width 0.2, with its colour taken once from ColorPluma while the module
     ''' initializes.
     ''' </summary>
-    Private pluma As Root.Reports.PenProp = New Root.Reports.PenProp(reporte, 0.2, kxUSjR0UDyeR6hAWY85())
+    Private pluma As Root.Reports.PenProp = New Root.Reports.PenProp(reporte, 0.2, ColorPluma())
     Private archivo As FileStream
     Private longitudFolio As Integer
     Private numeroHoja As Integer = 0
@@ -96,7 +96,7 @@ Module RcfEioPCbD9VI5sk4Z
     ''' Receives the output folder and the file name separately, plus the data set and the digital
     ''' stamp; copia is optional and defaults to False, so callers that leave it out get False.
     ''' </summary>
-    Public Sub hv8shhEplC(ByVal ruta As String, ByVal nombreArchivo As String, ByVal datosReporte As Data.DataSet, ByVal timbreFiscal As XMLGenerador.TimbreFiscalDigital, Optional ByVal copia As Boolean = False)
+    Public Sub GenerarPDF(ByVal ruta As String, ByVal nombreArchivo As String, ByVal datosReporte As Data.DataSet, ByVal timbreFiscal As XMLGenerador.TimbreFiscalDigital, Optional ByVal copia As Boolean = False)
 
     End Sub
 
@@ -126,22 +126,22 @@ Module RcfEioPCbD9VI5sk4Z
     ''' those fonts, which are still Nothing or zero then. With no Return it yields the default
     ''' Color value, Color.Empty.
     ''' </summary>
-    Friend Function w6a8d70cj0tCSNDo8I4() As Color
+    Friend Function ColorContenido() As Color
     End Function
     ''' <summary>
     ''' Supplies only the colour of fuenteTitulos, read a single time during module initialization.
     ''' </summary>
-    Friend Function jvySIC044gkiUakeOSF() As Color
+    Friend Function ColorTitulos() As Color
     End Function
     ''' <summary>
     ''' Supplies only the colour of fuenteDatos, read a single time during module initialization.
     ''' </summary>
-    Friend Function H7F6n40oKQ4ML9kmkOt() As Color
+    Friend Function ColorDatos() As Color
     End Function
     ''' <summary>
     ''' Supplies the colour of the pen pluma rather than of any font.
     ''' </summary>
-    Friend Function kxUSjR0UDyeR6hAWY85() As Color
+    Friend Function ColorPluma() As Color
     End Function
 
 

@@ -6,7 +6,7 @@ Imports System.Data
 Imports System.Drawing
 Imports System.BitConverter
 
-Namespace igQ6CL74GLa9dn3eNr
+Namespace GeneradorPDFCfdi32
 Partial Module GeneradorPDF
 
 #Region " Variables "

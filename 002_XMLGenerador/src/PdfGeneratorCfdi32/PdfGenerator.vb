@@ -1,6 +1,6 @@
 Imports XMLGenerador
 
-Namespace tB8OMVxoEZvwhF7FAo
+Namespace PdfGeneratorCfdi32
     Module PdfGenerator
         ''' <summary>
         ''' The single report that every font, brush and pen below is bound to. Module fields

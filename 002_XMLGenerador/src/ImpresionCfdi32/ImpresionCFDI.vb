@@ -3,7 +3,7 @@ Imports System.Text
 Imports Root.Reports
 Imports System.Reflection
 Imports XMLGenerador.cfdv32
-Namespace jOFMeuepJkMtG9qskW
+Namespace ImpresionCfdi32
 Friend Module ImpresionCFDI
 
     Dim selectorTexto As String = CStr("aEmUTR1Et1")

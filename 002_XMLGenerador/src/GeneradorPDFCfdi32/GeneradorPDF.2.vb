@@ -7,7 +7,7 @@ Imports System.Math
 Imports System.Windows.Forms
 Imports System.Convert
 
-Namespace igQ6CL74GLa9dn3eNr
+Namespace GeneradorPDFCfdi32
 Partial Module GeneradorPDF
 
     Public Sub ConfigurarPagina()

@@ -6,7 +6,7 @@ Imports System.Net.Mail
 Imports Root.Reports
 Imports XMLGenerador
 
-Namespace RLlxMw5JIfiqUre3th
+Namespace GeneradorCfdi32
 ''' <summary>
 ''' Keeps one process-wide set of state for building a CFDI invoice and printing it with Report.NET:
 ''' the comprobante object, working counters, and one PDF report with the fonts, brush and pen bound

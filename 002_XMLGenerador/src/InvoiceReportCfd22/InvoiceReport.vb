@@ -3,7 +3,7 @@ Imports System.Text
 Imports Root.Reports
 Imports XMLGenerador
 
-Namespace lcvVuOOydqKGHjpVWR
+Namespace InvoiceReportCfd22
 Module InvoiceReport
 
     Public comprobante As New cfdv22.Comprobante
