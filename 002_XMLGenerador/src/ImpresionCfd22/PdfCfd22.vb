@@ -3,36 +3,36 @@ Imports System.Drawing.Printing
 Imports Root.Reports
 Imports System.IO
 
-Namespace osTcNXEBjeiC3yVEEu
-Module THNoQ2c1vkHD24E5Gv
+Namespace ImpresionCfd22
+Module PdfCfd22
 #Region "Declaraciones"
     Dim sFolio As String = String.Empty
 
 
     ''' <summary>
-    ''' Opened by ess8BPdgfn and closed only by DnD8lvVG0q, so the source file stays open between
+    ''' Opened by AbrirArchivo and closed only by CerrarArchivo, so the source file stays open between
     ''' those two calls.
     ''' </summary>
-    Friend ECX8OruEql As StreamReader
+    Friend srArchivoXml As StreamReader
     Dim sRutaPdf As String
 
-    Friend puX8gx3SeV As String
+    Friend sContenidoXml As String
     Friend W9989dPyBE As New System.Text.StringBuilder("")
     ''' <summary>
     ''' The source path with every ".xml" replaced by ".pdf", matched case-sensitively; only its
     ''' folder and base name are used later to build the saved PDF path.
     ''' </summary>
-    Friend SYf8WE6RDw As String
-    Friend iuK8irwqmm As Integer
+    Friend sRutaBasePdf As String
+    Friend iPaginaActual As Integer
     Dim oLetras As New XMLGenerador.Letras
     Dim iRenglon As Integer = 0
     Dim iColumna As Integer = 0
 
     ''' <summary>
-    ''' The type test in tub8bZbnig reads this field after the XML is parsed into it, so it checks
+    ''' The type test in GenerarReportePdf reads this field after the XML is parsed into it, so it checks
     ''' the document just loaded.
     ''' </summary>
-    Public mJk8zcSX9m As New XMLGenerador.cfdv22.Comprobante
+    Public oComprobante As New XMLGenerador.cfdv22.Comprobante
 
     Dim aPaginas(0) As Page
     Dim oReporte As New Report(New PdfFormatter)
@@ -58,28 +58,28 @@ Module THNoQ2c1vkHD24E5Gv
 #End Region
     ''' <summary>
     ''' Keeps the dataset for the type test, derives the PDF path, and reads the whole file into
-    ''' puX8gx3SeV; the file is opened for reading only, so a missing file throws.
+    ''' sContenidoXml; the file is opened for reading only, so a missing file throws.
     ''' </summary>
-    Public Sub ess8BPdgfn(ByVal e As String, ByVal o As String, ByVal v As System.Data.DataSet)
+    Public Sub AbrirArchivo(ByVal e As String, ByVal o As String, ByVal v As System.Data.DataSet)
         Try
 
             dsDatos = v
-            SYf8WE6RDw = Replace(e, ".xml", ".pdf")
-            ECX8OruEql = New StreamReader(IO.File.Open(e, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            sRutaBasePdf = Replace(e, ".xml", ".pdf")
+            srArchivoXml = New StreamReader(IO.File.Open(e, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
 
-            If Not ECX8OruEql Is Nothing Then
-                puX8gx3SeV = ECX8OruEql.ReadToEnd
+            If Not srArchivoXml Is Nothing Then
+                sContenidoXml = srArchivoXml.ReadToEnd
             End If
         Catch ex As Exception
             Throw ex
         End Try
     End Sub
 
-    Public Sub tub8bZbnig()
+    Public Sub GenerarReportePdf()
         ' Runs for types I, E and T, or for P when the first row's ID is not "103". The first row
         ' of dsDatos.Tables(0) is read only for type P.
-        mJk8zcSX9m = XMLGenerador.cfdv22.Comprobante.LoadXml(puX8gx3SeV)
-        If mJk8zcSX9m.TipoDeComprobante = "I" OrElse mJk8zcSX9m.TipoDeComprobante = "E" OrElse mJk8zcSX9m.TipoDeComprobante = "T" OrElse (mJk8zcSX9m.TipoDeComprobante = "P" AndAlso dsDatos.Tables(0).Rows(0).Item("ID").ToString <> "103") Then
+        oComprobante = XMLGenerador.cfdv22.Comprobante.LoadXml(sContenidoXml)
+        If oComprobante.TipoDeComprobante = "I" OrElse oComprobante.TipoDeComprobante = "E" OrElse oComprobante.TipoDeComprobante = "T" OrElse (oComprobante.TipoDeComprobante = "P" AndAlso dsDatos.Tables(0).Rows(0).Item("ID").ToString <> "103") Then
             Try
 
 
@@ -90,7 +90,7 @@ Module THNoQ2c1vkHD24E5Gv
                 ' Keeps a single page slot and fills it with a page of the new report.
                 ReDim Preserve aPaginas(0)
                 aPaginas(0) = oReporte.NewPage()
-                iuK8irwqmm = 0
+                iPaginaActual = 0
 
                 ' Fonts, brush and pen are built against a specific Report, so they are rebuilt
                 ' for the new oReporte.
@@ -111,7 +111,7 @@ Module THNoQ2c1vkHD24E5Gv
 
                 'Inicio generar PDF
 
-                sRutaPdf = System.IO.Path.GetDirectoryName(SYf8WE6RDw) + "\" + Replace(System.IO.Path.GetFileNameWithoutExtension(SYf8WE6RDw) & Now.Ticks.ToString, ".", "") & ".pdf"
+                sRutaPdf = System.IO.Path.GetDirectoryName(sRutaBasePdf) + "\" + Replace(System.IO.Path.GetFileNameWithoutExtension(sRutaBasePdf) & Now.Ticks.ToString, ".", "") & ".pdf"
 
                 ' Ticks are added to the name and dots are stripped, so "C:\f\A.1.pdf" becomes
                 ' "C:\f\A1" plus the tick count, plus ".pdf".
@@ -128,11 +128,11 @@ Module THNoQ2c1vkHD24E5Gv
     End Sub
 
     ''' <summary>
-    ''' Throws if ess8BPdgfn has not opened the reader first.
+    ''' Throws if AbrirArchivo has not opened the reader first.
     ''' </summary>
-    Public Sub DnD8lvVG0q()
+    Public Sub CerrarArchivo()
 
-        ECX8OruEql.Close()
+        srArchivoXml.Close()
     End Sub
 
     ''' <summary>

@@ -8,27 +8,27 @@ Imports System.IO
 Imports System.Text
 Imports Microsoft.VisualBasic.ControlChars
 Imports System.Drawing.Printing
-Namespace vN9Y7oIk6EPpReyU4N
+Namespace ImpresionXmlPdf
 ''' <summary>
 ''' Module members are implicitly Shared, so the report, fonts, buffers and counters below exist
 ''' once for the whole application and keep their values from one call to the next. Because Option
 ''' Strict is Off, the helpers that take Object parameters bind their member calls at run time: a
 ''' missing member raises MissingMemberException instead of a compile error.
 ''' </summary>
-Module O6me1ewqG2UjCDwBtH
+Module ImpresorPdfCfd22
 
     ' Archivo XML...
-    Private archivoXml As String = CStr(afKwYlCoK5JJLBFb8fs())
+    Private archivoXml As String = CStr(ObtenerArchivoXml())
 
     ' Buffer...
-    Friend NlMHtETNF4 As StreamReader
+    Friend lectorBuffer As StreamReader
     Private lineaBuffer As String
     Friend OpeHDM0IBQ As String
     ''' <summary>
     ''' Starts as an empty builder. Being module-level, it keeps whatever text was appended earlier
     ''' unless the caller clears it.
     ''' </summary>
-    Friend zpbHzTwtgI As StringBuilder = New StringBuilder("")
+    Friend textoAcumulado As StringBuilder = New StringBuilder("")
     Friend V5YLf1912U As String
     Friend TFFLeh1Z6u As Integer
 
@@ -43,7 +43,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Created eagerly, so code that reads it before any invoice is loaded gets an empty
     ''' Comprobante, not Nothing.
     ''' </summary>
-    Public SE3LFYtb1m As XMLGenerador.cfdv22.Comprobante = New XMLGenerador.cfdv22.Comprobante()
+    Public comprobanteCfd As XMLGenerador.cfdv22.Comprobante = New XMLGenerador.cfdv22.Comprobante()
     '-----------------------------------------------------------------------------
 
 
@@ -66,34 +66,34 @@ Module O6me1ewqG2UjCDwBtH
     '-----------------------------------------------------------------
     Private fuente As FontDef = New FontDef(reporte, FontDef.StandardFont.Helvetica)
     ''' <summary>
-    ''' Helvetica at 2 mm height. The color comes from EE0taaCUM828eSDBn18, which is evaluated once
+    ''' Helvetica at 2 mm height. The color comes from ColorTexto, which is evaluated once
     ''' at initialization.
     ''' </summary>
-    Private fuenteTexto As FontProp = New FontPropMM(fuente, 2, EE0taaCUM828eSDBn18())
+    Private fuenteTexto As FontProp = New FontPropMM(fuente, 2, ColorTexto())
     ''' <summary>
     ''' Same definition, height and color source as fuenteTexto, but a separate FontProp instance,
     ''' so changing one does not affect the other.
     ''' </summary>
-    Private fuenteTexto2 As FontProp = New FontPropMM(fuente, 2, EE0taaCUM828eSDBn18())
+    Private fuenteTexto2 As FontProp = New FontPropMM(fuente, 2, ColorTexto())
     ''' <summary>
     ''' Unlike the other fonts, this color is fixed in place rather than taken from a helper.
     ''' </summary>
     Private fuenteTitulo As FontProp = New FontPropMM(fuente, 2, Color.DarkBlue)
-    Private fuenteResaltada As FontProp = New FontPropMM(fuente, 2, R7dbV6CHJcdjTgykjsR())
+    Private fuenteResaltada As FontProp = New FontPropMM(fuente, 2, ColorResaltado())
     ''' <summary>
     ''' A 1.5 mm variant for small print; the color source is the same as fuenteTexto.
     ''' </summary>
-    Private fuenteChica As FontProp = New FontPropMM(fuente, 1.5, EE0taaCUM828eSDBn18())
-    Private fuenteChica2 As FontProp = New FontPropMM(fuente, 1.5, EE0taaCUM828eSDBn18())
+    Private fuenteChica As FontProp = New FontPropMM(fuente, 1.5, ColorTexto())
+    Private fuenteChica2 As FontProp = New FontPropMM(fuente, 1.5, ColorTexto())
     ''' <summary>
-    ''' Fill brush bound to the shared report; its color comes from qRHItZCNWuvBcesp1lT.
+    ''' Fill brush bound to the shared report; its color comes from ColorFondo.
     ''' </summary>
-    Private brochaFondo As BrushProp = New BrushProp(reporte, qRHItZCNWuvBcesp1lT())
+    Private brochaFondo As BrushProp = New BrushProp(reporte, ColorFondo())
     ''' <summary>
-    ''' Pen of width 0.2. vojmgECgWufFLJWUmxy returns Color.DarkBlue, so lines are drawn in the same
+    ''' Pen of width 0.2. ColorLapiz returns Color.DarkBlue, so lines are drawn in the same
     ''' dark blue as fuenteTitulo.
     ''' </summary>
-    Private lapiz As PenProp = New PenProp(reporte, 0.2, vojmgECgWufFLJWUmxy())
+    Private lapiz As PenProp = New PenProp(reporte, 0.2, ColorLapiz())
     '--------------------------------------------------------------------------------------------------------------------------
 
 
@@ -108,7 +108,7 @@ Module O6me1ewqG2UjCDwBtH
     Private totalPaginas As Integer
     Private datos As DataSet
 
-    Public Sub km8HxPHD1y(ByVal rutaXml As String, ByVal rutaPdf As String, ByVal datosReporte As DataSet)
+    Public Sub PrepararImpresion(ByVal rutaXml As String, ByVal rutaPdf As String, ByVal datosReporte As DataSet)
 
     End Sub
 
@@ -143,19 +143,19 @@ Module O6me1ewqG2UjCDwBtH
 
     End Sub
 
-    Friend Function afKwYlCoK5JJLBFb8fs()
+    Friend Function ObtenerArchivoXml()
         Return Nothing
     End Function
-    Friend Function EE0taaCUM828eSDBn18() As Color
+    Friend Function ColorTexto() As Color
         Return Nothing
     End Function
-    Friend Function R7dbV6CHJcdjTgykjsR() As Color
+    Friend Function ColorResaltado() As Color
         Return Nothing
     End Function
-    Friend Function qRHItZCNWuvBcesp1lT() As Color
+    Friend Function ColorFondo() As Color
         Return Nothing
     End Function
-    Friend Function vojmgECgWufFLJWUmxy() As Color
+    Friend Function ColorLapiz() As Color
         Return Color.DarkBlue
     End Function
     Friend Function rKd5SGCcAqpcMaLirG0() As Boolean
@@ -169,7 +169,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Late-bound indexer lookup. clave may be an index or a key, depending on which Item overload
     ''' the collection exposes at run time.
     ''' </summary>
-    Friend Function PTpSdnCambi6kI2wK5N(ByVal coleccion As Object, ByVal clave As Object)
+    Friend Function ObtenerElemento(ByVal coleccion As Object, ByVal clave As Object)
         Return coleccion.Item(clave)
     End Function
 
@@ -177,7 +177,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Positions a recordset-style object on its first row by calling MoveFirst late-bound. Any
     ''' error from that call propagates to the caller.
     ''' </summary>
-    Friend Sub Okv9W8CsQCxaHGyINyg(ByVal registros As Object)
+    Friend Sub MoverAlPrimero(ByVal registros As Object)
         registros.MoveFirst()
         Return
     End Sub
@@ -185,7 +185,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Calls a parameterless Fill on the adaptador through late binding and returns whatever that
     ''' call yields.
     ''' </summary>
-    Friend Function RIGpT9CKto5DSxPfVas(ByVal adaptador As Object)
+    Friend Function LlenarAdaptador(ByVal adaptador As Object)
         Return adaptador.Fill()
     End Function
 
@@ -193,7 +193,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Shows a modal message box and returns the button the user pressed, for example
     ''' MsgBoxResult.Yes when estilo includes YesNo.
     ''' </summary>
-    Friend Function YCTv3uCiJtXl8vubMBc(ByVal mensaje As Object, ByVal estilo As MsgBoxStyle, ByVal titulo As Object) As MsgBoxResult
+    Friend Function MostrarMensaje(ByVal mensaje As Object, ByVal estilo As MsgBoxStyle, ByVal titulo As Object) As MsgBoxResult
         Return CType(MsgBox(mensaje, estilo, titulo), MsgBoxResult)
     End Function
 
@@ -207,7 +207,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Returns the field object, not its value, from the record's Fields collection, looked up by
     ''' name or position.
     ''' </summary>
-    Friend Function mJJpeVCddMDuhydXJTv(ByVal registro As Object, ByVal campo As Object)
+    Friend Function ObtenerCampo(ByVal registro As Object, ByVal campo As Object)
         Return registro.Fields.Item(campo)
     End Function
 
@@ -230,35 +230,35 @@ Module O6me1ewqG2UjCDwBtH
     ''' A negative capacidad makes the StringBuilder constructor throw ArgumentOutOfRangeException.
     ''' Zero is accepted, and the builder grows as text is appended.
     ''' </summary>
-    Friend Function Ub1r2RChVmhXUtONCEa(ByVal capacidad As Integer)
+    Friend Function CrearStringBuilder(ByVal capacidad As Integer)
         Return New StringBuilder(capacidad)
     End Function
     ''' <summary>
     ''' tipo must hold a System.Type at run time. The conversion follows CType rules, including
     ''' user-defined operators, and fails with InvalidCastException when no conversion exists.
     ''' </summary>
-    Friend Function yADqZUC1SLA6HnBSI8K(ByVal valor As Object, ByVal tipo As Object)
+    Friend Function ConvertirATipo(ByVal valor As Object, ByVal tipo As Object)
         Return CTypeDynamic(valor, tipo)
     End Function
     ''' <summary>
     ''' Text such as "True" or "false" converts directly, and numbers map 0 to False and any other
     ''' value to True. Text such as "abc" throws InvalidCastException.
     ''' </summary>
-    Friend Function ibNk2wCrsBaFjVV1eKV(ByVal valor As Object) As Boolean
+    Friend Function ConvertirABooleano(ByVal valor As Object) As Boolean
         Return CTypeDynamic(Of Boolean)(valor)
     End Function
     ''' <summary>
     ''' For example, ("ABCDEF", 2, 3) gives "CDE". If inicio plus longitud passes the end of texto,
     ''' Substring throws ArgumentOutOfRangeException.
     ''' </summary>
-    Friend Function COU7hiCmOQSGhjlbLvU(ByVal texto As Object, ByVal inicio As Integer, ByVal longitud As Integer)
+    Friend Function ExtraerSubcadena(ByVal texto As Object, ByVal inicio As Integer, ByVal longitud As Integer)
         Return texto.Substring(inicio, longitud)
     End Function
     ''' <summary>
-    ''' Whatever Add returns is discarded; LadOA1CDp8TTVGo6Uja makes the same call but hands the
+    ''' Whatever Add returns is discarded; AgregarElementoConResultado makes the same call but hands the
     ''' result back.
     ''' </summary>
-    Friend Sub npnKG7CJ9hfucnLUrtm(ByVal coleccion As Object, ByVal elemento As Object)
+    Friend Sub AgregarElemento(ByVal coleccion As Object, ByVal elemento As Object)
         coleccion.Add(elemento)
         Return
     End Sub
@@ -269,7 +269,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Removes leading and trailing white space. A Nothing texto fails at the late-bound call with
     ''' NullReferenceException.
     ''' </summary>
-    Friend Function o7L3xFCVSvJQDK4ymqb(ByVal texto As Object)
+    Friend Function Recortar(ByVal texto As Object)
         Return texto.Trim()
     End Function
 
@@ -277,7 +277,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' CInt rounds halves to the even integer, so 2.5 becomes 2 and 3.5 becomes 4. Values outside
     ''' the Int32 range throw OverflowException.
     ''' </summary>
-    Friend Function gtT3bjCOPcdWSSTTvJa(ByVal valor As Object)
+    Friend Function ConvertirAEntero(ByVal valor As Object)
         Return CInt(valor)
     End Function
 
@@ -285,7 +285,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Walks catalogos.Catalogo.Asentamiento and indexes it by clave. A Nothing link anywhere along
     ''' that chain raises NullReferenceException.
     ''' </summary>
-    Friend Function EBYhwaCPlZYCdmcVPQP(ByVal catalogos As Object, ByVal clave As Object)
+    Friend Function ObtenerAsentamiento(ByVal catalogos As Object, ByVal clave As Object)
         Return catalogos.Catalogo.Asentamiento.Item(clave)
     End Function
 
@@ -293,11 +293,11 @@ Module O6me1ewqG2UjCDwBtH
     ''' Count is resolved at run time, so any object exposing a Count member works here, whether it
     ''' is a property or a method.
     ''' </summary>
-    Friend Function lR2hUvCphMrWESAmgET(ByVal coleccion As Object) As Integer
+    Friend Function ContarElementos(ByVal coleccion As Object) As Integer
         Return coleccion.Count()
     End Function
 
-    Friend Function RsnMIjCqeiZMiq1mwWJ(ByVal valor As Object) As Integer
+    Friend Function ConvertirAEntero2(ByVal valor As Object) As Integer
         Return CInt(valor)
     End Function
 
@@ -311,7 +311,7 @@ Module O6me1ewqG2UjCDwBtH
         Return Nothing
     End Function
 
-    Friend Function hpl7NyCeI2ume1t1WUq(ByVal texto As Object, ByVal buscado As Object, ByVal inicio As Integer, ByVal comparacion As CompareMethod) As Integer
+    Friend Function BuscarTexto(ByVal texto As Object, ByVal buscado As Object, ByVal inicio As Integer, ByVal comparacion As CompareMethod) As Integer
         Return InStr(inicio, texto, buscado, comparacion)
     End Function
     Friend Sub HHfjr9CyhiIhY4epI90(ByVal objeto As Object)
@@ -319,7 +319,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' <summary>
     ''' Forwards to the page object's DrawCircle, passing the coordinates and trazo unchanged.
     ''' </summary>
-    Friend Sub jdKUVyCEsA2goxTHqaE(ByVal pagina As Object, ByVal x As Double, ByVal y As Double, ByVal trazo As Object)
+    Friend Sub DibujarCirculo(ByVal pagina As Object, ByVal x As Double, ByVal y As Double, ByVal trazo As Object)
         pagina.DrawCircle(x, y, trazo)
         Return
     End Sub
@@ -331,10 +331,10 @@ Module O6me1ewqG2UjCDwBtH
     ''' <summary>
     ''' Reads one entry of the object's PropertyValues collection, using clave as the key.
     ''' </summary>
-    Friend Function YmXVIxCjObZuKH69t20(ByVal objeto As Object, ByVal clave As Object)
+    Friend Function ObtenerValorPropiedad(ByVal objeto As Object, ByVal clave As Object)
         Return objeto.PropertyValues.Item(clave)
     End Function
-    Friend Function t0xjNaC0JxREvYmtEIP(ByVal valor As Object) As Boolean
+    Friend Function ConvertirABooleano2(ByVal valor As Object) As Boolean
         Return CTypeDynamic(Of Boolean)(valor)
     End Function
 
@@ -342,7 +342,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' The enumerator starts before the first element, so MoveNext must return True before Current
     ''' is read.
     ''' </summary>
-    Friend Function jFL5BCCQRrytUbrnwFY(ByVal coleccion As Object)
+    Friend Function ObtenerEnumerador(ByVal coleccion As Object)
         Return coleccion.GetEnumerator()
     End Function
 
@@ -353,7 +353,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' <summary>
     ''' Indexes the MedidaTasa collection of the given object.
     ''' </summary>
-    Friend Function kIr7KMC3RnYNTObSckO(ByVal objeto As Object, ByVal indice As Integer)
+    Friend Function ObtenerMedidaTasa(ByVal objeto As Object, ByVal indice As Integer)
         Return objeto.MedidaTasa.Item(indice)
     End Function
 
@@ -364,7 +364,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Forwards the rotation and offset to the target's RotateAndTranslate. angulo is passed
     ''' through exactly as received.
     ''' </summary>
-    Friend Sub SeTTyWCSBeIfJrfGR7i(ByVal objeto As Object, ByVal x As Double, ByVal y As Double, ByVal angulo As Object)
+    Friend Sub RotarYTrasladar(ByVal objeto As Object, ByVal x As Double, ByVal y As Double, ByVal angulo As Object)
         objeto.RotateAndTranslate(x, y, angulo)
         Return
     End Sub
@@ -374,12 +374,12 @@ Module O6me1ewqG2UjCDwBtH
     End Function
 
     ''' <summary>
-    ''' Same chain pattern as EBYhwaCPlZYCdmcVPQP, but it reads the TipoImpuesto catalog.
+    ''' Same chain pattern as ObtenerAsentamiento, but it reads the TipoImpuesto catalog.
     ''' </summary>
-    Friend Function oWdiucCuUByyADpX4Gy(ByVal catalogos As Object, ByVal clave As Object)
+    Friend Function ObtenerTipoImpuesto(ByVal catalogos As Object, ByVal clave As Object)
         Return catalogos.Catalogo.TipoImpuesto.Item(clave)
     End Function
-    Friend Function XwjgtvCn6asUymHwrkY(ByVal valor As Object) As Decimal
+    Friend Function ConvertirAEnteroComoDecimal(ByVal valor As Object) As Decimal
         Return CInt(valor)
     End Function
 
@@ -387,10 +387,10 @@ Module O6me1ewqG2UjCDwBtH
     ''' InStr is 1-based and returns 0 when buscado is absent. For example, InStr(3, "ABCABC", "A",
     ''' ...) gives 4, and an inicio below 1 throws ArgumentException.
     ''' </summary>
-    Friend Function SXf0xEC9qLaaUT5guvR(ByVal inicio As Integer, ByVal texto As Object, ByVal buscado As Object, ByVal comparacion As CompareMethod) As Integer
+    Friend Function BuscarTextoDesde(ByVal inicio As Integer, ByVal texto As Object, ByVal buscado As Object, ByVal comparacion As CompareMethod) As Integer
         Return InStr(inicio, texto, buscado, comparacion)
     End Function
-    Friend Function oqWpu8CW7UGu6bPTITt(ByVal valor As Object) As Integer
+    Friend Function ConvertirAEntero3(ByVal valor As Object) As Integer
         Return CInt(valor)
     End Function
 
@@ -420,11 +420,11 @@ Module O6me1ewqG2UjCDwBtH
     ''' Returns what the collection's Add returns; for an IList, that is the index of the new
     ''' element.
     ''' </summary>
-    Friend Function LadOA1CDp8TTVGo6Uja(ByVal coleccion As Object, ByVal elemento As Object)
+    Friend Function AgregarElementoConResultado(ByVal coleccion As Object, ByVal elemento As Object)
         Return coleccion.Add(elemento)
     End Function
 
-    Friend Function VIoT1fCZ6cyRXjluAtV(ByVal valor As Object) As Boolean
+    Friend Function ConvertirABooleano3(ByVal valor As Object) As Boolean
         Return CTypeDynamic(Of Boolean)(valor)
     End Function
 
@@ -437,14 +437,14 @@ Module O6me1ewqG2UjCDwBtH
     End Function
 
     ''' <summary>
-    ''' Picks one entry from the emisor's RegimenFiscal collection. alWaljGOfiVKbmd12Eo returns the
+    ''' Picks one entry from the emisor's RegimenFiscal collection. ObtenerRegimenesFiscales returns the
     ''' whole collection instead.
     ''' </summary>
-    Friend Function YboOgVCALCUEye2mb4U(ByVal emisor As Object, ByVal indice As Object)
+    Friend Function ObtenerRegimenFiscal(ByVal emisor As Object, ByVal indice As Object)
         Return emisor.RegimenFiscal.Item(indice)
     End Function
 
-    Friend Function NvkXrdCwBb8rFUHlRRr(ByVal valor As Object) As Integer
+    Friend Function ConvertirAEntero4(ByVal valor As Object) As Integer
         Return CInt(valor)
     End Function
 
@@ -452,7 +452,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Goes through Receptor before indexing CuentaPredial, so a comprobante without a Receptor
     ''' fails with NullReferenceException.
     ''' </summary>
-    Friend Function xlBhKxCI2L95q99QfVd(ByVal comprobante As Object, ByVal indice As Object)
+    Friend Function ObtenerCuentaPredialReceptor(ByVal comprobante As Object, ByVal indice As Object)
         Return comprobante.Receptor.CuentaPredial.Item(indice)
     End Function
 
@@ -460,7 +460,7 @@ Module O6me1ewqG2UjCDwBtH
     ''' Returns the concept's CuentaPredial as a whole. The accessors that follow read one concept
     ''' property each through late binding.
     ''' </summary>
-    Friend Function AN1t6pCzT6VVSj20KVV(ByVal concepto As Object)
+    Friend Function ObtenerCuentaPredialConcepto(ByVal concepto As Object)
         Return concepto.CuentaPredial
     End Function
 
@@ -468,39 +468,39 @@ Module O6me1ewqG2UjCDwBtH
         Return True
     End Function
 
-    Friend Function Ec6IoVG4gFoXcvX7O0K(ByVal objeto As Object)
+    Friend Function ObtenerInfo(ByVal objeto As Object)
         Return objeto.Info
     End Function
 
-    Friend Function aES3uCGokDrIiBkh2Bm(ByVal concepto As Object)
+    Friend Function ObtenerClaveProdServ(ByVal concepto As Object)
         Return concepto.ClaveProdServ
     End Function
-    Friend Function yUnkk9GU3PSId5XAbIU(ByVal concepto As Object)
+    Friend Function ObtenerCantidad(ByVal concepto As Object)
         Return concepto.Cantidad
     End Function
     ''' <summary>
     ''' Text is parsed using the current culture, so "12.50" reads as 12.5 only where the period is
     ''' the decimal separator.
     ''' </summary>
-    Friend Function EAGVDRGH1yJR8V7xfs1(ByVal valor As Object) As Decimal
+    Friend Function ConvertirADecimal(ByVal valor As Object) As Decimal
         Return CType(valor, Decimal)
     End Function
     Friend Function GqtuspGNDut7ljfw2v6(ByVal texto1 As Object, ByVal texto2 As Object, ByVal bandera As Boolean) As Boolean
         Return True
     End Function
 
-    Friend Function IgHHCmGg4ixcKqkogVy(ByVal concepto As Object)
+    Friend Function ObtenerUnidadMedida(ByVal concepto As Object)
         Return concepto.UnidadMedida
     End Function
     ''' <summary>
     ''' CDbl follows the same culture rules as the Decimal conversion above. Non-numeric text throws
     ''' InvalidCastException.
     ''' </summary>
-    Friend Function I8ini3GaENSiE0ZBxWC(ByVal valor As Object) As Double
+    Friend Function ConvertirADoble(ByVal valor As Object) As Double
         Return CDbl(valor)
     End Function
 
-    Friend Function gCa2TPGs5T92mqgnGwv(ByVal concepto As Object)
+    Friend Function ObtenerDescripcionConcepto(ByVal concepto As Object)
         Return concepto.Descripcion
     End Function
 
@@ -508,94 +508,94 @@ Module O6me1ewqG2UjCDwBtH
     ''' Converts a late-bound value into the typed transfer-tax member of Comprobante. A value that
     ''' cannot convert throws InvalidCastException.
     ''' </summary>
-    Friend Function pyt9ZxGKvJ8U886v5xB(ByVal valor As Object) As XMLGenerador.cfdv22.ComprobanteImpuestosTrasladoImpuesto
+    Friend Function ConvertirATrasladoImpuesto(ByVal valor As Object) As XMLGenerador.cfdv22.ComprobanteImpuestosTrasladoImpuesto
         Return CType(valor, XMLGenerador.cfdv22.ComprobanteImpuestosTrasladoImpuesto)
     End Function
 
-    Friend Function shVuvCGichabP8jvs5Z(ByVal concepto As Object)
+    Friend Function ObtenerClaveUnidad(ByVal concepto As Object)
         Return concepto.ClaveUnidad
     End Function
 
-    Friend Function Ahm1bWGXqVoLRqCQ5cL(ByVal objeto As Object)
+    Friend Function ObtenerNombre(ByVal objeto As Object)
         Return objeto.Name
     End Function
-    Friend Function SC9QPLGbJgUFSIR8Aw9(ByVal texto As Object)
+    Friend Function ObtenerLongitud(ByVal texto As Object)
         Return texto.Length
     End Function
-    Friend Function tckJS6GdbX78x6ujLi0(ByVal texto As Object)
+    Friend Function Recortar2(ByVal texto As Object)
         Return texto.Trim
     End Function
-    Friend Function CccjROG2jsFjXa55yuP(ByVal objeto As Object)
+    Friend Function ObtenerDocumento(ByVal objeto As Object)
         Return objeto.Documento
     End Function
     ''' <summary>
     ''' Replaces every occurrence, for example Replace("A-B-C", "-", "") gives "ABC". The comparison
     ''' is binary, so it is case-sensitive.
     ''' </summary>
-    Friend Function hRf9oSGRgKVKiBKPWcn(ByVal texto As Object, ByVal buscado As Object, ByVal reemplazo As Object)
+    Friend Function Reemplazar(ByVal texto As Object, ByVal buscado As Object, ByVal reemplazo As Object)
         Return Replace(texto, buscado, reemplazo)
     End Function
-    Friend Function QwLiGrG7WVASkS3Kwwr(ByVal objeto As Object)
+    Friend Function ObtenerDescripcion(ByVal objeto As Object)
         Return objeto.Descripcion
     End Function
     ''' <summary>
-    ''' Reads the amount paid. ztHwLBGmCrwdeJToIre reads the same property.
+    ''' Reads the amount paid. ObtenerImportePagado2 reads the same property.
     ''' </summary>
-    Friend Function tZAYGYGkTTTOZynEi9u(ByVal pago As Object)
+    Friend Function ObtenerImportePagado(ByVal pago As Object)
         Return pago.ImpPagado
     End Function
-    Friend Function geqe3tGhGejCFRPL6Hv(ByVal traslado As Object)
+    Friend Function ObtenerImpuestoTraslado(ByVal traslado As Object)
         Return traslado.Impuesto
     End Function
-    Friend Function QOoA96G1AmTvJ5CW1A3(ByVal regimen As Object)
+    Friend Function ObtenerRegimen(ByVal regimen As Object)
         Return regimen.Regimen
     End Function
-    Friend Function EichlwGrFxEuOqMh3Z0(ByVal empresa As Object)
+    Friend Function ObtenerRazonSocial(ByVal empresa As Object)
         Return empresa.Razon_Social
     End Function
-    Friend Function ztHwLBGmCrwdeJToIre(ByVal pago As Object)
+    Friend Function ObtenerImportePagado2(ByVal pago As Object)
         Return pago.ImpPagado
     End Function
     ''' <summary>
     ''' Returns the Moneda attribute as stored on the comprobante, without any conversion.
     ''' </summary>
-    Friend Function dIt6QkGJoaW9bXPtKOC(ByVal comprobante As Object)
+    Friend Function ObtenerMoneda(ByVal comprobante As Object)
         Return comprobante.Moneda
     End Function
-    Friend Function dFrIYdGMMwYiW5cvTZt(ByVal comprobante As Object)
+    Friend Function ObtenerSerie(ByVal comprobante As Object)
         Return comprobante.Serie
     End Function
     ''' <summary>
-    ''' Reads Folio; OoViN1GtPmqwbnlEWaE reads the same property.
+    ''' Reads Folio; ObtenerFolio2 reads the same property.
     ''' </summary>
-    Friend Function fh0DvaGV2lJCis8nbLN(ByVal comprobante As Object)
+    Friend Function ObtenerFolio(ByVal comprobante As Object)
         Return comprobante.Folio
     End Function
 
-    Friend Function alWaljGOfiVKbmd12Eo(ByVal emisor As Object)
+    Friend Function ObtenerRegimenesFiscales(ByVal emisor As Object)
         Return emisor.RegimenFiscal
     End Function
-    Friend Function lAQZl6GPRLEaQgSWbB3(ByVal traslado As Object)
+    Friend Function ObtenerTasaOCuota(ByVal traslado As Object)
         ' Returns the traslado's rate or fixed amount exactly as stored, with no conversion to a
         ' number.
         Return traslado.TasaOCuota
     End Function
-    Friend Function krAMmeGpwI4HYKdpI2k(ByVal impuestos As Object)
+    Friend Function ObtenerTotalImpuestosTrasladados(ByVal impuestos As Object)
         ' Returns the total of transferred taxes from the impuestos node passed in.
         Return impuestos.TotalImpuestosTrasladados
     End Function
 
-    Friend Function JtqGv9Gqq5W8JD0tb2I(ByVal objeto As Object)
+    Friend Function ObtenerImporte(ByVal objeto As Object)
         Return objeto.Importe
     End Function
     ''' <summary>
     ''' Late-bound read of Numero; any object exposing that member can be passed.
     ''' </summary>
-    Friend Function SKoU1vG5iUi5ZJxVbQ9(ByVal objeto As Object)
+    Friend Function ObtenerNumero(ByVal objeto As Object)
         Return objeto.Numero
     End Function
 
-    Friend Function OoViN1GtPmqwbnlEWaE(ByVal comprobante As Object)
+    Friend Function ObtenerFolio2(ByVal comprobante As Object)
         Return comprobante.Folio
     End Function
 
