@@ -340,7 +340,7 @@ Partial Public Class CFDi32
                 If Not IsDBNull(cs.Tables("Conceptos").Rows(renglon).Item("PrecioU")) Then
                     ' The unit value is net of the per-unit discount, for example PrecioU 100
                     ' minus DescImp 15 gives "85.00".
-                    cu.Conceptos(renglon).valorUnitario = Format(cs.Tables("Conceptos").Rows(renglon).Item("PrecioU") - If(IsDBNull(cs.Tables("Conceptos").Rows(renglon).Item("DescImp")), 0, cs.Tables("Conceptos").Rows(renglon).Item("DescImp")), "##0.00##")
+                    cu.Conceptos(renglon).valorUnitario = Format(cs.Tables("Conceptos").Rows(renglon).Item("PrecioU") - ceroSiNulo(cs.Tables("Conceptos").Rows(renglon).Item("DescImp")), "##0.00##")
                 End If
                 If Not IsDBNull(cs.Tables("Conceptos").Rows(renglon).Item("Descripcion")) Then
                     cu.Conceptos(renglon).descripcion = eo(cs.Tables("Conceptos").Rows(renglon).Item("Descripcion"))
@@ -366,17 +366,17 @@ Partial Public Class CFDi32
             ' TotalImpuestos stays 0. No Traslados are then written, and the whole transferred-tax
             ' and local-tax block below is skipped.
             Try
-                TotalImpuestos = If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TIVA")), 0, cs.Tables("Venta").Rows(0).Item("TIVA")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto2")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto2")) +
-                                    If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto3")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto3")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto4")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto4")) +
-                                    If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto5")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto5")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto6")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto6")) +
-                                    If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto7")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto7")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto8")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto8")) +
-                                    If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto9")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto9")) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("TImpuesto10")), 0, cs.Tables("Venta").Rows(0).Item("TImpuesto10"))
+                TotalImpuestos = ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TIVA")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto2")) +
+                                    ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto3")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto4")) +
+                                    ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto5")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto6")) +
+                                    ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto7")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto8")) +
+                                    ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto9")) + ceroSiNulo(cs.Tables("Venta").Rows(0).Item("TImpuesto10"))
 
             Catch
             End Try
 
             Try
-                DepDblIVARetenido = If(IsDBNull(cs.Tables("Venta").Rows(0).Item("RetencionIVAImp")), 0, Val(cs.Tables("Venta").Rows(0).Item("RetencionIVAImp"))) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("RetencionISRImp")), 0, Val(cs.Tables("Venta").Rows(0).Item("RetencionISRImp"))) + If(IsDBNull(cs.Tables("Venta").Rows(0).Item("RetencionOtrasImp")), 0, Val(cs.Tables("Venta").Rows(0).Item("RetencionOtrasImp")))
+                DepDblIVARetenido = Val(ceroSiNulo(cs.Tables("Venta").Rows(0).Item("RetencionIVAImp"))) + Val(ceroSiNulo(cs.Tables("Venta").Rows(0).Item("RetencionISRImp"))) + Val(ceroSiNulo(cs.Tables("Venta").Rows(0).Item("RetencionOtrasImp")))
             Catch
             End Try
 
