@@ -3,6 +3,7 @@ namespace Zaldaren.Media.Plugin
     using System;
     using System.ComponentModel;
     using System.Drawing;
+    using System.Globalization;
     using System.IO;
     using System.Threading;
     using System.Timers;
@@ -260,13 +261,13 @@ namespace Zaldaren.Media.Plugin
                                 // Duration and playhead are read as strings from variables of the
                                 // host movie on every tick. They are truncated to whole units
                                 // before they reach the bar.
-                                float gduration = float.Parse(this.flash.GetVariable("g_nDuration"));
+                                float gduration = float.Parse(this.flash.GetVariable("g_nDuration"), CultureInfo.InvariantCulture);
                                 var duration = (long)gduration;
                                 // The maximum is kept at 1 or more, so the bar never gets an empty
                                 // range while the duration is still reported as 0.
                                 this.mediaPlaybar.Maximum = duration < 1 ? 1 : duration;
 
-                                float gtime = float.Parse(this.flash.GetVariable("g_nPlayHeadTime"));
+                                float gtime = float.Parse(this.flash.GetVariable("g_nPlayHeadTime"), CultureInfo.InvariantCulture);
                                 long time = (long)gtime;
                                 // A seek is pending while seektime is above -1. The bar is held at
                                 // the target, and SeekValue shows the playhead that is still on
@@ -413,7 +414,7 @@ namespace Zaldaren.Media.Plugin
                             this.seektime = this.mediaPlaybar.Value;
 
                             // need to verify direction
-                            float gcurrenttime = float.Parse(tmp.GetVariable("g_nPlayHeadTime"));
+                            float gcurrenttime = float.Parse(tmp.GetVariable("g_nPlayHeadTime"), CultureInfo.InvariantCulture);
                             // The direction comes from the playhead before the seek. Example: the
                             // playhead is at 30. A target of 50 is forward and starts SeekValue at
                             // 30. A target of 10 is backward and starts SeekValue at 10.
@@ -489,7 +490,7 @@ namespace Zaldaren.Media.Plugin
                         this.seektime = this.mediaPlaybar.Value;
 
                         // need to verify direction
-                        float gcurrenttime = float.Parse(tmp.GetVariable("g_nPlayHeadTime"));
+                        float gcurrenttime = float.Parse(tmp.GetVariable("g_nPlayHeadTime"), CultureInfo.InvariantCulture);
                         this.seekforward = (this.seektime > (long)gcurrenttime);
                         tmp.SetVariable("seek_str", this.seektime.ToString());
                         if (this.seekforward)
@@ -1183,6 +1184,10 @@ namespace Zaldaren.Media.Plugin
             if (disposing && (this.components != null))
             {
                 this.components.Dispose();
+            }
+            if (disposing && (this.timer != null))
+            {
+                this.timer.Dispose();
             }
             base.Dispose(disposing);
         }

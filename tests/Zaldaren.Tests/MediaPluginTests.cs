@@ -6,6 +6,7 @@ namespace Zaldaren.Tests
     using System.Diagnostics;
     using System.Drawing;
     using System.Drawing.Imaging;
+    using System.Globalization;
     using System.IO;
     using System.Linq;
     using System.Text;
@@ -155,6 +156,39 @@ namespace Zaldaren.Tests
             Pump(() => false, 300);
             Assert.Equal(1, changes);
             Assert.Equal(PreviewState.Stopped, player.PreviewState);
+        }
+
+        [Fact]
+        public void FlvClipReadsItsHostMovieInAnyCultureAndStopsPollingOnceDisposed()
+        {
+            // The poll timer ticks on pool threads, so the culture is set for every thread.
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = CultureInfo.DefaultThreadCurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                var plugin = new VideoPlugin();
+                string file = Path.Combine(this.dir, "clip.flv");
+                File.WriteAllBytes(file, new byte[16]);
+                this.Show(plugin, file, new Size(542, 520));
+                var preview = plugin.PreviewZoom;
+                var flash = preview.Controls.OfType<AxShockwaveFlashObjects.AxShockwaveFlash>().Single();
+                var bar = Playbar(preview);
+                // The host movie reports its seconds with a decimal point.
+                flash.SetVariable("g_nDuration", "12.5");
+                flash.SetVariable("g_nPlayHeadTime", "3.5");
+                Assert.True(Pump(() => bar.Value == 3));
+                Assert.Equal(12, bar.Maximum);
+
+                var timer = (System.Timers.Timer)typeof(VideoPreview).GetField("timer", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(preview);
+                this.form.Dispose();
+                this.form = null;
+                Assert.False(timer.Enabled);
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+                CultureInfo.DefaultThreadCurrentCulture = null;
+            }
         }
 
         [Fact]
