@@ -1052,7 +1052,7 @@ Module Module1
 
                     Dim idpago As Integer
                     Dim codigo, ref As String
-                    Dim monto As Integer
+                    Dim monto As Double
                     For i = 0 To dtsPagos.Tables("TaecelPagos").Rows.Count - 1
                         idpago = dtsPagos.Tables("TaecelPagos").Rows(i).Item("IDVentaDet")
                         codigo = dtsPagos.Tables("TaecelPagos").Rows(i).Item("Codigo")
@@ -1131,10 +1131,12 @@ Module Module1
 
                 Catch ex As Exception
                     MsgBox("Error al intentar recargar" + vbNewLine + ex.Message, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Taecel")
-                    cmd = New SqlCommand("DELETE vd FROM TbaVentaDet vd INNER JOIN TbaProducto p ON p.IDProducto=vd.IDProducto INNER JOIN taecel_Carriers c ON c.IDCarrier=p.IDCarrier WHERE vd.IDVenta=@idventa AND vd.Cantidad>0", objCon)
-                    cmd.CommandType = CommandType.Text
-                    cmd.Parameters.AddWithValue("idventa", idVenta)
-                    cmd.ExecuteNonQuery()
+                    If objCon IsNot Nothing AndAlso objCon.State = ConnectionState.Open Then
+                        cmd = New SqlCommand("DELETE vd FROM TbaVentaDet vd INNER JOIN TbaProducto p ON p.IDProducto=vd.IDProducto INNER JOIN taecel_Carriers c ON c.IDCarrier=p.IDCarrier WHERE vd.IDVenta=@idventa AND vd.Cantidad>0 AND vd.Contrato IS NULL", objCon)
+                        cmd.CommandType = CommandType.Text
+                        cmd.Parameters.AddWithValue("idventa", idVenta)
+                        cmd.ExecuteNonQuery()
+                    End If
                 End Try
                 Exit Select
             Case "Taecel.Balance"

@@ -90,6 +90,32 @@ Public Class TaecelTests
     End Sub
 
     <Fact>
+    Public Sub EjecutarQueFallaDejaLasRecargasYaPagadas()
+        ' A second airtime line with no phone number fails after the first one was paid.
+        Ejecutar("INSERT INTO TbaVentaDet (IDVenta, IDProducto, Descripcion2, Cantidad, ImporteNeto) VALUES (1, 1, NULL, 1, 20)")
+        Fondear("1", 100D)
+        Dim textos = CorrerXMLGen("Taecel.Ejecutar=1")
+        Assert.Single(textos)
+        Assert.StartsWith("Error al intentar recargar", textos(0))
+        Dim contratos = Consultar("SELECT Contrato FROM TbaVentaDet WHERE IDProducto=1").Rows.Cast(Of DataRow).Select(Function(r) r(0)).ToList()
+        Assert.Single(contratos)
+        Assert.Matches("^Taecel=7\d{6},1$", contratos(0))
+    End Sub
+
+    <Fact>
+    Public Sub EjecutarPagaElServicioConSusCentavos()
+        ' CFE: a service payment, its fixed $10 charge taken from the line's amount.
+        Ejecutar("INSERT INTO taecel_Carriers (IDCarrier, Descripcion, IDTipoCarrier, IDCategoria, IDBolsa, CargoTrans, IDTipoCargo, ComisionCliente) VALUES (4, 'CFE', 2, 3, 2, 10, 2, 0)")
+        Ejecutar("INSERT INTO TbaProducto (Codigo, Descripcion, IDCarrier, IDBolsa, IDCategoria) VALUES ('CFE000', 'CFE', 4, 2, 3)")
+        Ejecutar("INSERT INTO TbaVenta (Serie, NoDoc, TipoDoc) VALUES ('A', 2, 'F')")
+        Ejecutar("INSERT INTO TbaVentaDet (IDVenta, IDProducto, Descripcion2, Cantidad, ImporteNeto) VALUES (2, 3, '123456789012', 1, 160.55)")
+        Fondear("2", 200D)
+        Assert.Empty(CorrerXMLGen("Taecel.Ejecutar=2"))
+        Dim cuenta = CType(Taecel.Value.GetField("Cuentas", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Collections.IList)(0)
+        Assert.Equal(49.45D, CType(cuenta.GetType().GetField("Saldos").GetValue(cuenta), Collections.IDictionary)("2"))
+    End Sub
+
+    <Fact>
     Public Sub BalanceGuardaElSaldoDeLaBolsa()
         Fondear("1", 150D)
         Assert.Empty(CorrerXMLGen("Taecel.Balance"))
