@@ -127,7 +127,7 @@ CREATE TABLE tSistema (
   RazonSocial NVARCHAR(200), NombreComercial NVARCHAR(200), Calle NVARCHAR(100), NoExt NVARCHAR(20), NoInt NVARCHAR(20),
   Colonia NVARCHAR(100), CP NVARCHAR(10), IDPoblacion INT, IDMunicipio INT, IDEstado INT, IDPais INT,
   eCalle NVARCHAR(100), eNoExt NVARCHAR(20), eNoInt NVARCHAR(20), eColonia NVARCHAR(100), eCP NVARCHAR(10),
-  eIDEstado INT, eIDMunicipio INT, eIDPais INT, varios NVARCHAR(MAX), RutaFE NVARCHAR(260)
+  eIDPoblacion INT, eIDEstado INT, eIDMunicipio INT, eIDPais INT, varios NVARCHAR(MAX), RutaFE NVARCHAR(260)
 );
 CREATE TABLE tPais (IDPais INT PRIMARY KEY, Descripcion NVARCHAR(100));
 CREATE TABLE tEstado (IDEstado INT PRIMARY KEY, Descripcion NVARCHAR(100));

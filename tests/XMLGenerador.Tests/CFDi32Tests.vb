@@ -40,9 +40,20 @@ Public Class CFDi32Tests
         Assert.StartsWith("%PDF", pdf)
         Assert.Contains("(DOSCIENTOS TREINTA Y TRES PESOS 16/100 M.N.)", pdf)
         Assert.False(File.Exists(Archivo("EKU9003173C9-A-15.jpg")))
-        Dim fe = Consultar("SELECT UUID, Cancelado FROM TbaVentaFE WHERE IDVenta=1")
+        Dim fe = Consultar("SELECT UUID, Cancelado, CadenaOriginal FROM TbaVentaFE WHERE IDVenta=1")
         Assert.Equal("UUID", fe.Rows(0)("UUID"))
         Assert.Equal(0, CInt(fe.Rows(0)("Cancelado")))
+        Assert.Equal("||1.0|UUID|2014-03-05T17:54:11|sellocfd|nocertificado||", fe.Rows(0)("CadenaOriginal"))
+    End Sub
+
+    <Fact>
+    Public Sub CartaPorteQueNoGuardaSuTimbreNoSeImprime()
+        Ejecutar("INSERT INTO TbaVentaFE (IDVenta, Version, Cancelado) VALUES (1, '3.2', -1)")
+        Ejecutar("ALTER TABLE TbaVentaFE DROP COLUMN selloSAT")
+        Dim textos = CorrerXMLGen("IDVenta3CP=1")
+        Assert.Equal(2, textos.Count)
+        Assert.Equal("Error al Actualizar la Cadena y Sello Original", textos(1))
+        Assert.False(File.Exists(Archivo("EKU9003173C9-A-15.pdf")))
     End Sub
 
     <Fact>

@@ -34,6 +34,14 @@ Public Class NominaTests
     End Sub
 
     <Fact>
+    Public Sub NominaCargaLaLocalidadDeExpedicionYLlenaElComplemento()
+        Dim nomina = New INomina(1, 1)
+        Dim ds As Data.DataSet = GetType(INomina).GetField("ds", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(nomina)
+        Assert.Equal("Tlalpan", ds.Tables("Emisor").Rows(0)("epoblacion"))
+        nomina.Llenar() ' reads the employee's CURP and social security number
+    End Sub
+
+    <Fact>
     Public Sub NominaInexistenteLlegaAlMensajeDeModule1()
         ' The constructor finds no payroll row; Module1's Catch shows the exception's message.
         Assert.Equal({"Error al generar el sello digital version 3" & vbLf & "There is no row at position 0."}, CorrerXMLGen("Nomina=99"))

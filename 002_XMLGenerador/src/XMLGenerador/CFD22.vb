@@ -513,7 +513,6 @@ Public Class CFD22
         Do While sCadena.Contains("  ")
             sCadena = Replace(sCadena, "  ", " ")
         Loop
-        sCadena = Replace(sCadena, "'", "")
         ' The closing "||" pairs with the leading "||" added at the start of the method.
         sCadena = sCadena & "||"
 

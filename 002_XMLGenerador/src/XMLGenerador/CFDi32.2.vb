@@ -216,6 +216,7 @@ Partial Public Class CFDi32
                     comando.ExecuteNonQuery()
                 Catch ex As Exception
                     MsgBox(ex.Message.ToString)
+                    Throw
                 End Try
             End Using
 

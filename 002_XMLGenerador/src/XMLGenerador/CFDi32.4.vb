@@ -29,8 +29,7 @@ Partial Public Class CFDi32
         Try
             'verificar si movió el XML talvez porque lo revisó en una sesion anterior
             Try
-                If Not IsDBNull(Datos.Tables("Venta").Rows(0)("Serie")) Then
-                    If Datos.Tables("Venta").Rows(0)("Serie") <> "" Then
+                    If Datos.Tables("Venta").Rows(0)("Serie").ToString <> "" Then
                         'verificar si ya el archivo fue movido que no cree otro
                         NombreXML = RutaFE & Datos.Tables("emisor").Rows(0)("rfc") & "-" & Datos.Tables("Venta").Rows(0)("serie") & "-" & Datos.Tables("Venta").Rows(0)("NoDoc") & ".xml"
                         NombreXMLbase = NombreXML
@@ -56,7 +55,6 @@ Partial Public Class CFDi32
                             File.Move(NombreXML, NombreXMLbase)
                         End If
                     End If
-                End If
             Catch
                 ' End stops the whole program at once. The same holds for every End below, so
                 ' nothing later in the caller runs.
@@ -201,6 +199,7 @@ Partial Public Class CFDi32
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
                     MsgBox(ex.Message.ToString)
+                    Throw
                 End Try
             End Using
             ' Checked only after the insert, so the row is already stored when this warning shows.
@@ -301,7 +300,7 @@ Partial Public Class CFDi32
             rfcmoral = Datos.Tables("Emisor").Rows(0)("RFC")
             ini = "resp"
             Dim respuest As Produccion.wsCancelacionResponse = Timbrar.Cancelacion_1(rfcmoral, fecha, UUIDs, pfx, key, passc, auth.token)
-            If respuest.folios.Length > 0 Then
+            If respuest.folios Is Nothing OrElse respuest.folios.Length > 0 Then
                 If Not respuest.folios Is Nothing Then
                     Dim fol As Produccion.folio = respuest.folios(0)
                     ' Only these two codes set estatus. Any other code, or an empty folio list,

@@ -531,7 +531,7 @@ Partial Public Class CFDi32
                     ' example, subtotal 1000 plus taxes 160 against a Total of 1150 gives 10 in
                     ' cw.TotaldeRetenciones.
                     If dp Then
-                        DepDblTotalDeVenta = Format(cs.Tables("Venta").Rows(0).Item("ImporteConIVA") + cs.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + TotalImpuestos
+                        DepDblTotalDeVenta = Format(Format(cs.Tables("Venta").Rows(0).Item("ImporteConIVA") + cs.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + TotalImpuestos, "##0.00##")
                         If Format(cs.Tables("Venta").Rows(0).Item("Total"), "##0.00##") <> DepDblTotalDeVenta Then
 
                             ' This reuses DepDblIVARetenido after the Retenciones above were

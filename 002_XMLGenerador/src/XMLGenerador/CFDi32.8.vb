@@ -121,9 +121,9 @@ Partial Public Class CFDi32
             cv.selloSAT = "sellosat"
             cv.version = "1.0"
 
-            ' Joins version, FechaTimbrado, selloCFD and noCertificadoSAT with "|" and wraps the
-            ' result in "||". This value is saved as CadenaOriginal.
-            df = "||" + cv.version.ToString() + "|" + cv.FechaTimbrado.ToString() + "|" + cv.selloCFD.ToString() + "|" + cv.noCertificadoSAT.ToString() + "||"
+            ' Joins version, UUID, FechaTimbrado (yyyy-MM-ddTHH:mm:ss), selloCFD and noCertificadoSAT
+            ' with "|" and wraps the result in "||". This value is saved as CadenaOriginal.
+            df = "||" + cv.version.ToString() + "|" + cv.UUID.ToString() + "|" + cv.FechaTimbrado.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) + "|" + cv.selloCFD.ToString() + "|" + cv.noCertificadoSAT.ToString() + "||"
 
         Catch EX As Exception
             MsgBox("No se pudo obtener el timbre " & EX.Message)
@@ -175,6 +175,7 @@ Partial Public Class CFDi32
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
                     MsgBox(ex.Message.ToString())
+                    Throw
                 End Try
             End Using
             ' the connection is automatically closed when 

@@ -43,8 +43,7 @@ Partial Public Class CFDi32OleDB
 
         Try
             Try
-                If IsDBNull(ds.Tables("Venta").Rows(0).Item("Serie")) = False Then
-                    If ds.Tables("Venta").Rows(0).Item("Serie") <> "" Then
+                    If ds.Tables("Venta").Rows(0).Item("Serie").ToString <> "" Then
 
                         ruta = rutaFE & ds.Tables("emisor").Rows(0).Item("rfc") & "-" & ds.Tables("Venta").Rows(0).Item("serie") & "-" & ds.Tables("Venta").Rows(0).Item("folio") & ".xml"
                         rutasecundaria = ruta
@@ -69,7 +68,6 @@ Partial Public Class CFDi32OleDB
                             File.Move(ruta, rutasecundaria)
                         End If
                     End If
-                End If
             Catch
                 ' End stops the whole application at once, so nothing after this runs.
                 MsgBox("error al acceder rutaFE")
@@ -205,6 +203,7 @@ Partial Public Class CFDi32OleDB
                     cmd2.ExecuteNonQuery()
                 Catch ex As Exception
                     MsgBox(ex.Message.ToString)
+                    Throw
                 End Try
             End Using
 

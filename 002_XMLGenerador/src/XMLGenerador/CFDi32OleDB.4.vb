@@ -116,7 +116,6 @@ Partial Public Class CFDi32OleDB
         While cadena.Contains("  ")
             cadena = Replace(cadena, "  ", " ")
         End While
-        cadena = Replace(cadena, "'", "")
         cadena = cadena + "||"
         CadenaOriginal2 = cadena
         Return cadena

@@ -405,7 +405,7 @@ Partial Public Class CFDi32OleDB
                 ' stored Total differs, the gap replaces the withheld sum and nImporte drops to 0.
                 ' Example: subtotal 100, iB 16, Total 110 gives ISaldo 6 and nImporte 0.
                 If ng Then
-                    nImporte = Format(ml.Tables("Venta").Rows(0).Item("ImporteConIVA") + ml.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + iB
+                    nImporte = Format(Format(ml.Tables("Venta").Rows(0).Item("ImporteConIVA") + ml.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + iB, "##0.00##")
                     If Format(ml.Tables("Venta").Rows(0).Item("Total"), "##0.00##") <> nImporte Then
                         ISaldo = nImporte - Format(ml.Tables("Venta").Rows(0).Item("Total"), "##0.00##")
                         nImporte = 0

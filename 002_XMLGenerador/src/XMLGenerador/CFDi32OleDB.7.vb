@@ -381,9 +381,9 @@ Partial Public Class CFDi32OleDB
             Try
                 If ng Then
                     ' Format runs first, so the subtotal is rounded to at most four decimals
-                    ' before the transferred taxes are added. The addition converts the string
-                    ' back to a number.
-                    sumT = Format(ml.Tables("Venta").Rows(0).Item("ImporteConIVA") + ml.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + TrasladosImporte
+                    ' before the transferred taxes are added, and the sum is rounded the same way
+                    ' before it is compared with the total.
+                    sumT = Format(Format(ml.Tables("Venta").Rows(0).Item("ImporteConIVA") + ml.Tables("Venta").Rows(0).Item("ImporteSinIVA"), "##0.00##") + TrasladosImporte, "##0.00##")
                     If Format(ml.Tables("Venta").Rows(0).Item("Total"), "##0.00##") <> sumT Then
                         RetencionesImportes = sumT - Format(ml.Tables("Venta").Rows(0).Item("Total"), "##0.00##")
                         sumT = 0

@@ -82,7 +82,7 @@ Public Class INomina
 
                 '1 la primera tabla contiene lo principal de la factura
                 sql = "SELECT tNomina.Fecha, tNomina.FInicio, tNomina.FFin, tNomina.SubTotal, tNomina.DescImp, tNomina.Total, " _
-                      & "tEmpleado.Codigo, tEmpleado.Fecha as FechaEmp, tEmpleado.Nombre, tEmpleado.RFC, tEmpleado.Calle, tEmpleado.NoInt, tEmpleado.NoExt," _
+                      & "tEmpleado.Codigo, tEmpleado.Fecha as FechaEmp, tEmpleado.Nombre, tEmpleado.RFC, tEmpleado.CURP, tEmpleado.Seguro, tEmpleado.Calle, tEmpleado.NoInt, tEmpleado.NoExt," _
                       & "tEmpleado.Referencia, tEmpleado.Colonia, tEmpleado.CP, tEmpleado.Estado, tEmpleado.Telefono, tEmpleado.EMail, tEmpleado.PagoNota," _
                       & "tEmpleado.Observaciones, tRegimen.Clave as regimen, tRiesgo.Clave as riesgo, tDepto.Descripcion as depto, tPais.Descripcion as pais, tEstado.Descripcion as estado," _
                       & "tPoblacion.Descripcion as poblacion, tMunicipio.Descripcion as municipio, tFormaPago.Descripcion as formapago" _
@@ -118,7 +118,7 @@ Public Class INomina
                       & " left join tMunicipio on tMunicipio.IDMunicipio=tSistema.IDMunicipio" _
                       & " left join tEstado on tEstado.IDEstado=tSistema.IDEstado" _
                       & " left join tPais on tPais.IDPais=tSistema.IDPais" _
-                      & " left join tPoblacion as etPoblacion on etpoblacion.IDPoblacion=tSistema.eIDEstado" _
+                      & " left join tPoblacion as etPoblacion on etpoblacion.IDPoblacion=tSistema.eIDPoblacion" _
                       & " left join tMunicipio as etMunicipio on etMunicipio.IDMunicipio=tSistema.eIDMunicipio" _
                       & " left join tEstado as etEstado on etEstado.IDEstado=tSistema.eIDEstado" _
                       & " left join tPais as etPais on etPais.IDPais=tSistema.eIDPais"
@@ -246,8 +246,8 @@ Public Class INomina
     End Sub
 
     ''' <summary>
-    ''' Builds a payroll-only chain framed by "||" at both ends, with the same whitespace and
-    ''' apostrophe clean-up as CrearCadenaOriginal.
+    ''' Builds a payroll-only chain framed by "||" at both ends, with the same whitespace
+    ''' clean-up as CrearCadenaOriginal.
     ''' </summary>
     Public Function CrearCadena() As String
         CrearCadena = ""
@@ -354,7 +354,6 @@ Public Class INomina
         s = Replace(s, "| ", "|")
         ' This is a single pass: four spaces become two, not one.
         s = Replace(s, "  ", " ")
-        s = Replace(s, "'", "")
         s = s & "||"
 
 
@@ -1589,8 +1588,6 @@ Public Class INomina
         s = Replace(s, "| ", "|")
         ' This is a single pass: four spaces become two.
         s = Replace(s, "  ", " ")
-        ' Apostrophes are removed from every value in the chain before signing.
-        s = Replace(s, "'", "")
         s = s & "||"
 
         strCadenaMP = s

@@ -134,17 +134,18 @@ Module PdfCartaPorte
             Dim cont_conce2 As Integer = 0
             Dim str_sincuerde As String = cadenaOriginal.ToString
 
-            ' The page total is only the "de N" figure in the header. It is 35 concepts per page
-            ' plus 90-character chain lines at 38 per page. Example: 40 concepts and a
-            ' 4000-character chain give 40\35=1 plus 1 for the remainder, then 4000\90=44 lines,
-            ' 44\38=1 plus 1, so 4 pages.
-            totalPaginas = comprobante.Conceptos.Length \ 35
-            If datos.Tables("Conceptos").Rows.Count Mod 35 > 0 Then
+            ' The page total is only the "de N" figure in the header. It is 21 concepts per page
+            ' (as Gen_PDF_Detalle_Total lays them out) plus, when the chain has more than the 15
+            ' lines that fit on the last concept page, 90-character chain lines at 38 per page.
+            ' Example: 40 concepts and a 4000-character chain give 40\21=1 plus 1 for the
+            ' remainder, then 4000\90=44 lines, 44\38=1 plus 1, so 4 pages.
+            totalPaginas = comprobante.Conceptos.Length \ 21
+            If datos.Tables("Conceptos").Rows.Count Mod 21 > 0 Then
                 totalPaginas = totalPaginas + 1
             End If
             cont_conce2 = str_sincuerde.Length \ 90
             totalPaginas = totalPaginas + (cont_conce2 \ 38)
-            If cont_conce2 Mod 38 > 0 Then
+            If cont_conce2 Mod 38 > 0 AndAlso cont_conce2 > 15 Then
                 totalPaginas = totalPaginas + 1
             End If
 

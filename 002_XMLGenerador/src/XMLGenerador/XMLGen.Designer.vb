@@ -55,7 +55,7 @@ Partial Class XMLGen
         Me.GroupBox2 = New System.Windows.Forms.GroupBox()
         Me.btnIDVentaSWP = New System.Windows.Forms.Button()
         Me.txtFechaInicio = New System.Windows.Forms.TextBox()
-        Me.btnIDVenta3C = New System.Windows.Forms.Button()
+        Me.btnIDVenta4CPP = New System.Windows.Forms.Button()
         Me.btnIDVentaSFC = New System.Windows.Forms.Button()
         Me.btnIDVentaSWC = New System.Windows.Forms.Button()
         Me.txtIDVenta3C = New System.Windows.Forms.TextBox()
@@ -347,7 +347,7 @@ Partial Class XMLGen
         '
         Me.GroupBox2.Controls.Add(Me.btnIDVentaSWP)
         Me.GroupBox2.Controls.Add(Me.txtFechaInicio)
-        Me.GroupBox2.Controls.Add(Me.btnIDVenta3C)
+        Me.GroupBox2.Controls.Add(Me.btnIDVenta4CPP)
         Me.GroupBox2.Controls.Add(Me.btnIDVentaSFC)
         Me.GroupBox2.Controls.Add(Me.btnIDVentaSWC)
         Me.GroupBox2.Controls.Add(Me.txtIDVenta3C)
@@ -390,13 +390,13 @@ Partial Class XMLGen
         Me.txtFechaInicio.Size = New System.Drawing.Size(65, 20)
         Me.txtFechaInicio.TabIndex = 30
         '
-        'btnIDVenta3C
+        'btnIDVenta4CPP
         '
-        Me.btnIDVenta3C.Location = New System.Drawing.Point(334, 27)
-        Me.btnIDVenta3C.Name = "btnIDVenta3C"
-        Me.btnIDVenta3C.Size = New System.Drawing.Size(41, 23)
-        Me.btnIDVenta3C.TabIndex = 36
-        Me.btnIDVenta3C.Text = "Del"
+        Me.btnIDVenta4CPP.Location = New System.Drawing.Point(334, 27)
+        Me.btnIDVenta4CPP.Name = "btnIDVenta4CPP"
+        Me.btnIDVenta4CPP.Size = New System.Drawing.Size(41, 23)
+        Me.btnIDVenta4CPP.TabIndex = 36
+        Me.btnIDVenta4CPP.Text = "Del"
         '
         'btnIDVentaSFC
         '

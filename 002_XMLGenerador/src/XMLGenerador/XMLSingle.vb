@@ -17,7 +17,7 @@ Partial Module XMLSingle
                 LastCr = strLine.Replace(vbCr, "")
                 If (LastCr.IndexOf(XmlNode & "=") > 0) Then
                     strRes = Mid(LastCr, LastCr.IndexOf(XmlNode), LastCr.Length)
-                    strRes = Mid(strRes, strRes.IndexOf("=") + 2, strRes.Length)
+                    strRes = Mid(strRes, strRes.IndexOf("=") + 3, strRes.Length)
                     strRes = Mid(strRes, 1, strRes.IndexOf(Chr(34)))
                     GetXmlNodeValue = strRes
                     Exit While

@@ -1,10 +1,11 @@
 -- One company, one employee and one payroll (IDNomina 1) with a perception and a deduction, for NominaTests.
-INSERT INTO tSistema (RazonSocial, NombreComercial, Calle, NoExt, Colonia, CP, IDPoblacion, IDMunicipio, IDEstado, IDPais, RutaFE)
-VALUES ('ESCUELA KEMPER URGATE', 'Kemper', 'Av. Juarez', '10', 'Centro', '42501', 1, 1, 1, 1, 'RUTA_FE');
+INSERT INTO tSistema (RazonSocial, NombreComercial, Calle, NoExt, Colonia, CP, IDPoblacion, IDMunicipio, IDEstado, IDPais, eIDPoblacion, eIDEstado, RutaFE)
+VALUES ('ESCUELA KEMPER URGATE', 'Kemper', 'Av. Juarez', '10', 'Centro', '42501', 1, 1, 1, 1, 2, 1, 'RUTA_FE');
 INSERT INTO tPais (IDPais, Descripcion) VALUES (1, 'Mexico');
 INSERT INTO tEstado (IDEstado, Descripcion) VALUES (1, 'CDMX');
 INSERT INTO tMunicipio (IDMunicipio, Descripcion) VALUES (1, 'Cuauhtemoc');
 INSERT INTO tPoblacion (IDPoblacion, Descripcion) VALUES (1, 'Ciudad de Mexico');
+INSERT INTO tPoblacion (IDPoblacion, Descripcion) VALUES (2, 'Tlalpan');
 INSERT INTO tRegimen (IDRegimen, Clave) VALUES (1, '2');
 INSERT INTO tRiesgo (IDRiesgo, Clave) VALUES (1, '1');
 INSERT INTO tDepto (IDDepto, Descripcion) VALUES (1, 'Administracion');
