@@ -49,9 +49,14 @@ Public Class TaecelTests
 
     ' Only tests fund the account: the balance of a bag of the account KEYPRUEBA, set in the stand-in's state.
     Private Shared Sub Fondear(bolsa As String, monto As Decimal)
-        Dim cuenta = CType(Taecel.Value.GetField("Cuentas", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Collections.IList)(0)
-        CType(cuenta.GetType().GetField("Saldos").GetValue(cuenta), Collections.IDictionary)(bolsa) = monto
+        Saldos()(bolsa) = monto
     End Sub
+
+    ' The bags' balances of the account KEYPRUEBA in the stand-in's state.
+    Private Shared Function Saldos() As Collections.IDictionary
+        Dim cuenta = CType(Taecel.Value.GetField("Cuentas", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Collections.IList)(0)
+        Return CType(cuenta.GetType().GetField("Saldos").GetValue(cuenta), Collections.IDictionary)
+    End Function
 
     Private Shared Function Cuenta(sql As String) As Integer
         Return Consultar(sql).Rows(0).Item(0)
@@ -111,8 +116,7 @@ Public Class TaecelTests
         Ejecutar("INSERT INTO TbaVentaDet (IDVenta, IDProducto, Descripcion2, Cantidad, ImporteNeto) VALUES (2, 3, '123456789012', 1, 160.55)")
         Fondear("2", 200D)
         Assert.Empty(CorrerXMLGen("Taecel.Ejecutar=2"))
-        Dim cuenta = CType(Taecel.Value.GetField("Cuentas", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Collections.IList)(0)
-        Assert.Equal(49.45D, CType(cuenta.GetType().GetField("Saldos").GetValue(cuenta), Collections.IDictionary)("2"))
+        Assert.Equal(49.45D, Saldos()("2"))
     End Sub
 
     <Fact>
