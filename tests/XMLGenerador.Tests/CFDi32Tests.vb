@@ -57,9 +57,10 @@ Public Class CFDi32Tests
     End Sub
 
     <Fact>
-    Public Sub CartaPorteSinSerieYConVariasPaginas()
-        ' A sale with no serie is written as RFC-folio; the PDF (PdfFactura) prints every concept
-        ' once across its pages, and the rest of a long Observaciones.
+    Public Sub CartaPorteSinSerieNiNombreYConVariasPaginas()
+        ' A sale with no serie is written as RFC-folio; the PDF (PdfFactura) of a customer with no
+        ' name prints every concept once across its pages, and the rest of a long Observaciones.
+        Ejecutar("UPDATE TbaCliente SET Nombre=NULL")
         Ejecutar("UPDATE TbaVenta SET Serie=NULL, Observaciones=@p0 WHERE IDVenta=1", New String("O"c, 120) & "FINDELANOTA")
         LineasDeVenta(Enumerable.Range(1, 30).Select(Function(k) "P" & k & "-a" & vbCrLf & "P" & k & "-b" & vbCrLf & "P" & k & "-c").ToArray)
         Assert.Empty(CorrerXMLGen("IDVenta3CP=1"))

@@ -56,6 +56,21 @@ Public Class CFDi33Tests
     End Sub
 
     <Fact>
+    Public Sub VentaSinClienteTieneSuPdfYUnPdfQueFallaNoSeGuarda()
+        ' A counter sale with no customer: the XML has no receiver name, the PDF is still whole.
+        Ejecutar("UPDATE TbaVenta SET IDCliente=NULL WHERE IDVenta=1")
+        Facturar(1, "0", False)
+        Dim rutaPdf = Archivo("2024-03", "EKU9003173C9-A-15.pdf")
+        Dim pdf = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(rutaPdf))
+        Assert.Contains("(XAXX010101000)", pdf)
+        Assert.Contains("(Folio Fiscal:)", pdf)
+        ' Printed again without its QR image: the error, and no PDF.
+        File.Delete(rutaPdf)
+        Assert.Single(ReimprimirSinQR(New CFDi33(1, 0, False), Path.ChangeExtension(rutaPdf, ".xml")))
+        Assert.False(File.Exists(rutaPdf))
+    End Sub
+
+    <Fact>
     Public Sub PdfLlevaCadaConceptoUnaVezAlCambiarDePagina()
         ' Two PDFs in one process: a page filled to its limit, then a Descripcion2 cut across pages.
         LineasDeVenta(PaginaLlena)

@@ -68,6 +68,18 @@ Public Class CFDi40Tests
     End Sub
 
     <Fact>
+    Public Sub PdfQueFallaEnSuUltimaPaginaNoSeGuarda()
+        ' Printed again without its QR image, the footer of the last page fails: the error is shown
+        ' and no PDF is left.
+        LineasDeVenta(PaginaLlena)
+        Facturar(1, "0", False)
+        Dim rutaPdf = Archivo("2024-03", "EKU9003173C9-A-15.pdf")
+        File.Delete(rutaPdf)
+        Assert.Single(ReimprimirSinQR(New CFDi40(1, 0, False), Path.ChangeExtension(rutaPdf, ".xml")))
+        Assert.False(File.Exists(rutaPdf))
+    End Sub
+
+    <Fact>
     Public Sub PdfLlevaCadaConceptoUnaVezAlCambiarDePagina()
         ' Two PDFs in one process: a page filled to its limit, then a Descripcion2 cut across pages.
         LineasDeVenta(PaginaLlena)

@@ -102,4 +102,14 @@ Public MustInherit Class PruebasCFDi
         Assert.True(File.Exists(Path.Combine(almacen, uuid & ".xml")), "El PAC no emitió " & uuid)
         Return doc
     End Function
+
+    ''' <summary>The stamped XML printed again by its version's printer (ImprimirPDF), without the QR
+    ''' image that Imprimir makes and deletes: the messages shown.</summary>
+    Protected Shared Function ReimprimirSinQR(cfdi As CFDiBase, rutaXml As String) As List(Of String)
+        Dim f = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, t = cfdi.GetType
+        Return Mensajes(Sub()
+                            t.GetMethod("LeerTimbre", f).Invoke(cfdi, {File.ReadAllText(rutaXml)})
+                            t.GetMethod("ImprimirPDF", f).Invoke(cfdi, {rutaXml, "", t.GetField("ds", f).GetValue(cfdi), False})
+                        End Sub)
+    End Function
 End Class

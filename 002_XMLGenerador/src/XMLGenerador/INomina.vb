@@ -1539,44 +1539,55 @@ Public Class INomina
         s = s & "|" & SP.Departamento.ToString
         '11
         s = s & "|" & SP.CLABE.ToString
-
+        '12
+        s = s & "|" & SP.Banco.ToString
         '13
-        s = s & "|" & SP.Puesto.ToString
+        s = s & "|" & SP.FechaInicioRelLaboral.ToString
         '14
-        s = s & "|" & SP.TipoContrato.ToString
+        s = s & "|" & SP.Antiguedad.ToString
         '15
-        s = s & "|" & SP.TipoJornada.ToString
+        s = s & "|" & SP.Puesto.ToString
         '16
-        s = s & "|" & SP.PeriodicidadPago.ToString
-
+        s = s & "|" & SP.TipoContrato.ToString
         '17
-        s = s & "|" & SP.Percepciones.TotalGravado.ToString
+        s = s & "|" & SP.TipoJornada.ToString
         '18
-        s = s & "|" & SP.Percepciones.TotalExento.ToString
+        s = s & "|" & SP.PeriodicidadPago.ToString
         '19
-        s = s & "|" & SP.Percepciones.Percepcion(0).TipoPercepcion.ToString
+        s = s & "|" & SP.SalarioBaseCotApor.ToString
         '20
-        s = s & "|" & SP.Percepciones.Percepcion(0).Clave.ToString
+        s = s & "|" & SP.RiesgoPuesto.ToString
         '21
-        s = s & "|" & SP.Percepciones.Percepcion(0).Concepto.ToString
+        s = s & "|" & SP.SalarioDiarioIntegrado.ToString
+
         '22
-        s = s & "|" & SP.Percepciones.Percepcion(0).ImporteGravado.ToString
+        s = s & "|" & SP.Percepciones.TotalGravado.ToString
         '23
+        s = s & "|" & SP.Percepciones.TotalExento.ToString
+        '24
+        s = s & "|" & SP.Percepciones.Percepcion(0).TipoPercepcion.ToString
+        '25
+        s = s & "|" & SP.Percepciones.Percepcion(0).Clave.ToString
+        '26
+        s = s & "|" & SP.Percepciones.Percepcion(0).Concepto.ToString
+        '27
+        s = s & "|" & SP.Percepciones.Percepcion(0).ImporteGravado.ToString
+        '28
         s = s & "|" & SP.Percepciones.Percepcion(0).ImporteExento.ToString
 
-        '24
-        s = s & "|" & SP.Deducciones.TotalGravado.ToString
-        '25
-        s = s & "|" & SP.Deducciones.TotalExento.ToString
-        '26
-        s = s & "|" & SP.Deducciones.Deduccion(0).TipoDeduccion.ToString
-        '27
-        s = s & "|" & SP.Deducciones.Deduccion(0).Clave.ToString
-        '28
-        s = s & "|" & SP.Deducciones.Deduccion(0).Concepto.ToString
         '29
-        s = s & "|" & SP.Deducciones.Deduccion(0).ImporteGravado.ToString
+        s = s & "|" & SP.Deducciones.TotalGravado.ToString
         '30
+        s = s & "|" & SP.Deducciones.TotalExento.ToString
+        '31
+        s = s & "|" & SP.Deducciones.Deduccion(0).TipoDeduccion.ToString
+        '32
+        s = s & "|" & SP.Deducciones.Deduccion(0).Clave.ToString
+        '33
+        s = s & "|" & SP.Deducciones.Deduccion(0).Concepto.ToString
+        '34
+        s = s & "|" & SP.Deducciones.Deduccion(0).ImporteGravado.ToString
+        '35
         s = s & "|" & SP.Deducciones.Deduccion(0).ImporteExento.ToString
 
         ' The same clean-up as CrearCadena: tabs and line breaks become spaces, and the spaces

@@ -54,8 +54,9 @@ Module ImpresionCfdi
 
     ''' <summary>
     ''' Reads the stamped XML into comprobanteCfdi and lays out the pages. The PDF is saved next to
-    ''' the XML under the same base name and then opened. resguardo selects the withholding-receipt
-    ''' totals layout instead of the invoice totals.
+    ''' the XML under the same base name and then opened; an error on a page is shown instead, and
+    ''' no PDF is saved. resguardo selects the withholding-receipt totals layout instead of the
+    ''' invoice totals.
     ''' </summary>
     Public Sub imprime(ByVal rutaXml As String, ByVal cadena As String, ByVal ds As System.Data.DataSet, ByVal timbre As TFDv11.TimbreFiscalDigital, ByVal resguardo As Boolean)
         Try
@@ -98,8 +99,8 @@ Module ImpresionCfdi
         End Try
         ' Starts at the first concept, prints its full description, and reads Descripcion2 from
         ' character 1.
-        impri(0, False, 1)
         Try
+            impri(0, False, 1)
             Dim li_pos As Long = InStrRev(rutaArchivo, ".")
             ' Keeps everything up to and including the last dot. Example: "C:\f\A1.xml" becomes
             ' "C:\f\A1.", so the PDF is "C:\f\A1.pdf".
@@ -126,8 +127,8 @@ Module ImpresionCfdi
     ''' <summary>
     ''' Draws one page. ArraystringBuilder is the first concept to print, and -1 means no concepts
     ''' are printed. ReiniciaS set to True skips that concept's main description. IDPago is the
-    ''' character position at which its Descripcion2 resumes. Any exception ends the page with a
-    ''' message.
+    ''' character position at which its Descripcion2 resumes. Any exception is passed on to imprime,
+    ''' which shows it and saves no PDF.
     ''' </summary>
     Private Sub impri(ByVal ArraystringBuilder As Integer, ByVal ReiniciaS As Boolean, ByVal IDPago As Integer)
         Dim li_salto1 As Integer = 0
@@ -171,7 +172,7 @@ Module ImpresionCfdi
             End If
 
         Catch ex As Exception
-            MsgBox(ex.ToString, MsgBoxStyle.Critical)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -386,8 +387,8 @@ Module ImpresionCfdi
         pagina.AddMM(9, 85, New Root.Reports.RepRectMM(plumaGris, brochaBlanca, 191, 23))
         ' The receiver name prints characters 1–105 on the first line, and the second line starts
         ' at 106.
-        pagina.AddMM(10, 66, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 1, 105)))
-        pagina.AddMM(10, 69, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 106)))
+        pagina.AddMM(10, 66, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre, 1, 105)))
+        pagina.AddMM(10, 69, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre, 106)))
         pagina.AddMM(10, 72, New Root.Reports.RepString(fuenteTexto, comprobanteCfdi.Receptor.Rfc.ToString))
         sb2 = New StringBuilder("")
         Try
@@ -1301,8 +1302,8 @@ Module ImpresionCfdi
         End Try
         pagina.AddMM(10, 60, New Root.Reports.RepString(fuenteTitulo, "RECEPTOR"))
         pagina.AddMM(9, 85, New Root.Reports.RepRectMM(plumaGris, brochaBlanca, 191, 23))
-        pagina.AddMM(10, 66, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 1, 105)))
-        pagina.AddMM(10, 69, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre.ToString, 106)))
+        pagina.AddMM(10, 66, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre, 1, 105)))
+        pagina.AddMM(10, 69, New Root.Reports.RepString(fuenteTexto, Mid(comprobanteCfdi.Receptor.Nombre, 106)))
         pagina.AddMM(10, 72, New Root.Reports.RepString(fuenteTexto, comprobanteCfdi.Receptor.Rfc.ToString))
         sb2 = New StringBuilder("")
         Try

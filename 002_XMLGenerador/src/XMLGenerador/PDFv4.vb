@@ -64,7 +64,7 @@ Module PDFv4
     ''' <summary>
     ''' Entry point. It reads the stamped XML into cfdi and lays out one or more pages from
     ''' datosFactura and the TimbreFiscalDigital. It then saves the PDF beside the XML and passes
-    ''' its path to RT.ViewPDF.
+    ''' its path to RT.ViewPDF; an error on a page is shown instead, and no PDF is saved.
     ''' </summary>
     Public Sub GenerarPDF(ByVal rutaXml As String, _
                   ByVal cadena As String, _
@@ -113,9 +113,8 @@ Module PDFv4
 
         ' Starts at concept 0, as a first page, with Descripcion2 read from its first character;
         ' further pages are added recursively.
-        GenerarPagina(0, False, 1)
-
         Try
+            GenerarPagina(0, False, 1)
             ' InStrRev finds the last dot and Left keeps it, so "A123.xml" becomes "A123." and
             ' then "A123.pdf". A path with no dot gives 0, and the file name becomes just "pdf".
             Dim punto As Long = InStrRev(rutaArchivo, ".")
@@ -142,8 +141,7 @@ Module PDFv4
              ByVal continuacion As Boolean, _
              ByVal inicio As Integer)
         Dim posicion As Integer = 0
-        ' Any exception in the page is shown by the Catch below. Whatever was added before the
-        ' failure stays on the page, and the rest of it is skipped.
+        ' Any exception in the page is passed on to GenerarPDF, which shows it and saves no PDF.
         Try
             pagina = New Root.Reports.Page(reporte)
             CargarLogo()
@@ -184,7 +182,7 @@ Module PDFv4
             End If
 
         Catch ex As Exception
-            MsgBox(ex.ToString, MsgBoxStyle.Critical)
+            Throw
         End Try
     End Sub
 
@@ -951,7 +949,7 @@ Module PDFv4
         punto = InStrRev(rutaArchivo, ".")
         rutaBase = Left(rutaArchivo, CInt(punto))
         ' Opening the QR image is not inside a Try. If the file is missing, the exception reaches
-        ' GenerarPagina's handler and the rest of the footer, including pieImpreso, is skipped.
+        ' GenerarPDF's handler, and no PDF is saved.
         ' This stream replaces the logo stream in imagen; the logo stream is kept in logo, and
         ' both are closed at the end of GenerarPDF.
         logo = imagen

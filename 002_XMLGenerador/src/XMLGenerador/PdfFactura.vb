@@ -58,10 +58,10 @@ Module PdfFactura
     Private plumaGris As Root.Reports.PenProp = New Root.Reports.PenProp(reporte, 0.2, Color.Gray)
 
     ''' <summary>
-    ''' Builds and opens the PDF for one stamped document. archivo is the XML path; the PDF and QR
-    ''' image share its base name. cadena is printed as the original chain. datosVenta must supply
-    ''' the Venta, Emisor and Conceptos tables, and the footer also reads VentaFPago.
-    ''' retencionesLocales selects the totals layout.
+    ''' Builds and opens the PDF for one stamped document; an error on a page is shown instead, and
+    ''' no PDF is saved. archivo is the XML path; the PDF and QR image share its base name. cadena
+    ''' is printed as the original chain. datosVenta must supply the Venta, Emisor and Conceptos
+    ''' tables, and the footer also reads VentaFPago. retencionesLocales selects the totals layout.
     ''' </summary>
     Public Sub GenerarPdf(ByVal archivo As String, ByVal cadena As String, ByVal datosVenta As DataSet, ByVal timbreFiscal As XMLGenerador.TimbreFiscalDigital, ByVal retencionesLocales As Boolean)
         ' Each run starts a new Report, so the fonts, pen and brush tied to it are created again.
@@ -106,9 +106,8 @@ Module PdfFactura
 
         ' The first page starts at concept 0, not as a continuation, scanning Descripcion2 from
         ' character 1.
-        GenerarPagina(0, False, 1)
-
         Try
+            GenerarPagina(0, False, 1)
             ' The last dot is kept and "pdf" appended, so "C:\x\f.xml" gives "C:\x\f.pdf". With no
             ' dot in the path, the base becomes empty and the file is saved as "pdf".
             Dim punto As Long = InStrRev(rutaArchivo, ".")
@@ -177,7 +176,7 @@ Module PdfFactura
             End If
 
         Catch ex As Exception
-            MsgBox(ex.ToString, MsgBoxStyle.Critical)
+            Throw
         End Try
     End Sub
 
@@ -408,8 +407,8 @@ Module PdfFactura
         pagina.AddMM(10, 60, New RepString(fuenteTitulo, "RECEPTOR"))
         pagina.AddMM(9, 85, New RepRectMM(plumaGris, brochaBlanca, 191, 23))
         ' The customer name splits after 105 characters.
-        pagina.AddMM(10, 66, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 1, 105)))
-        pagina.AddMM(10, 69, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 106, factura.Receptor.nombre.ToString.Length)))
+        pagina.AddMM(10, 66, New RepString(fuenteNormal, Mid(factura.Receptor.nombre, 1, 105)))
+        pagina.AddMM(10, 69, New RepString(fuenteNormal, Mid(factura.Receptor.nombre, 106, Len(factura.Receptor.nombre))))
         pagina.AddMM(10, 72, New RepString(fuenteNormal, factura.Receptor.rfc.ToString))
 
         c = New StringBuilder("")
@@ -1294,8 +1293,8 @@ Module PdfFactura
         'Aqui inicio del cliente
         pagina.AddMM(10, 60, New RepString(fuenteTitulo, "RECEPTOR"))
         pagina.AddMM(9, 85, New RepRectMM(plumaGris, brochaBlanca, 191, 23))
-        pagina.AddMM(10, 66, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 1, 105)))
-        pagina.AddMM(10, 69, New RepString(fuenteNormal, Mid(factura.Receptor.nombre.ToString, 106, factura.Receptor.nombre.ToString.Length)))
+        pagina.AddMM(10, 66, New RepString(fuenteNormal, Mid(factura.Receptor.nombre, 1, 105)))
+        pagina.AddMM(10, 69, New RepString(fuenteNormal, Mid(factura.Receptor.nombre, 106, Len(factura.Receptor.nombre))))
         pagina.AddMM(10, 72, New RepString(fuenteNormal, factura.Receptor.rfc.ToString))
 
         c = New StringBuilder("")
