@@ -65,20 +65,12 @@ Public Class CFDi33Tests
         Assert.Contains("(XAXX010101000)", pdf)
         Assert.Contains("(Folio Fiscal:)", pdf)
         ' Printed again without its QR image: the error, and no PDF.
-        File.Delete(rutaPdf)
-        Assert.Single(ReimprimirSinQR(New CFDi33(1, 0, False), Path.ChangeExtension(rutaPdf, ".xml")))
-        Assert.False(File.Exists(rutaPdf))
+        ReimpresionSinQRNoDejaPdf(New CFDi33(1, 0, False), rutaPdf)
     End Sub
 
     <Fact>
     Public Sub PdfLlevaCadaConceptoUnaVezAlCambiarDePagina()
-        ' Two PDFs in one process: a page filled to its limit, then a Descripcion2 cut across pages.
-        LineasDeVenta(PaginaLlena)
-        Facturar(1, "0", False)
-        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), PaginaLlena.Length)
-        LineasDeVenta(String.Join(vbCrLf, Segmentos), "", "OTRA")
-        Facturar(1, "0", False)
-        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), 3, Segmentos.Concat({"OTRA"}).ToArray)
+        CadaConceptoUnaVezEnDosPdf(Sub() Facturar(1, "0", False))
     End Sub
 
     <Fact>

@@ -74,20 +74,12 @@ Public Class CFDi40Tests
         LineasDeVenta(PaginaLlena)
         Facturar(1, "0", False)
         Dim rutaPdf = Archivo("2024-03", "EKU9003173C9-A-15.pdf")
-        File.Delete(rutaPdf)
-        Assert.Single(ReimprimirSinQR(New CFDi40(1, 0, False), Path.ChangeExtension(rutaPdf, ".xml")))
-        Assert.False(File.Exists(rutaPdf))
+        ReimpresionSinQRNoDejaPdf(New CFDi40(1, 0, False), rutaPdf)
     End Sub
 
     <Fact>
     Public Sub PdfLlevaCadaConceptoUnaVezAlCambiarDePagina()
-        ' Two PDFs in one process: a page filled to its limit, then a Descripcion2 cut across pages.
-        LineasDeVenta(PaginaLlena)
-        Facturar(1, "0", False)
-        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), PaginaLlena.Length)
-        LineasDeVenta(String.Join(vbCrLf, Segmentos), "", "OTRA")
-        Facturar(1, "0", False)
-        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), 3, Segmentos.Concat({"OTRA"}).ToArray)
+        CadaConceptoUnaVezEnDosPdf(Sub() Facturar(1, "0", False))
     End Sub
 
     <Fact>

@@ -103,13 +103,27 @@ Public MustInherit Class PruebasCFDi
         Return doc
     End Function
 
-    ''' <summary>The stamped XML printed again by its version's printer (ImprimirPDF), without the QR
-    ''' image that Imprimir makes and deletes: the messages shown.</summary>
-    Protected Shared Function ReimprimirSinQR(cfdi As CFDiBase, rutaXml As String) As List(Of String)
+    ''' <summary>Two PDFs of sale 1 in one process (facturar stamps and prints it): a page filled to
+    ''' its limit, then a Descripcion2 cut across pages; each concept stands once in each.</summary>
+    Protected Sub CadaConceptoUnaVezEnDosPdf(facturar As Action)
+        LineasDeVenta(PaginaLlena)
+        facturar()
+        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), PaginaLlena.Length)
+        LineasDeVenta(String.Join(vbCrLf, Segmentos), "", "OTRA")
+        facturar()
+        CadaConceptoUnaVez(Archivo("2024-03", "EKU9003173C9-A-15.pdf"), 3, Segmentos.Concat({"OTRA"}).ToArray)
+    End Sub
+
+    ''' <summary>The stamped XML beside rutaPdf printed again by its version's printer (ImprimirPDF),
+    ''' without the QR image that Imprimir makes and deletes: one error shown, and no PDF.</summary>
+    Protected Shared Sub ReimpresionSinQRNoDejaPdf(cfdi As CFDiBase, rutaPdf As String)
         Dim f = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, t = cfdi.GetType
-        Return Mensajes(Sub()
-                            t.GetMethod("LeerTimbre", f).Invoke(cfdi, {File.ReadAllText(rutaXml)})
-                            t.GetMethod("ImprimirPDF", f).Invoke(cfdi, {rutaXml, "", t.GetField("ds", f).GetValue(cfdi), False})
-                        End Sub)
-    End Function
+        Dim rutaXml = Path.ChangeExtension(rutaPdf, ".xml")
+        File.Delete(rutaPdf)
+        Assert.Single(Mensajes(Sub()
+                                   t.GetMethod("LeerTimbre", f).Invoke(cfdi, {File.ReadAllText(rutaXml)})
+                                   t.GetMethod("ImprimirPDF", f).Invoke(cfdi, {rutaXml, "", t.GetField("ds", f).GetValue(cfdi), False})
+                               End Sub))
+        Assert.False(File.Exists(rutaPdf))
+    End Sub
 End Class
